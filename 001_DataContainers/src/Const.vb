@@ -1,0 +1,72 @@
+''' <summary>
+''' none is last, so an unset animateType of 0 means airline, not none.
+''' </summary>
+Public Enum animateType
+    airline
+    airport
+    none
+End Enum
+
+Public Enum simLimitType
+    by_only
+    by_not
+End Enum
+''' <summary> Enumerated values to specify the type of flight information to pull from the database
+''' (Upcoming or Existing flights) </summary>
+Public Enum flight_category
+    ''' <summary>
+    ''' existing is 0, so an unset value means existing flights.
+    ''' </summary>
+    existing
+    upcoming
+End Enum
+
+''' <summary> 
+''' Data type enumerated values to specify the type of location to show info for. These types are:
+''' country, airline, or airport
+''' </summary>
+Public Enum DataType
+    country  'ISO data
+    airline  'airline for an airline in the airline list
+    airport  'airport in an airline
+End Enum
+''' <summary> 
+''' The various MapTypes that are currently configured  in this application.
+''' </summary>
+Public Enum MapType
+    world 'when showing the entire world connected to our range [-180 to +180]
+    country 'country mapping of SUB shapes to be shown
+    interior 'to display the interior landscape
+    item 'interior items: airplanes, beacons, etc. [GROUP OFF...]
+End Enum
+''' <summary>
+''' When redrawing the scale
+''' </summary>
+Public Enum redrawType
+    ''' <summary>
+    ''' scale is 0 and is the value of an unset redrawType.
+    ''' </summary>
+    scale
+    translation
+End Enum
+''' <summary>
+''' COUNT TYPE
+''' </summary>
+Public Enum CountType
+    Airframe
+    Airlines
+    Airports
+    Domestic
+    International
+    Total
+    CollectionDomestic
+    CollectionInternational
+End Enum
+''' <summary>
+''' GRAPH TYPE
+''' </summary>
+Public Enum GraphType
+    hourly
+    daily
+    weekly
+End Enum

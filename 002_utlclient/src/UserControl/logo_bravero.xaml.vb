@@ -1,0 +1,11 @@
+Imports System.Windows.Controls
+
+Namespace UserControl
+''' <summary>
+''' The code-behind adds no members; the control's content comes from its XAML.
+''' </summary>
+Public Class logo_bravero
+  Inherits System.Windows.Controls.UserControl
+
+End Class
+End Namespace

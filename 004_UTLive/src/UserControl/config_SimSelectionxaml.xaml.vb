@@ -1,0 +1,5 @@
+Namespace UserControl
+Public Class config_SimSelectionxaml
+
+End Class
+End Namespace

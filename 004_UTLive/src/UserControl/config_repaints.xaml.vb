@@ -1,0 +1,5 @@
+Namespace UserControl
+Public Class config_Repaints
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace UserControl
+Public Class fltsim_Contrails
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace UserControl
+Public Class fltsim_Density
+
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace UserControl
+Public Class fltsim_Labels
+
+End Class
+End Namespace

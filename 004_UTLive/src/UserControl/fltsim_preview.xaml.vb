@@ -1,0 +1,5 @@
+Namespace UserControl
+Public Class fltsim_preview
+
+End Class
+End Namespace

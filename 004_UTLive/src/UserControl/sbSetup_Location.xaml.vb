@@ -1,0 +1,49 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports UTLive.CustomControls
+
+#Region " Namespace: UTLive.UserControls "
+
+Namespace UserControl
+
+#Region " Class: Setup - Location "
+
+    Public Class sbSetup_Location
+
+        Private Sub SelectTextBox(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+            Dim txt As TextBox = DirectCast(sender, TextBox)
+            If txt IsNot Nothing Then txt.SelectAll()
+        End Sub
+
+        ''' <summary>
+        ''' Handling the first click keeps the caret off the click point so focusing selects all
+        ''' text; once focused, clicks place the caret.
+        ''' </summary>
+        Private Sub SelectivelyIgnoreMouseButton(ByVal sender As Object, ByVal e As Input.MouseButtonEventArgs)
+            Dim txt As TextBox = DirectCast(sender, TextBox)
+            If txt IsNot Nothing Then
+                If Not txt.IsFocused Then
+                    e.Handled = True
+                    txt.Focus()
+                End If
+            End If
+        End Sub
+
+        'bug in wpfToolkitControls
+        Private Sub txt_SearchFor_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles txt_SearchFor.TextChanged
+            ' Prompt text shows light and anything else dark; searchfor must be stored lowercase
+            ' to match.
+            If txt_SearchFor.Text.Trim.ToLower = DirectCast(DataContext, utlive_ViewModel).ui.curLang.searchfor Then
+                If Not txt_SearchFor.Foreground Is FindResource("theme.SolidBrush.text.light") Then txt_SearchFor.Foreground = FindResource("theme.SolidBrush.text.light")
+            Else
+                If Not txt_SearchFor.Foreground Is FindResource("theme.SolidBrush.text.dark") Then txt_SearchFor.Foreground = FindResource("theme.SolidBrush.text.dark")
+            End If
+        End Sub
+
+    End Class
+
+#End Region
+
+End Namespace
+
+#End Region

@@ -1,0 +1,6 @@
+Namespace UserControl
+Partial Public Class traffic_TrafficGeneration
+    Inherits System.Windows.Controls.UserControl
+
+End Class
+End Namespace

@@ -1,0 +1,8 @@
+Imports System.Windows.Controls
+
+''' <summary>
+''' Interaction logic for tab_configuration_installations.xaml
+''' </summary>
+Public Class tab_Configuration_Installations
+    Inherits UserControl
+End Class

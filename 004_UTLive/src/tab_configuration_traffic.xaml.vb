@@ -1,0 +1,9 @@
+Imports System.Windows.Controls
+
+''' <summary>
+''' Interaction logic for tab_configuration_traffic.xaml
+''' </summary>
+Public Class tab_Configuration_Traffic
+    Inherits UserControl
+
+End Class
