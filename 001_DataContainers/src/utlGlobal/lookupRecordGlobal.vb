@@ -95,5 +95,8 @@ End Class
 End Class
 
 <Serializable()> Public Class parking
+    Public Property sml_ramp As Integer
+    Public Property med_ramp As Integer
+    Public Property lrg_ramp As Integer
 End Class
 End Namespace

@@ -4,7 +4,7 @@ Namespace FltSim.ConnectData
 ''' silently.
 ''' </summary>
 Public Class fsTime
-    Inherits fltinfo.PropertyChange
+    Inherits PropertyChange
     Implements ICloneable
 
     Private _zHour As Integer = 0
