@@ -1,3 +1,6 @@
+' The engines are singletons and read ApplicationData from the environment: the tests run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Temporary folders for the tests' own data.
 ''' </summary>
