@@ -267,7 +267,7 @@ Partial Public Class utlActiveSimulator
         '
         ' If a flight plan matching the criteria exists, it is reused.
         '
-        Dim fpa As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Northwind Aero\utLive"
+        Dim fpa As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\VelmeVik\utLive"
         Dim pln As String = find_existing_plan(fpa, sa, ci)
         If pln <> String.Empty Then
             Return pln
@@ -290,7 +290,7 @@ Partial Public Class utlActiveSimulator
         ' CInt rounds halves to even. An alt of 437 gives 400 + 3000 = 3400, and an alt of 1250
         ' gives 1200 + 3000 = 4200.
         Dim crzAlt As Integer = CInt(apt.alt / 100) * 100 + 3000
-        Dim fpa As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Northwind Aero\utLive"
+        Dim fpa As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\VelmeVik\utLive"
         ' Departure and destination are the same airport. A file with this name is reused as it
         ' is, and otherwise a new one is written.
         Dim fpn As String = fpa & "\Flight Plans\Flight Simulator\" & apt.icao.Trim & "_" & apt.icao.Trim & "_" & crzAlt.ToString("00000") & ".pln"

@@ -189,7 +189,7 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
     End Sub
 
     Public Sub CheckUpdateNewInformation(ByVal doDelete As Boolean)
-        Dim dataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\BraveRo Software\utLive"
+        Dim dataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
         Dim newInfoFile As String = dataPath & "\Data\information_NEW.xml"
         If File.Exists(newInfoFile) Then
             Dim newInfo As default_information
@@ -314,7 +314,7 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
         Dim planDir As DirectoryInfo
         Dim planFiles As FileInfo()
         Dim planPath As String
-        Dim dataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\BraveRo Software\utLive"
+        Dim dataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
         Dim fsPlanPath As String = dataPath & "\Flight Plans\Flight Simulator"
         ' Creating the nested folder also creates "Flight Plans", which GetFiles then needs. Only
         ' files directly in that folder are read.
@@ -360,7 +360,7 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
 
     Private Sub load_default_information()
         Dim infoFile As String
-        Dim dataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\BraveRo Software\utLive"
+        Dim dataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
         infoFile = dataPath & "\Data\information.xml"
         If My.Computer.FileSystem.FileExists(infoFile) Then
             Dim reader As New StreamReader(infoFile)

@@ -308,7 +308,7 @@ Partial Public Class UI_ViewModel
             Next
 
             'Save the information.xml file to the applicationdata directory
-            Dim appdir As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\BraveRo Software\utLive"
+            Dim appdir As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\VelmeVik\utLive"
             Dim filepath As String = appdir + "\Data\information.xml"
             ' StreamWriter overwrites information.xml but does not create the Data folder, so that
             ' folder must already exist.

@@ -675,7 +675,7 @@ Public Class simFlight
                 ' application-data folder, at the saved byte offset. A missing file throws, and
                 ' the constructor cancels the flight.
                 Dim fpDir As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) _
-                                            & "\Skyware Labs\utLive"
+                                            & "\VelmeVik\utLive"
                 Dim fpName As String = fpDir & "\Flight Plans\" & sched.dep.Trim & ".utp"
                 Dim fpStream As New System.IO.FileStream(fpName, IO.FileMode.Open)
                 Dim fpBR As New System.IO.BinaryReader(fpStream)

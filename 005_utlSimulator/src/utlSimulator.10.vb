@@ -319,7 +319,7 @@ Partial Public Class utlSimulator
     End Function
     Public Sub CheckUpdateNewInformation(ByVal doDelete As Boolean)
         Try
-            Dim applicationPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\BraveRo Software\utLive"
+            Dim applicationPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
             Dim newInfoPath As String = applicationPath & "\Data\information_NEW.xml"
             If IO.File.Exists(newInfoPath) = True Then
                 Dim newInfoStream As New IO.StreamReader(newInfoPath)

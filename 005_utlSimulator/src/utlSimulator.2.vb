@@ -173,7 +173,7 @@ Partial Public Class utlSimulator
         Dim newInit As String
 
         Try
-            binPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Example Software\utLive"
+            binPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\VelmeVik\utLive"
             newInit = binPath + "\Schedules\utl_airlines.txt"
 
             ' -- If the file already exists, remove it
@@ -285,7 +285,7 @@ Partial Public Class utlSimulator
         Dim newRepaints As String
 
         Try
-            binPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Example Software\utLive"
+            binPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\VelmeVik\utLive"
             source = binPath + "\Data\repaints.xml"
 
             If My.Computer.FileSystem.FileExists(source) Then

@@ -123,7 +123,7 @@ Partial Public Class utlSimulator
 
     Private Sub export_needed_repaints()
         Dim utlFile As String
-        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Northwind Simware\utLive"
+        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
 
         utlFile = String.Concat(folder, "\utl.Repaints.txt")
         If File.Exists(utlFile) Then
@@ -205,7 +205,7 @@ Partial Public Class utlSimulator
 
     Private Sub export_aircraft_file()
         Dim utlFile As String
-        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Northwind Simware\utLive"
+        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
 
         utlFile = folder & "\Schedules\utl.AircraftTypes.csv"
         If File.Exists(utlFile) Then
@@ -302,7 +302,7 @@ Partial Public Class utlSimulator
     Private Sub export_schedule_file()
 
         Dim utlFile As String
-        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Northwind Simware\utLive"
+        Dim folder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
 
         utlFile = folder & "\Schedules\utl.Schedule.dat"
         If File.Exists(utlFile) Then

@@ -417,7 +417,7 @@ Partial Public Class utlSimulator
 
             Dim directory As String = _
                 Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & _
-                "\Example Aero\utLive"
+                "\VelmeVik\utLive"
 
             ' The file is named from the trimmed departure ICAO, the trimmed arrival ICAO and the
             ' altitude padded to five digits. For example, a 9000 ft cruise is written as
@@ -461,7 +461,7 @@ Partial Public Class utlSimulator
 
             Dim directory As String = _
                 Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & _
-                "\Example Aero\utLive"
+                "\VelmeVik\utLive"
 
             ' The departure and arrival are the same airport, so the name repeats the ICAO, for
             ' example "X_X_03400.pln".

@@ -303,7 +303,7 @@ Partial Public Class utlSimulator
     Private Sub load_external_data()
         Try
             Dim appFolderPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Dim utLiveFolder = appFolderPath & "\Contoso Labs\utLive"
+            Dim utLiveFolder = appFolderPath & "\VelmeVik\utLive"
             Dim flightPlanFolder As String = utLiveFolder & "\Flight Plans\Flight Simulator"
             ' The Flight Simulator subfolder is created here. This ensures the "Flight Plans"
             ' folder exists before load_plan_dictionary enumerates it, because GetFiles would
@@ -339,7 +339,7 @@ Partial Public Class utlSimulator
     Private Sub load_plan_dictionary()
         Try
             Dim appFolderPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Dim utLiveFolder = appFolderPath & "\Contoso Labs\utLive"
+            Dim utLiveFolder = appFolderPath & "\VelmeVik\utLive"
             Dim flightPlanFolder As String = utLiveFolder & "\Flight Plans\"
             Dim dFolder As New System.IO.DirectoryInfo(flightPlanFolder)
             Dim files() As System.IO.FileInfo = dFolder.GetFiles
@@ -379,7 +379,7 @@ Partial Public Class utlSimulator
     Private Sub load_default_information()
         Try
             Dim appFolderPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Dim utLiveFolder = appFolderPath & "\Contoso Labs\utLive"
+            Dim utLiveFolder = appFolderPath & "\VelmeVik\utLive"
             Dim dataFileName As String = utLiveFolder & "\Data\information.xml"
             If My.Computer.FileSystem.FileExists(dataFileName) Then
                 Dim sr As New System.IO.StreamReader(dataFileName)
@@ -459,7 +459,7 @@ Partial Public Class utlSimulator
         Dim sc As New DataContainers.fltinfo.schedule_information
         Dim fp As New DataContainers.UI.FileProtection
         Dim appFolderPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-        Dim utLiveFolder = appFolderPath & "\Contoso Labs\utLive"
+        Dim utLiveFolder = appFolderPath & "\VelmeVik\utLive"
         Dim scheduleFile As String = utLiveFolder & "\Schedules\utl_airlines.utl"
         Dim sr As IO.StreamReader = fp.DecryptFromFile(scheduleFile)
         Dim scheduleStrings As New List(Of String)
@@ -512,7 +512,7 @@ Partial Public Class utlSimulator
             ' so far stay in place.
             addons.Clear()
             Dim appFolderPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Dim utLiveFolder = appFolderPath & "\Contoso Labs\utLive"
+            Dim utLiveFolder = appFolderPath & "\VelmeVik\utLive"
             Dim addonFolder As String = utLiveFolder & "\Schedules\"
             Dim dFolder As New System.IO.DirectoryInfo(addonFolder)
             Dim files() As System.IO.FileInfo = dFolder.GetFiles()
