@@ -10,4 +10,12 @@ Public Module TestData
         IO.Directory.CreateDirectory(dir)
         Return dir
     End Function
+
+    ''' <summary>
+    ''' Drops the instance that a class's GetSingleton keeps (its Shared _thisInstance), so that the
+    ''' next GetSingleton loads again from the folder a test made.
+    ''' </summary>
+    Public Sub ResetSingleton(singletonType As Type)
+        singletonType.GetField("_thisInstance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
 End Module
