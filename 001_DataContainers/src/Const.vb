@@ -5,6 +5,9 @@ Public Enum animateType
     airline
     airport
     none
+    NA = none
+    airlineAnimation = airline
+    airportAnimation = airport
 End Enum
 
 Public Enum simLimitType
@@ -29,6 +32,12 @@ Public Enum DataType
     country  'ISO data
     airline  'airline for an airline in the airline list
     airport  'airport in an airline
+    Countries = country
+    Airlines = airline
+    Airports = airport
+    Domestic = country 'the statistics panel's country view
+    airport_route = airport 'the map's airport view: routes to the selected airport's destinations
+    airline_route = airline 'the map's airline view: the selected airline's routes
 End Enum
 ''' <summary> 
 ''' The various MapTypes that are currently configured  in this application.
@@ -38,6 +47,10 @@ Public Enum MapType
     country 'country mapping of SUB shapes to be shown
     interior 'to display the interior landscape
     item 'interior items: airplanes, beacons, etc. [GROUP OFF...]
+    stats
+    FourSectors
+    Country_Region_State = interior
+    Airport = item
 End Enum
 ''' <summary>
 ''' When redrawing the scale
@@ -48,6 +61,9 @@ Public Enum redrawType
     ''' </summary>
     scale
     translation
+    fullDraw
+    recalculation = scale
+    update = translation
 End Enum
 ''' <summary>
 ''' COUNT TYPE
@@ -61,6 +77,9 @@ Public Enum CountType
     Total
     CollectionDomestic
     CollectionInternational
+    Airframes = Airframe
+    Daily_Domestic = CollectionDomestic
+    Daily_Interntl = CollectionInternational
 End Enum
 ''' <summary>
 ''' GRAPH TYPE
@@ -69,4 +88,6 @@ Public Enum GraphType
     hourly
     daily
     weekly
+    Current = weekly 'the totals ring; no hourly or daily lists
+    HourlyFlights = hourly
 End Enum
