@@ -13,6 +13,7 @@ End Enum
 Public Enum simLimitType
     by_only
     by_not
+    utLive_no_limit = by_only
 End Enum
 ''' <summary> Enumerated values to specify the type of flight information to pull from the database
 ''' (Upcoming or Existing flights) </summary>

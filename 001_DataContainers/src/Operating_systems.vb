@@ -32,6 +32,7 @@ End Enum
 Public Enum RepaintSortType
     equipment
     airline
+    carrier = airline
 End Enum
 
 ''' <summary>
@@ -81,4 +82,16 @@ Public Enum fltsim_type
     prepar3d2 = 4 'Prepar3D:1-2
     prepar3d3 = 8 'Prepar3D:3
     prepar3d4 = 16 'Prepar3D:4
+    ' The other names the parts use for the same simulators.
+    FSX_BOXED = fsx
+    fsFSX = fsx
+    fsx_steam = steam
+    p3d2 = prepar3d2
+    p3d3 = prepar3d3
+    P3Dv3 = prepar3d3
+    fsPrepar3d_v3 = prepar3d3
+    p3d4 = prepar3d4
+    P3Dv4 = prepar3d4
+    fsPrepar3d_v4 = prepar3d4
+    fsx_p3d_4 = prepar3d4
 End Enum
