@@ -774,7 +774,7 @@ Public Class Stats_ViewModel
 
         Next
 
-        For Each int In stats.ListInternational
+        For Each int As Integer In stats.ListInternational
             min = Math.Min(min, int)
             max = Math.Max(max, int)
         Next
@@ -1025,7 +1025,7 @@ Public Class Stats_ViewModel
     ''' the operator code. Daily counts take a minute range [param2, param3) and the filter codes in
     ''' param4 and param5. Any unhandled combination returns 0.
     ''' </summary>
-    Public Function GetCount(dType As DataType, cRequest As CountType, param1, param2, param3, param4, param5) As Integer
+    Public Function GetCount(dType As DataType, cRequest As CountType, param1 As Object, param2 As Object, param3 As Object, param4 As Object, param5 As Object) As Integer
         Select Case dType
             Case DataType.Countries
                 If param1 <> "XXX" Then
@@ -1309,7 +1309,7 @@ Public Class Stats_ViewModel
     ''' Fix(dLocal / 60) or Fix(dLocal / 1440). For example, dLocal 1530 goes to hour 25 or day 1. A
     ''' dLocal of 10,080 or more gives an index out of range and throws.
     ''' </summary>
-    Private Sub get_flight_counts(dType As DataType, cRequest As CountType, doHourly As Boolean, param1, param2, param3)
+    Private Sub get_flight_counts(dType As DataType, cRequest As CountType, doHourly As Boolean, param1 As Object, param2 As Object, param3 As Object)
         Dim flightList As New List(Of flight_schedule)
 
         ' Buckets are appended, not reset; the caller clears the lists first.
