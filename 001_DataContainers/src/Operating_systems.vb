@@ -12,6 +12,17 @@ Public Enum StatusBoardSortType
     aircraft
     time
     fltnum
+    ' The names UTLive's board uses for the same sorts (SB_ViewModel, and the column header click
+    ' of tab_simulation_statusboard: columns flight, time, city, aircraft, flight number, status).
+    direction_city = city
+    air_no = fltnum
+    flightID = airline
+    departureTime = time
+    destination = city
+    altitude = aircraft
+    speed = fltnum
+    ' The status column takes no sort.
+    enrouteTime = none
 End Enum
 ''' <summary> The sort direction enumerated values to define the direction the flights should
 ''' be sorted in </summary>
@@ -25,6 +36,8 @@ End Enum
 Public Enum StatusBoardType
     departure
     arrival
+    departures = departure
+    arrivals = arrival
 End Enum
 ''' <summary> 
 ''' Determines the order that the gates will be assigned in by the AI
