@@ -14,6 +14,12 @@ Public Enum simLimitType
     by_only
     by_not
     utLive_no_limit = by_only
+    ' utlActiveSimulator's names: All and inclusive apply the only-lists, Except and exclusive the
+    ' not-lists.
+    All = by_only
+    inclusive = by_only
+    Except = by_not
+    exclusive = by_not
 End Enum
 ''' <summary> Enumerated values to specify the type of flight information to pull from the database
 ''' (Upcoming or Existing flights) </summary>

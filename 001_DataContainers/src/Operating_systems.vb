@@ -38,6 +38,8 @@ Public Enum StatusBoardType
     arrival
     departures = departure
     arrivals = arrival
+    onDeparture = departure
+    onArrival = arrival
 End Enum
 ''' <summary> 
 ''' Determines the order that the gates will be assigned in by the AI

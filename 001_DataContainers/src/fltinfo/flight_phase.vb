@@ -17,5 +17,32 @@ Public Enum flight_phase
     failed
     cancelled
     remove
+    ' The phases utlActiveSimulator gives its aircraft (simAircraft.status) and its in-simulator
+    ' board rows (sb_fs_flight.utlstatus). INVALID: the aircraft's data are incomplete; destroyed:
+    ' the aircraft is dropped from the list; error: its update failed. clearance, push_start,
+    ' disembark and before_takeoff follow the simulator's AI states (clearance, push back and taxi
+    ' out, rollout and taxi in, airborne); active and servicing are board rows whose aircraft is
+    ' elsewhere (arriving flight, departing flight).
+    INVALID
+    destroyed
+    [error]
+    clearance
+    push_start
+    disembark
+    before_takeoff
+    check_for_update
+    loading
+    final_load
+    accepting_boarders
+    active
+    servicing
+    ' Aliases: the windows of a leg under utlActiveSimulator's names (board..depart, depart..takeoff,
+    ' takeoff..land, land..arrive, arrive..complete, parked between legs).
+    boarding = emplane
+    DEPARTING = taxi_out
+    FLYING = enroute
+    ARRIVING = taxi_in
+    ARRIVED = deplane
+    PARKED = sleep
 End Enum
 End Namespace
