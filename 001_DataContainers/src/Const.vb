@@ -14,6 +14,12 @@ Public Enum simLimitType
     by_only
     by_not
     utLive_no_limit = by_only
+    INCLUDE = by_only
+    EXCLUDE = by_not
+    domestic = by_only
+    tracking = by_not
+    MakingSimHarder = by_only
+    MakingSimEasier = by_not
     ' utlActiveSimulator's names: All and inclusive apply the only-lists, Except and exclusive the
     ' not-lists.
     All = by_only
@@ -29,6 +35,13 @@ Public Enum flight_category
     ''' </summary>
     existing
     upcoming
+    ''' <summary>
+    ''' The simulation engine's loads: All and SCHEDULED load every leg near the clock's time
+    ''' afresh, active adds the legs that came near it since.
+    ''' </summary>
+    All
+    active
+    SCHEDULED
 End Enum
 
 ''' <summary> 

@@ -38,6 +38,10 @@ Public Enum StatusBoardType
     arrival
     departures = departure
     arrivals = arrival
+    DEPARTURE_BOARD = departure
+    ARRIVAL_BOARD = arrival
+    Departing = departure
+    Arriving = arrival
     onDeparture = departure
     onArrival = arrival
 End Enum

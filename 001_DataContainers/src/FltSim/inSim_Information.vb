@@ -398,6 +398,15 @@ Namespace FltSim
             End Set
         End Property
 
+        ''' <summary>
+        ''' The aircraft's next leg leaves for another country.
+        ''' </summary>
+        Public ReadOnly Property intl As Boolean
+            Get
+                Return Me._dep_iso.Trim <> Me._arr_iso.Trim
+            End Get
+        End Property
+
         Public Sub New()
 
         End Sub

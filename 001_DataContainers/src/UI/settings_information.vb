@@ -87,6 +87,8 @@ Namespace UI
         Private _doUnconnected As Boolean = True
         Private _nogaList As New List(Of String)
         Private _nobizList As New List(Of String)
+        Private _metarAddress As String = "http://aviationweather.gov/adds/dataserver_current/current/metars.cache.xml.gz"
+        Private _connectivityAddress As String = "http://www.google.com"
         ''' <summary>
         ''' This lock guards only the first creation in GetSingleton. The setters and save_settings
         ''' take no lock.
@@ -707,6 +709,30 @@ Namespace UI
             End Set
         End Property
 
+        ''' <summary>
+        ''' The addresses the simulation engine reads: the METAR feed (a gzipped XML file) and the
+        ''' page it opens to see whether the internet can be reached.
+        ''' </summary>
+        Public Property metarAddress As String
+            Get
+                Return _metarAddress
+            End Get
+            Set(value As String)
+                _metarAddress = value
+                OnPropertyChanged("metarAddress")
+            End Set
+        End Property
+
+        Public Property connectivityAddress As String
+            Get
+                Return _connectivityAddress
+            End Get
+            Set(value As String)
+                _connectivityAddress = value
+                OnPropertyChanged("connectivityAddress")
+            End Set
+        End Property
+
         Public Sub New()
             ' In VB the bound is the last index, so this array holds exactly one element.
             Dim arrayOfTypes(0) As Type
@@ -851,6 +877,8 @@ Namespace UI
                 .noga = Me.noga
                 .nobiz = Me.nobiz
                 .doUnconnected = Me.doUnconnected
+                .metarAddress = Me.metarAddress
+                .connectivityAddress = Me.connectivityAddress
             End With
             ' Each addon is cloned individually, so selection changes in the copy do not affect
             ' the original list.

@@ -36,6 +36,14 @@ Public Enum flight_phase
     accepting_boarders
     active
     servicing
+    ' The phases utlSimulator gives its simulated flights (simFlight.status): on_ground from load
+    ' to boarding (delayed_on_ground when a weather delay moved the departure), timed_out when a
+    ' flight never left before its cancel time, fs_end when the simulator has pushed it back.
+    on_ground
+    delayed_on_ground
+    delayed_boarding
+    timed_out
+    fs_end
     ' Aliases: the windows of a leg under utlActiveSimulator's names (board..depart, depart..takeoff,
     ' takeoff..land, land..arrive, arrive..complete, parked between legs).
     boarding = emplane
@@ -44,5 +52,10 @@ Public Enum flight_phase
     ARRIVING = taxi_in
     ARRIVED = deplane
     PARKED = sleep
+    ' Aliases: utlSimulator's names for the same windows.
+    in_flight = enroute
+    deplaning = deplane
+    completed = complete
+    cancel = cancelled
 End Enum
 End Namespace
