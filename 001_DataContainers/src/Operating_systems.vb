@@ -12,6 +12,9 @@ Public Enum StatusBoardSortType
     aircraft
     time
     fltnum
+    ' The in-simulator board's departure and arrival columns (002 sb_base).
+    dep
+    arr
     ' The names UTLive's board uses for the same sorts (SB_ViewModel, and the column header click
     ' of tab_simulation_statusboard: columns flight, time, city, aircraft, flight number, status).
     direction_city = city
@@ -23,6 +26,11 @@ Public Enum StatusBoardSortType
     speed = fltnum
     ' The status column takes no sort.
     enrouteTime = none
+    ' The in-simulator board's time and flight columns (002 sb_base): scheduled departure on the
+    ' departures list, scheduled arrival on the arrivals list, callsign (operator and flight number).
+    etd = time
+    eta = time
+    cs = fltnum
 End Enum
 ''' <summary> The sort direction enumerated values to define the direction the flights should
 ''' be sorted in </summary>

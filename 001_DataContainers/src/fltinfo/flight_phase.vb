@@ -44,6 +44,8 @@ Public Enum flight_phase
     delayed_boarding
     timed_out
     fs_end
+    ' A delayed flight on the in-simulator board (002 StatusSelector).
+    delayed
     ' Aliases: the windows of a leg under utlActiveSimulator's names (board..depart, depart..takeoff,
     ' takeoff..land, land..arrive, arrive..complete, parked between legs).
     boarding = emplane
@@ -57,5 +59,14 @@ Public Enum flight_phase
     deplaning = deplane
     completed = complete
     cancel = cancelled
+    ' Aliases: the in-simulator board's names (002 StatusSelector) for the phases utlActiveSimulator
+    ' gives its board rows: parked before boarding, push back and taxi out under the simulator's
+    ' control, then the windows depart..takeoff, takeoff..land, land..arrive, arrive..complete.
+    Scheduled = sleep
+    taxying = push_start
+    departed = taxi_out
+    approach = enroute
+    landed = taxi_in
+    disembarking = deplane
 End Enum
 End Namespace
