@@ -14,7 +14,7 @@ Imports DataContainers.UI
 ''' flights list for the current dataMode and the selected country, airline or airport; the other
 ''' members hold state for binding.
 ''' </summary>
-Public Class Stats_ViewModel
+Partial Public Class Stats_ViewModel
     Inherits PropertyChange
 
     Private _stats As New complete_statistics
@@ -52,8 +52,11 @@ Public Class Stats_ViewModel
         ' AddRange copies the flight references into this view model's own list, so later adds or
         ' removals in sched do not change the counts here.
         flights.AddRange(sched.flight)
+        stats.TotalDatabaseFlights = GetCount(DataType.Countries, CountType.Total, "XXX", Nothing, Nothing, Nothing, Nothing)
 
         load_country_polygon_data()
+        ' Nothing is selected at the start, which is the World entry.
+        selectedCountry = FindAndSetSelectedCountry("XXX")
 
         mapMode = MapType.World
         graphMode = GraphType.Current
@@ -76,6 +79,8 @@ Public Class Stats_ViewModel
 
         base = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
         filePath = base & "\Data\polygonMap.utd"
+        ' Without the file the map has no countries; the statistics still work.
+        If Not File.Exists(filePath) Then Exit Sub
 
         Dim reader As New FileStream(filePath, FileMode.Open, FileAccess.Read)
         Dim binReader As New BinaryReader(reader)
@@ -369,6 +374,7 @@ Public Class Stats_ViewModel
     ''' </summary>
     Public Sub TaskUpdateStatistics(ByRef info As default_information)
         isUpdating = True
+        If fleet.Count = 0 Then fleet = Create_Fleet(info)
 
         ' Without clearing ListDomestic and ListInternational, a second update would append
         ' another 168 or 7 buckets, and the graph would read the old ones.

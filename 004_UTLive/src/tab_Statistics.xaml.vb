@@ -35,4 +35,25 @@ Public Class tab_Statistics
 
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Hourly / Daily / Weekly: the radio's Tag names the GraphType, and the figures are rebuilt
+    ''' for it from the simulator's reference data. The radios' IsChecked follows stats.graphMode.
+    ''' </summary>
+    Private Sub radioGraphMode_Checked(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim utl As utlive_ViewModel = CType(Me.FindResource("utlvm"), utlive_ViewModel)
+        Dim mode As DataContainers.GraphType = [Enum].Parse(GetType(DataContainers.GraphType), CStr(CType(sender, System.Windows.FrameworkElement).Tag))
+
+        utl.stats.SelectGraphMode(mode, utl.sim.info)
+    End Sub
+
+    ''' <summary>
+    ''' Choosing an airline shows its routes and counts. The list is rebuilt by each update, which
+    ''' clears the selection; that change (no item) is ignored by SelectAirline.
+    ''' </summary>
+    Private Sub comboAirlineSelection_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+        Dim utl As utlive_ViewModel = CType(Me.FindResource("utlvm"), utlive_ViewModel)
+
+        utl.stats.SelectAirline(TryCast(comboAirlineSelection.SelectedItem, DataContainers.fltinfo.stats_airline), utl.sim.info)
+    End Sub
 End Class

@@ -23,6 +23,14 @@ Public Class GraphBase
 
 #End Region
 
+    Public Sub New()
+        visualChildren = New VisualCollection(Me)
+
+        ' FindResource throws if "utlvm" cannot be found when the control is built.
+        vm = DirectCast(FindResource("utlvm"), utlive_ViewModel)
+        SetupBindings()
+    End Sub
+
 #Region "External Properties and Commands"
 
     Public Shared ReadOnly vBrushesProperty As DependencyProperty = DependencyProperty.Register("vBrushes", GetType(DataContainers.drawing_objects.DrawingBrushes), GetType(GraphBase))

@@ -75,6 +75,32 @@ Namespace CustomControls
 
 #End Region
 
+        Public Sub New()
+            visualChildren = New VisualCollection(Me)
+            contentOffsetTransform = New TranslateTransform()
+
+            _grabCursor = New Cursor(New IO.MemoryStream(My.Resources.grab))
+            _grabbingCursor = New Cursor(New IO.MemoryStream(My.Resources.grabbing))
+
+            ' Shares in whole percent, e.g. "75%".
+            nfi = New NumberFormatInfo With {.PercentDecimalDigits = 0, .PercentPositivePattern = 1}
+
+            dCurrentTop = New List(Of Double)
+            iCurrentTop = New List(Of Double)
+            dCurrentList = New List(Of Rect)
+            iCurrentList = New List(Of Rect)
+            dTargetList = New List(Of Rect)
+            iTargetList = New List(Of Rect)
+
+            ' The animation steps re-arm these; they only act on a timer that exists.
+            _updateWeeklyTimer = New DispatcherTimer
+            _updateDailyTimer = New DispatcherTimer
+
+            ' FindResource throws if "utlvm" cannot be found when the control is built.
+            vm = DirectCast(FindResource("utlvm"), utlive_ViewModel)
+            SetupBindings()
+        End Sub
+
 #Region "draw functions"
         Private Sub GraphControl_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
             pContainer = TryCast(Parent, GraphContainer)

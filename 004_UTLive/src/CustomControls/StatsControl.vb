@@ -67,6 +67,14 @@ Public Class StatsControl
     ''' </summary>
     Public Shared ReadOnly isUpdatingProperty As DependencyProperty = DependencyProperty.Register("isUpdating", GetType(Boolean), GetType(StatsControl))
 
+    Public Sub New()
+        visualChildren = New Media.VisualCollection(Me)
+
+        ' FindResource throws if "utlvm" cannot be found when the control is built.
+        vm = DirectCast(FindResource("utlvm"), utlive_ViewModel)
+        SetupBindings()
+    End Sub
+
     '== Draw the background ==
     Protected Overrides Sub OnRender(dc As Media.DrawingContext)
         dc.DrawRectangle(Background, Nothing, New Rect(RenderSize))
@@ -126,7 +134,7 @@ Public Class StatsControl
         BindingOperations.SetBinding(Me, dp, b)
     End Sub
 
-    Private Sub StatsControl_Loaded(sender As Object, e As RoutedEventArgs)
+    Private Sub StatsControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         If (_myOriginalSize.Width = 0 Or _myOriginalSize.Height = 0) Then
             _myOriginalSize.Width = ActualWidth
             _myOriginalSize.Height = ActualHeight

@@ -924,6 +924,9 @@ Public Class ZoomControl
     End Sub
 
     Private Sub ZoomControl_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
+        ' The unzoomed map is the whole world, 360 by 180 degrees, as wide as the panel.
+        containerSize = e.NewSize
+        _zoomableObjectOriginalSize = New Size(e.NewSize.Width, e.NewSize.Width / 2)
         ' Every resize goes back to the whole-world view, so any pan, zoom or fitted country is
         ' discarded.
         ResetWorld(animateType.NA)
