@@ -467,6 +467,74 @@ Public Class simAircraft
             _fsWpt = value
         End Set
     End Property
+    ''' <summary>
+    ''' Where the aircraft is on its current leg: 1 on the ground at its departure airport (parked,
+    ''' boarding, cleared, pushing back and taxiing out), 2 in the air, 3 on the ground at its
+    ''' arrival airport (landed, at the gate), 0 without a usable leg.
+    ''' </summary>
+    Public ReadOnly Property flightphase As Integer
+        Get
+            Select Case status
+                Case flight_phase.PARKED, flight_phase.boarding, flight_phase.DEPARTING, flight_phase.clearance, flight_phase.push_start
+                    Return 1
+                Case flight_phase.FLYING, flight_phase.before_takeoff
+                    Return 2
+                Case flight_phase.ARRIVING, flight_phase.ARRIVED, flight_phase.disembark
+                    Return 3
+            End Select
+            Return 0
+        End Get
+    End Property
+    ''' <summary>
+    ''' Where the aircraft is now: its departure airport on the ground before the leg and in the air
+    ''' until a position is worked out, then that position, and its arrival airport after landing.
+    ''' </summary>
+    Public ReadOnly Property location As Location
+        Get
+            Select Case flightphase
+                Case 1
+                    If dep IsNot Nothing Then Return dep.loc
+                Case 2
+                    If posCreated AndAlso curSimPos IsNot Nothing Then Return curSimPos.loc
+                    If dep IsNot Nothing Then Return dep.loc
+                Case 3
+                    If arr IsNot Nothing Then Return arr.loc
+            End Select
+            Return Nothing
+        End Get
+    End Property
+    ''' <summary>
+    ''' Where the aircraft enters the simulator: as location, except that an aircraft in the air
+    ''' has none until its position is worked out (it then enters with its flight plan).
+    ''' </summary>
+    Public ReadOnly Property fsEntryLoc As Location
+        Get
+            If flightphase = 2 AndAlso Not posCreated Then Return Nothing
+            Return location
+        End Get
+    End Property
+    ''' <summary>
+    ''' The current leg has been handed to the simulator (flight_schedule.haveSent of that leg).
+    ''' </summary>
+    Public ReadOnly Property havesent As Boolean
+        Get
+            If curFlight_idx < 0 OrElse curFlight_idx >= flights.Count Then Return False
+            Return flights(curFlight_idx).haveSent
+        End Get
+    End Property
+    Public ReadOnly Property needsRepaint As Boolean
+        Get
+            Return repaint.Trim = String.Empty
+        End Get
+    End Property
+    ''' <summary>
+    ''' Flags the injection filters test: returnFlag (the aircraft is on its way back), flagStop
+    ''' (it is held from injection), go (it may be injected), depDelay (its departure is delayed).
+    ''' </summary>
+    Public Property returnFlag As Boolean = False
+    Public Property flagStop As Boolean = False
+    Public Property go As Boolean = True
+    Public Property depDelay As Boolean = False
 #End Region
 
 
@@ -634,8 +702,8 @@ Public Class simAircraft
                 If oAp IsNot Nothing AndAlso dAp IsNot Nothing Then
                     Dim dTz As DateTimeZone = DateTimeZoneProviders.Tzdb.Item(oAp.isoTZ.Trim)
                     Dim aTz As DateTimeZone = DateTimeZoneProviders.Tzdb.Item(dAp.isoTZ.Trim)
-                    Dim dInstant As Instant = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(fs.dZulu))
-                    Dim aInstant As Instant = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(fs.aZulu))
+                    Dim dInstant As Instant = Instant.FromUnixTimeSeconds(get_epoch_seconds(fs.dZulu))
+                    Dim aInstant As Instant = Instant.FromUnixTimeSeconds(get_epoch_seconds(fs.aZulu))
                     Dim dOffsetDuration As Offset = dTz.GetUtcOffset(dInstant)
                     Dim aOffsetDuration As Offset = aTz.GetUtcOffset(aInstant)
                     fs.dLocal = safe_ut_time(CInt(fs.dZulu + dOffsetDuration.ToTimeSpan.TotalMinutes))

@@ -102,6 +102,7 @@ Public Module SearchRoutines
     ''' <param name="aptList">By Ref.  Array of Airport Information</param>
     ''' <param name="key">String.   Airport ICAO code</param>
     ''' <returns>airport_information if found, else returns null</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function AirportByICAO(ByRef aptList As List(Of airport_information), key As String) As airport_information
         Dim min As Integer = 0
         Dim max As Integer = aptList.Count - 1

@@ -29,8 +29,8 @@ Partial Public Class utlActiveSimulator
                 Dim aZone = provider(arrApt.isoTZ.Trim)
                 ' Each offset is taken at its own instant, so a departure and arrival on opposite
                 ' sides of a daylight-saving change get different offsets.
-                Dim t1 = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(F.dZulu))
-                Dim t2 = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(F.aZulu))
+                Dim t1 = Instant.FromUnixTimeSeconds(get_epoch_seconds(F.dZulu))
+                Dim t2 = Instant.FromUnixTimeSeconds(get_epoch_seconds(F.aZulu))
                 Dim dServerOffset = dZone.GetUtcOffset(t1)
                 Dim aServerOffset = aZone.GetUtcOffset(t2)
 
@@ -413,7 +413,7 @@ Partial Public Class utlActiveSimulator
     End Sub
 
     Private Sub write_airport_counts(ByRef aptList As List(Of airport_counts))
-        Dim datum As Text.StringBuilder
+        Dim datum As System.Text.StringBuilder
         Dim apt As airport_information
         Dim fileName As String = productPath & "\towerCounts.txt"
         If File.Exists(fileName) Then
@@ -424,7 +424,7 @@ Partial Public Class utlActiveSimulator
         ' aptList must hold at least 300 entries, and every ICAO must be found in info.airports.
         For I As Integer = 0 To 299
             apt = search.SearchRoutines.AirportByICAO(info.airports, aptList(I).icao)
-            datum = New Text.StringBuilder
+            datum = New System.Text.StringBuilder
             datum.Append((I + 1).ToString()).Append("|")
             datum.Append(apt.icao.Trim).Append("|").Append(apt.iata.Trim).Append("|").Append(apt.name.Trim).Append("|")
             datum.Append(apt.location_name.Trim).Append("|").Append(aptList(I).totalCount.ToString)
@@ -485,7 +485,7 @@ Partial Public Class utlActiveSimulator
 
     End Sub
     Private Function create_equipment_line(e As equipment_combination, level As Integer) As String
-        Dim dataLine As New Text.StringBuilder
+        Dim dataLine As New System.Text.StringBuilder
         dataLine.Append(e.cCode.Trim).Append("|").Append(e.oCode.Trim).Append("|")
         dataLine.Append(e.airlineName.Trim).Append("|")
         dataLine.Append(e.eCode.Trim).Append("|").Append(e.equipmentName.Trim).Append("|")

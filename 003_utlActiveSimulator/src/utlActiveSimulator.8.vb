@@ -15,18 +15,12 @@ Imports utlActiveSimulator.search
 Partial Public Class utlActiveSimulator
     Inherits PropertyChange
 
-    Public Property productDataPath As String = String.Empty
-
-    Public Property productPath As String = String.Empty
     Private _sched As New fltinfo.schedule_information
-    Public Property settings As UI.settings_information
-    Public Property info As fltinfo.default_information
     Private _repaintsInfo As New FltSim.repaints_information
     Private _tails As New List(Of fltinfo.tail_number_values)
     Private _maintenanceList As New List(Of Integer)
     Private _curMaintenance As Integer = 0
     Private _curUpdateSecond As Integer = -1
-    Public Property maintenanceMax As Integer = 5
 
     ''' <summary>
     ''' The seed is the current tick count, so each run draws a different sequence.
@@ -40,30 +34,19 @@ Partial Public Class utlActiveSimulator
     Private _sbDepFlights As New List(Of simulation.sb_fs_flight)
     Private _sbArrFlights As New List(Of simulation.sb_fs_flight)
     Private _fsBoard As Boolean = False
-    Public Property use24Hour As Boolean = False
     Private _fsRunning As Boolean = False
     Private _userAltitude As Double = 0.0
     Private _doLoadGA As Boolean = False
     Private _limits As New limiting_lists
 
-    Public Property aircraft As New List(Of simAircraft)
-
     Private _zHr As Integer = 12
     Private _zMin As Integer = 0
     Private _zSec As Integer = 0
     Private _zDay As Integer = 0
-    ''' <summary>
-    ''' 12 * 60 = 720 minutes, which matches _zHr 12 and _zMin 0 as minutes of the day.
-    ''' </summary>
-    Public Property zulu As Integer = 12 * 60
 
     Private _lHr As Integer = 12
     Private _lMin As Integer = 0
     Private _lDay As Integer = 0
-    ''' <summary>
-    ''' 720 minutes, which matches _lHr 12 and _lMin 0.
-    ''' </summary>
-    Public Property local As Integer = 12 * 60
     Private _prevMinute As Integer = -1
 
     Private _prevSecond As Integer = -1

@@ -41,13 +41,16 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
     Private _productDataPath As String
     Private _productPath As String
 
-    Private _maintenanceMax As Integer
+    Private _maintenanceMax As Integer = 5
 
     'FS Related Timing Variables
     Private _use24Hour As Boolean
     Private _userLocation As Location
 
-    Private _zulu As Integer
+    ''' <summary>
+    ''' 12 * 60 = 720 minutes, which matches _zHr 12 and _zMin 0 as minutes of the day.
+    ''' </summary>
+    Private _zulu As Integer = 12 * 60
 
     Private _aircraftWriter As StreamWriter
 
@@ -95,7 +98,7 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
         Dim tz As DateTimeZone = tzProvider(apt.isoTZ.Trim())
         ' Only the minute of the day is used, placed on today's date, so the offset follows
         ' today's daylight-saving state whatever weekday the minute belongs to.
-        Dim inst As Instant = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(local))
+        Dim inst As Instant = Instant.FromUnixTimeSeconds(get_epoch_seconds(local))
 
         Dim tz_offset As Offset = tz.GetUtcOffset(inst)
         ' Returns minutes east of UTC, e.g. -300 for a zone five hours behind. Subtracting it from

@@ -6,8 +6,11 @@ Imports utlActiveSimulator.search
 Partial Public Class utlActiveSimulator
     Inherits PropertyChange
 
-    Private _aircraft As List(Of simAircraft)
-    Private _local As Integer
+    Private _aircraft As New List(Of simAircraft)
+    ''' <summary>
+    ''' 720 minutes, which matches _lHr 12 and _lMin 0.
+    ''' </summary>
+    Private _local As Integer = 12 * 60
 
 #Region "Properties"
 
@@ -684,8 +687,9 @@ Partial Public Class utlActiveSimulator
 
             ' A flight qualifies if it is domestic, or if either end lies in the same country as
             ' the user's location.
+            Dim userISO As String = user_country_iso()
             search = (From a In search
-                      Where a.arr.iso = a.dep.iso OrElse a.arr.iso = userLocation.first OrElse a.dep.iso = userLocation.first).ToList
+                      Where a.arr.iso = a.dep.iso OrElse a.arr.iso = userISO OrElse a.dep.iso = userISO).ToList
 
             search = limit_query_with_lists(search)
 
@@ -735,12 +739,12 @@ Partial Public Class utlActiveSimulator
         Dim search As List(Of fltinfo.airport_information)
         Dim apt As fltinfo.airport_information
 
-        ' An airport qualifies if ACTION_Valid_Zulu holds either now or for the next minute.
+        ' An airport qualifies if it is daylight there either now or in the next minute.
         search = (From a In info.airports
                   Where (a.maxRwyLen >= settings.simSettings.tngMinRunway AndAlso
                          a.radioNavAid = True AndAlso
-                         (a.loc.ACTION_Valid_Zulu() = True OrElse
-                          a.loc.ACTION_Valid_Zulu(zulu + 1) = True) AndAlso
+                         (is_daylight(a.loc, zulu) = True OrElse
+                          is_daylight(a.loc, zulu + 1) = True) AndAlso
                          a.tgSet = False AndAlso
                          DistanceBetweenPoints(userLocation, a.loc) >= settings.simSettings.tngMinDistance AndAlso
                          DistanceBetweenPoints(userLocation, a.loc) <= settings.simSettings.tngMaxDistance)
