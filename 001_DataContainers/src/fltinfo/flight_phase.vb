@@ -46,6 +46,11 @@ Public Enum flight_phase
     fs_end
     ' A delayed flight on the in-simulator board (002 StatusSelector).
     delayed
+    ' Phases UTLive's status board tests (SB_ViewModel counts, StatusSelector) that no simulated
+    ' flight takes: simFlight has one phase in the air (in_flight), so a flight in the air meets
+    ' the board's descending rules, and no flight is diverted.
+    climbing
+    diverted
     ' Aliases: the windows of a leg under utlActiveSimulator's names (board..depart, depart..takeoff,
     ' takeoff..land, land..arrive, arrive..complete, parked between legs).
     boarding = emplane
@@ -68,5 +73,16 @@ Public Enum flight_phase
     approach = enroute
     landed = taxi_in
     disembarking = deplane
+    ' Aliases: UTLive's status board names (SB_ViewModel counts, StatusSelector) for the phases
+    ' simFlight gives: at the gate boarding before departure, at the gate after arrival, leg done,
+    ' in the air, landed and taxiing in, and the two delays on the ground before departure.
+    take_off = taxi_out
+    pre_ground = emplane
+    post_ground = deplane
+    post_flight = complete
+    descending = enroute
+    onCousewayArrival = taxi_in
+    delayedPax = delayed_boarding
+    sbo = delayed_on_ground
 End Enum
 End Namespace
