@@ -410,8 +410,8 @@ Partial Public Class UI_ViewModel
 
             displayWaitAdorner = True
             ' This rebuilds lists from aircraft already loaded in fs_installed_aircraft, without
-            ' re-reading the simulator.
-            Dim t As Task = Task.Factory.StartNew(Sub() async_update_aircraft_selection(False))
+            ' re-reading the simulator, on the UI thread that owns the bound lists and the cursor.
+            Application.Current.Dispatcher.BeginInvoke(Sub() async_update_aircraft_selection(False))
         Catch ex As Exception
             Mouse.OverrideCursor = Nothing
             _doAutoSelectAircraft = False
@@ -425,14 +425,14 @@ Partial Public Class UI_ViewModel
         ' the UI dispatcher because bound collections and the mouse cursor belong to the UI
         ' thread.
         Application.Current.Dispatcher.BeginInvoke(Sub()
-                                                       ' With no installed aircraft, the wait adorner and
-                                                       ' wait cursor are left as they are.
+                                                       ' With no installed aircraft only the wait adorner and
+                                                       ' wait cursor are cleared.
                                                        If fs_installed_aircraft.Count > 0 Then
                                                            manufacturerList.Clear()
                                                            If settings.aiOnly Then
-                                                               ' With aiOnly set, only aircraft whose rp_enabled is
+                                                               ' With aiOnly set, only aircraft whose isAI is
                                                                ' true supply manufacturers.
-                                                               manufacturerList = fs_installed_aircraft.ToList.Where(Function(x) CBool(x.rp_enabled) = True).Select(Function(y) y.ui_manufacturer).Distinct.ToList
+                                                               manufacturerList = fs_installed_aircraft.ToList.Where(Function(x) CBool(x.isAI) = True).Select(Function(y) y.ui_manufacturer).Distinct.ToList
                                                            Else
                                                                manufacturerList = fs_installed_aircraft.ToList.Select(Function(y) y.ui_manufacturer).Distinct.ToList
                                                            End If
@@ -454,11 +454,11 @@ Partial Public Class UI_ViewModel
 
                                                                infoMessage = curLang.status_modify & vbCrLf & settings.fsInfo.desc
                                                            End If
-
-                                                           displayWaitAdorner = False
-
-                                                           Mouse.OverrideCursor = Nothing
                                                        End If
+
+                                                       displayWaitAdorner = False
+
+                                                       Mouse.OverrideCursor = Nothing
                                                    End Sub)
     End Sub
 
@@ -466,7 +466,7 @@ Partial Public Class UI_ViewModel
         If fs_installed_aircraft.Count > 0 Then
             manufacturerList.Clear()
             If settings.aiOnly Then
-                manufacturerList = fs_installed_aircraft.ToList.Where(Function(x) CBool(x.rp_enabled) = True).Select(Function(y) y.ui_manufacturer).Distinct.ToList
+                manufacturerList = fs_installed_aircraft.ToList.Where(Function(x) CBool(x.isAI) = True).Select(Function(y) y.ui_manufacturer).Distinct.ToList
             Else
                 manufacturerList = fs_installed_aircraft.ToList.Select(Function(y) y.ui_manufacturer).Distinct.ToList
             End If
@@ -486,11 +486,11 @@ Partial Public Class UI_ViewModel
 
                 infoMessage = curLang.status_modify & vbCrLf & settings.fsInfo.desc
             End If
-
-            displayWaitAdorner = False
-
-            Mouse.OverrideCursor = Nothing
         End If
+
+        displayWaitAdorner = False
+
+        Mouse.OverrideCursor = Nothing
     End Sub
 
 #End Region

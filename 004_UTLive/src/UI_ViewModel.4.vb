@@ -123,7 +123,7 @@ Partial Public Class UI_ViewModel
 
 
             ' First, collect all of he unique eCode-cCode combinations from the active schedules.
-            Dim uniqueFleet = sim.sched.flight.Select(Function(x) New With {Key .eCode = x.aircraft.ecode, Key .cCode = x.aircraft.ccode, Key .oCode = x.aircraft.ocode}).Distinct.ToList
+            Dim uniqueFleet = sim.sched.flight.Select(Function(x) New With {Key .eCode = x.eCode, Key .cCode = x.cCode, Key .oCode = x.oCode}).Distinct.ToList
 
             ' Now see if any of them are not in the repaintsInfo variable.   We'll keep a list of equipCodes and carCodes.
             Dim activeFleet As New List(Of uniqueFleetCombo)

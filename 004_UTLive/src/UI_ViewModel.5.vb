@@ -543,11 +543,11 @@ Partial Public Class UI_ViewModel
             OnPropertyChanged("selectedManufacturer")
             'search for types
             typeList.Clear()
-            ' With aiOnly set, only aircraft flagged aiCapable contribute types.
+            ' With aiOnly set, only aircraft flagged isAI contribute types.
             If settings.aiOnly Then
-                typeList = (From fs_aircraft_information In fs_installed_aircraft Where fs_aircraft_information.manufacturer = v AndAlso fs_aircraft_information.aiCapable Select fs_aircraft_information.type Order By type).Distinct.ToList
+                typeList = (From fs_aircraft_information In fs_installed_aircraft Where fs_aircraft_information.ui_manufacturer = v AndAlso fs_aircraft_information.isAI Select fs_aircraft_information.ui_type Order By ui_type).Distinct.ToList
             Else
-                typeList = (From fs_aircraft_information In fs_installed_aircraft Where fs_aircraft_information.manufacturer = v Select fs_aircraft_information.type Order By type).Distinct.ToList
+                typeList = (From fs_aircraft_information In fs_installed_aircraft Where fs_aircraft_information.ui_manufacturer = v Select fs_aircraft_information.ui_type Order By ui_type).Distinct.ToList
             End If
             ' The final order comes from compare_types, replacing the order from the query.
             typeList.Sort(AddressOf compare_types)
@@ -815,7 +815,7 @@ Partial Public Class UI_ViewModel
                 Return
             End If
         Else
-            p = p.ToLower.Replace("fsx.cfg", "exe.xml")
+            p = p.ToLower.Replace("fsx_se.cfg", "exe.xml").Replace("fsx.cfg", "exe.xml")
         End If
 
         If My.Computer.FileSystem.FileExists(p) Then

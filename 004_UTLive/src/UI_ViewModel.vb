@@ -140,6 +140,12 @@ Partial Public Class UI_ViewModel
             hasConnection = internetAvailable()
             execute_setActiveWebpage(False)
 
+            ' Find the simulators and their aircraft, then offer the available ones; choosing the
+            ' active one (settings.fsInfo) loads its aircraft.
+            validate_fs_installations()
+            count_aircraft_installed_sims()
+            build_available_simulators()
+
         Catch ex As Exception
 
         End Try

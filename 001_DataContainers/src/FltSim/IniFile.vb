@@ -23,9 +23,11 @@ Public Class IniFile
 
     ''' <summary>
     ''' Sets key in section to value, adding the section at the end and the key at the end of its
-    ''' section when they are missing.
+    ''' section when they are missing. With no file name (a simulator not set up) nothing is written,
+    ''' as the system's profile call fails without an error.
     ''' </summary>
     Public Sub WriteString(ByVal section As String, ByVal key As String, ByVal value As String)
+        If String.IsNullOrEmpty(_fileName) Then Return
         Dim lines = read_lines()
         Dim idx = find_key(lines, section, key)
         If idx >= 0 Then
