@@ -457,6 +457,61 @@ Public Class simFlight
     Public Property hasDoneWeather As Boolean = False
     Public Property fsFreq As Byte()
     Public Property neverMore As Boolean = False
+    ''' <summary>
+    ''' The flight's state as the engine's lists read it, from its status and airports.
+    ''' </summary>
+    Public ReadOnly Property isComplete As Boolean
+        Get
+            Return ([status] = flight_phase.completed)
+        End Get
+    End Property
+    Public ReadOnly Property simIsRunning As Boolean
+        Get
+            Return ([status] <> flight_phase.cancelled)
+        End Get
+    End Property
+    Public ReadOnly Property isParked As Boolean
+        Get
+            Return ([status] = flight_phase.on_ground OrElse [status] = flight_phase.delayed_on_ground OrElse [status] = flight_phase.boarding)
+        End Get
+    End Property
+    Public ReadOnly Property isDeparting As Boolean
+        Get
+            Return ([status] = flight_phase.taxi_out)
+        End Get
+    End Property
+    Public ReadOnly Property dpt_AT As Boolean
+        Get
+            Return ([status] = flight_phase.taxi_out OrElse [status] = flight_phase.in_flight)
+        End Get
+    End Property
+    Public ReadOnly Property fltInProgress As Boolean
+        Get
+            Return ([status] = flight_phase.in_flight)
+        End Get
+    End Property
+    Public ReadOnly Property isLanding As Boolean
+        Get
+            Return ([status] = flight_phase.taxi_in)
+        End Get
+    End Property
+    Public ReadOnly Property isLanded As Boolean
+        Get
+            Return ([status] = flight_phase.taxi_in OrElse [status] = flight_phase.deplaning OrElse [status] = flight_phase.completed)
+        End Get
+    End Property
+    Public ReadOnly Property isSimAircraft As Boolean
+        Get
+            Return inFS
+        End Get
+    End Property
+    Public ReadOnly Property intl As Boolean
+        Get
+            Return (dep IsNot Nothing AndAlso arr IsNot Nothing AndAlso dep.iso.Trim <> arr.iso.Trim)
+        End Get
+    End Property
+    Public Property userFlight As Boolean = False
+    Public Property showVatsimID As Boolean = False
 #End Region
 
 #Region "private sub-routines to support the public constructors"
@@ -507,8 +562,8 @@ Public Class simFlight
                 Dim arrTZ As DateTimeZone = daProvider(arr.isoTZ.Trim)
                 ' get_epoch_seconds uses today's date with the schedule's minute of day, so the
                 ' UTC offset is the one in force today, not on the scheduled weekday.
-                Dim zDep As Instant = Instant.FromSecondsSinceUnixEpoch(Me.get_epoch_seconds(sched.dZulu))
-                Dim zArr As Instant = Instant.FromSecondsSinceUnixEpoch(Me.get_epoch_seconds(sched.aZulu))
+                Dim zDep As Instant = Instant.FromUnixTimeSeconds(Me.get_epoch_seconds(sched.dZulu))
+                Dim zArr As Instant = Instant.FromUnixTimeSeconds(Me.get_epoch_seconds(sched.aZulu))
                 Dim depOffset As Offset = depTZ.GetUtcOffset(zDep)
                 Dim arrOffset As Offset = arrTZ.GetUtcOffset(zArr)
                 sched.dLocal = (safe_ut_time(sched.dZulu + depOffset.ToTimeSpan.TotalMinutes))

@@ -249,9 +249,9 @@ Partial Public Class utlSimulator
                     afterZulu -= ((24 * 60) * 7)
                 End If
                 Dim prevZulu As Integer = flights(curIndex).aZulu
-                ' Only flights from this arrival airport with no predecessor yet and aID -1 can
+                ' Only flights from this arrival airport with no predecessor yet and acftID -1 can
                 ' follow.
-                Dim newDepartures = (From f In flights Where f.aID = -1 AndAlso f.pID = -1 AndAlso f.dep.Trim = destination Select f).ToList
+                Dim newDepartures = (From f In flights Where f.acftID = -1 AndAlso f.pID = -1 AndAlso f.dep.Trim = destination Select f).ToList
                 ' Candidates departing earlier in the week than afterZulu are dropped, so a wrap
                 ' happens only when afterZulu itself wrapped.
                 newDepartures = (From nd In newDepartures Where nd.dZulu >= afterZulu Select nd).ToList

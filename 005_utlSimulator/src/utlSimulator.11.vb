@@ -45,11 +45,9 @@ Partial Public Class utlSimulator
     ''' -1 lies outside 0-59, so it never equals a real minute.
     ''' </summary>
     Private _prevMinute As Integer = -1
-    Private _metarURI As String = "http://aviationweather.gov/adds/dataserver_current/current/metars.cache.xml.gz"
     Private _metarCompressed As String = "{0}\Data\metars.xml.gz"
     Private _metarXML As String = "{0}\Data\metars.xml"
 
-    Public Property metars As New Dictionary(Of String, DataContainers.fltinfo.Weather.METAR)
 
 #Region "Clock Variables"
     Private foundRoundRobin As Boolean = False
@@ -74,72 +72,6 @@ Partial Public Class utlSimulator
 
 #Region "Properties"
 
-    Public Property productPath As String
-        Get
-            Return _productPath
-        End Get
-        Set(value As String)
-            _productPath = value
-        End Set
-    End Property
-
-    Public Property settings As DataContainers.UI.settings_information
-
-    Public Property maintenanceMax As Integer
-        Get
-            Return _maintenanceMax
-        End Get
-        Set(value As Integer)
-            _maintenanceMax = value
-        End Set
-    End Property
-
-    Public Property limits As limiting_lists
-        Get
-            Return _limits
-        End Get
-        Set(value As limiting_lists)
-            _limits = value
-        End Set
-    End Property
-
-    Public Property simClock As Clock
-
-    Public Property zDay As Integer
-        Get
-            Return _zDay
-        End Get
-        Set(value As Integer)
-            _zDay = value
-        End Set
-    End Property
-
-    Public Property zHr As Integer
-        Get
-            Return _zHr
-        End Get
-        Set(value As Integer)
-            _zHr = value
-        End Set
-    End Property
-
-    Public Property zMin As Integer
-        Get
-            Return _zMin
-        End Get
-        Set(value As Integer)
-            _zMin = value
-        End Set
-    End Property
-
-    Public Property zulu As Integer
-        Get
-            Return _zulu
-        End Get
-        Set(value As Integer)
-            _zulu = value
-        End Set
-    End Property
 
 
 #End Region

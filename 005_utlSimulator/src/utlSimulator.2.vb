@@ -129,8 +129,8 @@ Partial Public Class utlSimulator
                         sd = tzdb(theDep.isoTZ.Trim)
                         sa = tzdb(theArr.isoTZ.Trim)
 
-                        sDepInstant = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(sf.dLocal))
-                        sArrInstant = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(sf.aLocal))
+                        sDepInstant = Instant.FromUnixTimeSeconds(get_epoch_seconds(sf.dLocal))
+                        sArrInstant = Instant.FromUnixTimeSeconds(get_epoch_seconds(sf.aLocal))
 
                         sDepOffset = sd.GetUtcOffset(sDepInstant)
                         sArrOffset = sa.GetUtcOffset(sArrInstant)
@@ -190,9 +190,9 @@ Partial Public Class utlSimulator
 
             newWriter.WriteLine(tmpOut)
 
-            Dim strOut As Text.StringBuilder
+            Dim strOut As System.Text.StringBuilder
             For Each newSchedule In sched.flight
-                strOut = New Text.StringBuilder
+                strOut = New System.Text.StringBuilder
 
                 ' Each flight line has 13 fields in this order:
                 ' cCode|oCode|fltnum|eCode|dep|dep_iso|dLocal|dZulu|arr|arr_iso|aLocal|aZulu|acftID.
@@ -444,7 +444,7 @@ Partial Public Class utlSimulator
     ''' this operation for that airlne.
     ''' </summary>
     Private Function generate_tail_number(ByVal tailAirline As fltinfo.airline_information) As String
-        Dim result As New Text.StringBuilder
+        Dim result As New System.Text.StringBuilder
 
         For Each rule In tailAirline.rules
             If rule <> String.Empty Then
@@ -494,7 +494,7 @@ Partial Public Class utlSimulator
     ''' said country.
     ''' </summary>
     Private Function generate_tail_number(ByVal tailCountry As utlGlobal.country_information) As String
-        Dim result As New Text.StringBuilder
+        Dim result As New System.Text.StringBuilder
 
         For Each rule In tailCountry.rules
             If rule <> String.Empty Then

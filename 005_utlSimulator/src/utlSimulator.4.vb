@@ -10,7 +10,6 @@ Partial Public Class utlSimulator
 
     Public Event fv_intervalElapsed As fv_intervalElapsedEventHandler
 
-    Public WithEvents simClock As DataContainers.visualization.flightview.Clock
 
     ''' <summary>
     ''' Builds pipe-separated destination lists for each ramp size. Both bounds of each distance
@@ -411,7 +410,7 @@ Partial Public Class utlSimulator
 
         Return Dy & Hr.ToString("00") & Min.ToString("00")
     End Function
-    Private Sub _simClock_intervalElapsed() Handles simClock.intervalElapsed
+    Private Sub _simClock_intervalElapsed() Handles _simClock.intervalElapsed
         zDay = simClock.days
         zHr = simClock.hours
         zMin = simClock.minutes

@@ -372,8 +372,8 @@ Partial Public Class utlSimulator
                     thisZone = .Item(dPort.isoTZ.Trim)
                     anAzone = .Item(aPort.isoTZ.Trim)
                 End With
-                curTime = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(afsch.dZulu))
-                aCurrTime = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(afsch.aZulu))
+                curTime = Instant.FromUnixTimeSeconds(get_epoch_seconds(afsch.dZulu))
+                aCurrTime = Instant.FromUnixTimeSeconds(get_epoch_seconds(afsch.aZulu))
                 offsetTime = thisZone.GetUtcOffset(curTime)
                 aOffsetTime = anAzone.GetUtcOffset(aCurrTime)
 
@@ -534,7 +534,7 @@ Partial Public Class utlSimulator
         Try
             Dim Tz As IDateTimeZoneProvider = DateTimeZoneProviders.Tzdb
             Dim TimeZone As DateTimeZone = Tz.Item(apt.isoTZ.Trim)
-            Dim curTime As Instant = Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(local))
+            Dim curTime As Instant = Instant.FromUnixTimeSeconds(get_epoch_seconds(local))
             Dim zoneOffset As Offset = TimeZone.GetUtcOffset(curTime)
             Return CInt(zoneOffset.ToTimeSpan.TotalMinutes)
         Catch ex As Exception
@@ -549,7 +549,7 @@ Partial Public Class utlSimulator
     Private Function internetAvailable() As Boolean
         Try
             Using client As New System.Net.WebClient
-                Using client.OpenRead("http://www.google.com")
+                Using client.OpenRead(settings.connectivityAddress)
                     Return True
                 End Using
             End Using
@@ -559,7 +559,7 @@ Partial Public Class utlSimulator
     End Function
 
     Private Sub load_scheduled_flights(ByVal fType As flight_category)
-        Dim isBase As Boolean = (fType = flight_category.base)
+        Dim isBase As Boolean = (fType <> flight_category.active)
         Dim schedList As List(Of fltinfo.flight_schedule) = get_scheduled_flights(fType)
         Try
             If schedList IsNot Nothing Then
@@ -592,18 +592,24 @@ Partial Public Class utlSimulator
             endTime = zulu
             endTime = CInt(IIf(zulu + 120 > 10079, zulu + 120 - 10080, zulu + 120))
 
+            ' A leg is flagged sim once it is made into a flight. Every load but active starts
+            ' afresh, and a leg that has left the window is freed for the next week.
+            For Each s As fltinfo.flight_schedule In sched.flight
+                If fType <> flight_category.active OrElse Not time_in_range(startTime, endTime, s.dZulu) Then s.sim = False
+            Next
 
             Select Case fType
-                Case flight_category.base
+                Case flight_category.All, flight_category.SCHEDULED
                     ' Schedules already flagged sim are excluded.
                     flightList = (From sched As fltinfo.flight_schedule In sched.flight
-                                    Where Not (sched.dZulu > endTime) And
-                                          Not (sched.dZulu < startTime) And Not (sched.sim)).ToList
-                Case flight_category.ga
+                                    Where time_in_range(startTime, endTime, sched.dZulu) And Not (sched.sim)).ToList
+                Case flight_category.active
                     flightList = (From sched As fltinfo.flight_schedule In sched.flight
-                                    Where Not (sched.dZulu > endTime) And
-                                          Not (sched.dZulu < startTime) And Not (sched.sim)).ToList
+                                    Where time_in_range(startTime, endTime, sched.dZulu) And Not (sched.sim)).ToList
             End Select
+            For Each s As fltinfo.flight_schedule In flightList
+                s.sim = True
+            Next
 
             Return flightList
         Catch ex As Exception

@@ -103,14 +103,15 @@ Partial Class utlSimulator
     Private Sub update_simulated_flights()
         Try
 
-            ' Only flights scheduled at least 30 units before zSec are advanced.
-            Dim minZulu As Integer = zSec - 30
+            ' Flights are advanced from 30 minutes before their scheduled departure on; those due
+            ' later in the 120-minute load window keep the status they were made with.
+            Dim minZulu As Integer = limit_time(zulu + 30)
 
             clean_simflights()
             ' ToList takes a snapshot, so update_simulated_flight changing a flight's state does
             ' not alter the set being looped over.
             For Each sf As simFlight In (From flight In flights
-                                           Where flight.times.zulu.schedDeparture <= minZulu _
+                                           Where Not time_in_range(limit_time(minZulu + 1), limit_time(zulu + 120), flight.times.zulu.schedDeparture) _
                                            And flight.isComplete = False).ToList
 
                 sf.update_simulated_flight(zulu)
@@ -140,9 +141,9 @@ Partial Class utlSimulator
 
             'clean complete flights
             flights.RemoveAll(Function(match) (match.isComplete = True))
-            flights.RemoveAll(Function(match) (match.status = flight_phase.disco))
+            flights.RemoveAll(Function(match) (match.status = flight_phase.remove))
             flights.RemoveAll(Function(match) (match.simIsRunning = False))
-            flights.RemoveAll(Function(match) (match.status = flight_phase.arrived))
+            flights.RemoveAll(Function(match) (match.status = flight_phase.timed_out))
 
         Catch ex As Exception
 
@@ -165,15 +166,13 @@ Partial Class utlSimulator
                 ' limit type leaves drawFlights empty.
                 Select Case settings.limitType
                     Case simLimitType.INCLUDE
-                        ' The phase range test depends on the declared order of flight_phase:
-                        ' depart up to, but not including, arrived.
+                        ' Only flights in the air have a position to draw.
                         Dim dFlights As List(Of simFlight) = (From flight In flights
-                                                              Where flight.times.zulu.schedDeparture <= zSec - 30 And _
-                                                              flight.status >= flight_phase.depart And flight.status < flight_phase.arrived).ToList
+                                                              Where flight.status = flight_phase.in_flight).ToList
 
                         If Not settings.doUnconnected Then dFlights = (From sflt In dFlights Where sflt.isGA = False).ToList
-                        If Not settings.showDomestic Then dFlights = (From sflt In dFlights Where sflt.isDom = False).ToList
-                        If Not settings.showInternational Then dFlights = (From sflt In dFlights Where sflt.isIntl = False).ToList
+                        If Not settings.showDomestic Then dFlights = (From sflt In dFlights Where sflt.intl = True).ToList
+                        If Not settings.showInternational Then dFlights = (From sflt In dFlights Where sflt.intl = False).ToList
                         If Not eqpList Is Nothing Then dFlights = (From sflt In dFlights Where eqpList.Contains(sflt.equip.code) = True).ToList
                         If Not acList Is Nothing Then dFlights = (From sflt In dFlights Where acList.Contains(sflt.car.code) = True).ToList
                         ' An airport matches if it is either the departure or the arrival.
@@ -187,12 +186,11 @@ Partial Class utlSimulator
                         Next
                     Case simLimitType.EXCLUDE
                         Dim dFlights As List(Of simFlight) = (From flight In flights
-                                                              Where flight.times.zulu.schedDeparture <= zSec - 30 And _
-                                                              flight.status >= flight_phase.depart And flight.status < flight_phase.arrived).ToList
+                                                              Where flight.status = flight_phase.in_flight).ToList
 
                         If Not settings.doUnconnected Then dFlights = (From sflt In dFlights Where sflt.isGA = False).ToList
-                        If Not settings.showDomestic Then dFlights = (From sflt In dFlights Where sflt.isDom = False).ToList
-                        If Not settings.showInternational Then dFlights = (From sflt In dFlights Where sflt.isIntl = False).ToList
+                        If Not settings.showDomestic Then dFlights = (From sflt In dFlights Where sflt.intl = True).ToList
+                        If Not settings.showInternational Then dFlights = (From sflt In dFlights Where sflt.intl = False).ToList
                         If Not not_eqpList Is Nothing Then dFlights = (From sflt In dFlights Where not_eqpList.Contains(sflt.equip.code) = False).ToList
                         If Not not_acList Is Nothing Then dFlights = (From sflt In dFlights Where not_acList.Contains(sflt.car.code) = False).ToList
                         ' An excluded airport removes the flight if it is the departure or the
@@ -241,13 +239,13 @@ Partial Class utlSimulator
                             For Each sf As simFlight In (From flight In flights
                                                          Where flight.dep.icao = icao _
                                                          And flight.times.local.schedDeparture >= timeOffset).ToList
-                                ' Ground and climb phases are always listed on the departure
-                                ' board; cruise and descent never are.
+                                ' Ground phases are always listed on the departure board; a flight
+                                ' in the air only for a while after its departure.
                                 Select Case sf.status
-                                    Case flight_phase.ground_arr, flight_phase.parked, flight_phase.ground_dep, flight_phase.push,
-                                         flight_phase.taxi, flight_phase.takeoff, flight_phase.climb
+                                    Case flight_phase.on_ground, flight_phase.delayed_on_ground, flight_phase.boarding,
+                                         flight_phase.taxi_out
                                         sbFlights.Add(newBoardFlight(sf, bType))
-                                    Case flight_phase.depart
+                                    Case flight_phase.in_flight
                                         ' A departing flight stays on the board for 30 after its
                                         ' scheduled departure, with values past 10080 wrapped back
                                         ' by 10080.
@@ -274,10 +272,10 @@ Partial Class utlSimulator
                                                          Where flight.arr.icao = icao _
                                                          And flight.times.local.schedArrival >= timeOffset).ToList
                                 Select Case sf.status
-                                    Case flight_phase.ground_arr, flight_phase.parked, flight_phase.ground_dep, flight_phase.push,
-                                        flight_phase.taxi, flight_phase.takeoff, flight_phase.climb
+                                    Case flight_phase.on_ground, flight_phase.delayed_on_ground, flight_phase.boarding,
+                                        flight_phase.taxi_out
                                         sbFlights.Add(newBoardFlight(sf, bType))
-                                    Case flight_phase.depart, flight_phase.cruise, flight_phase.decent
+                                    Case flight_phase.in_flight
                                         sbFlights.Add(newBoardFlight(sf, bType))
                                 End Select
                             Next
@@ -341,11 +339,11 @@ Partial Class utlSimulator
     End Sub
     Private Sub fs_update_simulated_flights()
         Try
-            Dim minZulu As Integer = zSec - 30
+            Dim minZulu As Integer = limit_time(zulu + 30)
 
             clean_simflights()
             For Each sf As simFlight In (From flight In flights
-                                           Where flight.times.zulu.schedDeparture <= minZulu _
+                                           Where Not time_in_range(limit_time(minZulu + 1), limit_time(zulu + 120), flight.times.zulu.schedDeparture) _
                                            And flight.isComplete = False).ToList
 
                 sf.update_simulated_flight(zulu)
@@ -396,25 +394,22 @@ Partial Class utlSimulator
     End Sub
     Private Sub generate_enroute_aircraft()
         Dim eroutes As New List(Of enroute_Information)
-        ' Comparing connectID > String.Empty excludes both empty and Nothing, since VB compares
-        ' Nothing as "".
+        ' connectID is the aircraft ID; -1 means the flight has no aircraft.
         Dim eflights As List(Of simFlight) = (From sf As simFlight In flights
                                               Where sf.isLanding = False And sf.isParked = False And sf.isSimAircraft = False And _
-                                              sf.connectID > String.Empty And sf.isDeparting = False).ToList
+                                              sf.connectID >= 0 And sf.isDeparting = False).ToList
         ' Airports with a latitude or longitude of exactly 0 are treated as lacking a location and
         ' skipped.
         eflights = (From sf As simFlight In eflights
-                    Where sf.dep.loc.latitude <> 0 And sf.dep.loc.longitude <> 0).ToList
+                    Where sf.dep.loc.Lat <> 0 And sf.dep.loc.Lon <> 0).ToList
         eflights = (From sf As simFlight In eflights
-                    Where sf.arr.loc.latitude <> 0 And sf.arr.loc.longitude <> 0).ToList
+                    Where sf.arr.loc.Lat <> 0 And sf.arr.loc.Lon <> 0).ToList
 
         eflights = (From sf As simFlight In eflights
                     Where sf.arr.subMode = 1).ToList
 
-        ' The comparison relies on flight_phase order, keeping climb and every phase declared
-        ' before it.
         eflights = (From sf As simFlight In eflights
-                    Where sf.status <= flight_phase.climb).ToList
+                    Where sf.status = flight_phase.in_flight).ToList
 
 
         ' Unlike the draw filter, doUnconnected is not applied here and the airport limit checks
@@ -422,48 +417,41 @@ Partial Class utlSimulator
         If settings.limitInSim Then
             Select Case settings.limitType
                 Case simLimitType.INCLUDE
-                    If Not settings.showDomestic Then eflights = (From sf In eflights Where sf.isDom = False).ToList
-                    If Not settings.showInternational Then eflights = (From sf In eflights Where sf.isIntl = False).ToList
+                    If Not settings.showDomestic Then eflights = (From sf In eflights Where sf.intl = True).ToList
+                    If Not settings.showInternational Then eflights = (From sf In eflights Where sf.intl = False).ToList
 
-                    ' Each limit test compares against list entries 0 through 3 only.
                     If Not limits.eqpList Is Nothing Then
                         eflights = (From sf In eflights
-                                    Where sf.equip.code = limits.eqpList(0) Or sf.equip.code = limits.eqpList(1) Or _
-                                    sf.equip.code = limits.eqpList(2) Or sf.equip.code = limits.eqpList(3)).ToList
+                                    Where limits.eqpList.Contains(sf.equip.code)).ToList
                     End If
 
                     If Not limits.airList Is Nothing Then
                         eflights = (From sf In eflights
-                                    Where sf.car.code = limits.airList(0) Or sf.car.code = limits.airList(1) Or _
-                                    sf.car.code = limits.airList(2) Or sf.car.code = limits.airList(3)).ToList
+                                    Where limits.airList.Contains(sf.car.code)).ToList
                     End If
 
                     If Not limits.aptList Is Nothing Then
                         eflights = (From sf In eflights
-                                    Where sf.dep.icao = limits.aptList(0) Or sf.dep.icao = limits.aptList(1) Or _
-                                    sf.dep.icao = limits.aptList(2) Or sf.dep.icao = limits.aptList(3)).ToList
+                                    Where limits.aptList.Contains(sf.dep.icao)).ToList
                     End If
 
                 Case simLimitType.EXCLUDE
-                    If Not settings.showDomestic Then eflights = (From sf In eflights Where sf.isDom = False).ToList
-                    If Not settings.showInternational Then eflights = (From sf In eflights Where sf.isIntl = False).ToList
+                    If Not settings.showDomestic Then eflights = (From sf In eflights Where sf.intl = True).ToList
+                    If Not settings.showInternational Then eflights = (From sf In eflights Where sf.intl = False).ToList
 
                     If Not limits.not_eqpList Is Nothing Then
                         eflights = (From sf In eflights
-                                    Where Not (sf.equip.code = limits.not_eqpList(0) Or sf.equip.code = limits.not_eqpList(1) Or _
-                                               sf.equip.code = limits.not_eqpList(2) Or sf.equip.code = limits.not_eqpList(3))).ToList
+                                    Where Not limits.not_eqpList.Contains(sf.equip.code)).ToList
                     End If
 
                     If Not limits.not_airList Is Nothing Then
                         eflights = (From sf In eflights
-                                    Where Not (sf.car.code = limits.not_airList(0) Or sf.car.code = limits.not_airList(1) Or _
-                                               sf.car.code = limits.not_airList(2) Or sf.car.code = limits.not_airList(3))).ToList
+                                    Where Not limits.not_airList.Contains(sf.car.code)).ToList
                     End If
 
                     If Not limits.not_aptList Is Nothing Then
                         eflights = (From sf In eflights
-                                    Where Not (sf.dep.icao = limits.not_aptList(0) Or sf.dep.icao = limits.not_aptList(1) Or _
-                                               sf.dep.icao = limits.not_aptList(2) Or sf.dep.icao = limits.not_aptList(3))).ToList
+                                    Where Not limits.not_aptList.Contains(sf.dep.icao)).ToList
                     End If
             End Select
         End If

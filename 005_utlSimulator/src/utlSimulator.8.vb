@@ -37,8 +37,8 @@ Partial Public Class utlSimulator
         'now go to try and load schedules from the airports closest to the 
         'user and spawn them
         Dim o_apts As List(Of airport_information)
-        ' Airports exactly at maxAirportRange are included.
-        o_apts = (From apts As airport_information In info.airports Where apts.dist <= settings.simSettings.maxAirportRange).ToList
+        ' Airports exactly at ongroundDistance are included.
+        o_apts = (From apts As airport_information In info.airports Where apts.dist <= settings.simSettings.ongroundDistance).ToList
 
         If o_apts Is Nothing Then Exit Sub
         'if we get here then we should have a list of airports to grab ground aircraft from
@@ -130,7 +130,7 @@ Partial Public Class utlSimulator
 
         fp = (From fplans As simFlight In fp Where fplans.userFlight = False).ToList
         fp = (From fplans As simFlight In fp Where fplans.isLanded = False).ToList
-        fp = (From fplans As simFlight In fp Where fplans.dpt_AT And fplans.isLanded).ToList
+        fp = (From fplans As simFlight In fp Where fplans.dpt_AT).ToList
         fp = (From fplans As simFlight In fp Where fplans.showVatsimID = False).ToList
 
         If settings.limitInSim Then
@@ -207,7 +207,7 @@ Partial Public Class utlSimulator
         'now check to see if we are too high up to create ground traffic
         If userAltitude > settings.simSettings.ongroundAltitude Then Exit Sub
         'if we get here we don't have limits so first grab airports within the maximum airport range
-        Dim aptList = (From apts As airport_information In info.airports Where apts.dist <= settings.simSettings.maxAirportRange).ToList
+        Dim aptList = (From apts As airport_information In info.airports Where apts.dist <= settings.simSettings.ongroundDistance).ToList
         If aptList Is Nothing Then Exit Sub
         'now we have airports, create planes based on runway info
         For Each apt As airport_information In aptList
@@ -326,7 +326,7 @@ Partial Public Class utlSimulator
 
         ' An airport counts as commercial if it is the origin or the destination of at least one
         ' schedule.
-        sched_list = (From sch In sched.flight Where sch.org = apt_icao Or sch.des = apt_icao).ToList
+        sched_list = (From sch In sched.flight Where sch.dep = apt_icao Or sch.arr = apt_icao).ToList
 
         If sched_list.Count > 0 Then
             Return True

@@ -46,7 +46,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                             If Me.limits.airList IsNot Nothing Then
                                 ' Same exactly-one-match rule, applied to the operator code
                                 ' against airList.
-                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.airList Where innerRes = res.oper).Count = 1).ToList
+                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.airList Where innerRes = res.oper.code).Count = 1).ToList
                             End If
                             If Me.limits.aptList IsNot Nothing Then
                                 ' Empty entries in aptList never match, so they cannot admit a
@@ -64,7 +64,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_eqpList Where innerRes <> res.equip.useCode).Count = 1 Or String.IsNullOrEmpty(res.equip.useCode) = True).ToList
                             End If
                             If Me.limits.not_airList IsNot Nothing Then
-                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_airList Where innerRes <> res.oper).Count = 1).ToList
+                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_airList Where innerRes <> res.oper.code).Count = 1).ToList
                             End If
                             If Me.limits.not_aptList IsNot Nothing Then
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_aptList Where innerRes <> res.arr.icao).Count = 1).ToList
@@ -75,10 +75,10 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                 ' other phase is dropped.
                 For Each rec In FlightRecords
                     Select Case rec.status
-                        Case flight_phase.SB_ONTIME, flight_phase.SB_BOARDING, flight_phase.SB_DELAYED,
-                             flight_phase.SB_BOARDED, flight_phase.SB_DEPARTED, flight_phase.SB_TAXI, flight_phase.SB_HOLD
+                        Case flight_phase.on_ground, flight_phase.boarding, flight_phase.delayed_on_ground,
+                             flight_phase.taxi_out
                             Me.sbDepFlights.Add(newFSBoardFlight(rec, StatusBoardType.Departing))
-                        Case flight_phase.SB_INAIR
+                        Case flight_phase.in_flight
                             ' In-air flights stay on the departure board for 30 minutes after
                             ' scheduled departure. Times are minutes into a week of 10080 (7 x
                             ' 1440), so the end of the window wraps past the week boundary. For
@@ -116,7 +116,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.eqpList Where innerRes = res.equip.useCode).Count = 1).ToList
                             End If
                             If Me.limits.airList IsNot Nothing Then
-                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.airList Where innerRes = res.oper).Count = 1).ToList
+                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.airList Where innerRes = res.oper.code).Count = 1).ToList
                             End If
                             If Me.limits.aptList IsNot Nothing Then
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.aptList Where Not String.IsNullOrEmpty(innerRes) AndAlso innerRes = res.arr.icao).Count = 1).ToList
@@ -132,7 +132,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_eqpList Where innerRes <> res.equip.useCode).Count = 1 Or String.IsNullOrEmpty(res.equip.useCode) = True).ToList
                             End If
                             If Me.limits.not_airList IsNot Nothing Then
-                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_airList Where innerRes <> res.oper).Count = 1).ToList
+                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_airList Where innerRes <> res.oper.code).Count = 1).ToList
                             End If
                             If Me.limits.not_aptList IsNot Nothing Then
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_aptList Where innerRes <> res.arr.icao).Count = 1).ToList
@@ -143,7 +143,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                     Select Case rec.status
                         ' The arrival board keeps in-air, landed and arrived flights, with no time
                         ' window on in-air.
-                        Case flight_phase.SB_INAIR, flight_phase.SB_ARRIVED, flight_phase.SB_LANDED
+                        Case flight_phase.in_flight, flight_phase.taxi_in, flight_phase.deplaning
                             Me.sbArrFlights.Add(newFSBoardFlight(rec, StatusBoardType.Arriving))
                         Case Else
                     End Select
@@ -228,7 +228,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
         ' An aircraft still tied to a flight that has not left is not reported as parked. This
         ' keeps the ground section to idle aircraft only.
         Dim usedAircraft As List(Of Integer) = (From res In Me.flights Where res.car.hasLeft = False Select res.car.index).Distinct.ToList
-        reportRecs = (From rec In reportRecs Where usedAircraft.Contains(rec.aptCar) = False).ToList
+        reportRecs = (From rec In reportRecs Where usedAircraft.Contains(rec.acftID) = False).ToList
         If reportRecs.Count > 0 Then write_report_aircraft(wtr, "init ground", reportRecs)
     End Sub
 
@@ -377,7 +377,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
         ' Reading must wait for the download to finish, because it decompresses the file the
         ' download writes.
         download.Wait()
-        Dim readMetar As Task(Of Dictionary(Of String, METAR)) = Task(Of Dictionary(Of String, METAR)).Factory.StartNew(Function() ReadMETAR())
+        Dim readMetar As Task(Of Dictionary(Of String, METAR)) = Task(Of Dictionary(Of String, METAR)).Factory.StartNew(Function() Me.ReadMETAR())
         Return readMetar.Result
     End Function
 
@@ -400,7 +400,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
         Using client As New System.Net.WebClient
             client.Credentials = New System.Net.NetworkCredential(lgn, pwd)
             ' Downloads the gzip file to the compressed path, replacing any file already there.
-            client.DownloadFile(_metarURI, _metarCompressed)
+            client.DownloadFile(settings.metarAddress, _metarCompressed)
         End Using
     End Sub
 
