@@ -23,9 +23,10 @@ Namespace UI
         Private _flag As String = "GBR"
         ''' <summary>
         ''' Built from flag by setImageSource and never read from saved data. Right after loading
-        ''' from XML this stays Nothing until setImageSource runs.
+        ''' from XML this stays Nothing until setImageSource runs. Held as Object so that the class
+        ''' also loads where WPF's PresentationCore is absent (the tests under Mono).
         ''' </summary>
-        <XmlIgnore> Private _flagSource As BitmapSource
+        <XmlIgnore> Private _flagSource As Object
 
         ''' <summary>
         ''' Language name shown to the user. It comes from the two-argument constructor or from the
@@ -562,11 +563,10 @@ Namespace UI
             ' setters raise reach nobody.
             Dim theClone As New language_settings
             theClone.flag = flag
-            ' flagSource must be set before cloning, because a Nothing value throws
-            ' NullReferenceException here. That is the state right after XML loading until
-            ' setImageSource runs. BitmapSource.Clone returns an unfrozen copy, so the two objects
-            ' do not share one image object.
-            theClone.flagSource = flagSource.Clone
+            ' A flag image not yet loaded (Nothing, as right after XML loading until setImageSource
+            ' runs) stays Nothing. BitmapSource.Clone returns an unfrozen copy, so the two objects
+            ' do not share one image object; the late-bound call keeps WPF types out of this method.
+            If _flagSource IsNot Nothing Then theClone._flagSource = _flagSource.Clone()
             theClone.header = header
 
             ' Strings are assigned by reference, not copied. .NET strings cannot be changed in
