@@ -12,7 +12,37 @@ Partial Public Class PrimaryWindow
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        Dim vm As utlive_ViewModel = DataContext
+        AddHandler vm.ui.SettingsSaved, Sub() ShowStatus(statusSave, 5000, Nothing)
+        AddHandler vm.ui.DisplayInformation, Sub(timeout) ShowStatus(statusInformation, timeout, Sub() vm.ui.infoMessage = String.Empty)
+        AddHandler vm.ui.NonCriticalError, Sub(timeout) ShowStatus(statusNonCritical, timeout, Sub() vm.ui.nonCriticalErrorMessage = String.Empty)
+        AddHandler vm.ui.CriticalError, Sub(timeout) ShowStatus(statusError, timeout, Sub() vm.ui.ErrorMessage = String.Empty)
+    End Sub
 
+    Private ReadOnly statusTimers As New Dictionary(Of FrameworkElement, System.Windows.Threading.DispatcherTimer)
+
+    ''' <summary>
+    ''' Shows a status line for timeout milliseconds, then hides it and clears its message. A new
+    ''' message on the same line starts its time again. The view model may raise its events from a
+    ''' worker thread, so the work is handed to the window's dispatcher.
+    ''' </summary>
+    Private Sub ShowStatus(status As FrameworkElement, timeout As Integer, clear As Action)
+        Dispatcher.BeginInvoke(Sub()
+                                   Dim t As System.Windows.Threading.DispatcherTimer = Nothing
+                                   If Not statusTimers.TryGetValue(status, t) Then
+                                       t = New System.Windows.Threading.DispatcherTimer
+                                       AddHandler t.Tick, Sub()
+                                                              t.Stop()
+                                                              status.Visibility = Visibility.Collapsed
+                                                              If clear IsNot Nothing Then clear()
+                                                          End Sub
+                                       statusTimers.Add(status, t)
+                                   End If
+                                   t.Stop()
+                                   t.Interval = TimeSpan.FromMilliseconds(timeout)
+                                   status.Visibility = Visibility.Visible
+                                   t.Start()
+                               End Sub)
     End Sub
 
     ''' <summary>
@@ -51,6 +81,7 @@ Partial Public Class PrimaryWindow
             If Not utlvm Is Nothing Then
                 ' Check if the value has ACTUALLY changed
                 If utlvm.ui.settings.hidePopups <> chk.IsChecked Then
+                    utlvm.ui.settings.hidePopups = chk.IsChecked
                     utlvm.ui.saveSettings.Execute(Nothing)
                 End If
             End If

@@ -63,7 +63,7 @@ Partial Public Class UI_ViewModel
         If hasConnection = False Then
             welcomeHTML = productPath & "\welcome_default.html"
         Else
-            Dim page As String = "http://utlive.tellania.net/welcome_"
+            Dim page As String = My.Settings.welcomePage
             ' The page language is fixed, not taken from curLang.
             Dim lang As String = "gbr"
             If useLargePage Then
@@ -86,10 +86,10 @@ Partial Public Class UI_ViewModel
     End Sub
     Private Sub execute_maximize(ByVal theObject As Object)
         Try
-            ' This walks up the visual tree from the button to its MainWindow. If there is none,
+            ' This walks up the visual tree from the button to its PrimaryWindow. If there is none,
             ' the exception is swallowed and nothing changes.
             Dim parentObject As Object = Media.VisualTreeHelper.GetParent(theObject)
-            Do Until TypeOf (parentObject) Is MainWindow
+            Do Until TypeOf (parentObject) Is PrimaryWindow
                 parentObject = Media.VisualTreeHelper.GetParent(parentObject)
             Loop
 
@@ -120,10 +120,10 @@ Partial Public Class UI_ViewModel
         Try
             Dim theObject As Object = theWindow
             Dim myType As Type = theObject.GetType()
-            ' Type equality is exact, so only a MainWindow itself is closed, never a subclass or
+            ' Type equality is exact, so only a PrimaryWindow itself is closed, never a subclass or
             ' another window.
             Select Case myType
-                Case GetType(MainWindow)
+                Case GetType(PrimaryWindow)
                     theObject.close()
             End Select
         Catch ex As Exception

@@ -128,6 +128,8 @@ Partial Public Class UI_ViewModel
             ' there already reaches ResetTimer and starts the preview timer.
             AddHandler settings.PropertyChanged, AddressOf settings_PropertyChanged
 
+            load_languages()
+
             ' This clone is the baseline haveSettingsChanged compares against with Equals, so it
             ' must be taken after settings is loaded.
             _prevSettings = CType(settings.Clone, DataContainers.UI.settings_information)
@@ -396,7 +398,7 @@ Partial Public Class UI_ViewModel
     Private Function internetAvailable() As Boolean
         Try
             Using client = New Net.WebClient()
-                Using stream = client.OpenRead("http://www.google.com")
+                Using stream = client.OpenRead(My.Settings.connectivityProbe)
                     Return True
                 End Using
             End Using

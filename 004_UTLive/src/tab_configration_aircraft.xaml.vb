@@ -4,6 +4,6 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_configration_aircraft.xaml
 ''' </summary>
 Public Class tab_Configuration_Aircraft
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 
 End Class

@@ -4,9 +4,7 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_Configuration.xaml
 ''' </summary>
 Public Class tab_Configuration
-    Inherits UserControl
-
-    Friend WithEvents tabBase As TabControl
+    Inherits System.Windows.Controls.UserControl
 
     ''' <summary>
     ''' Tag becomes the localized section name, a pointer arrow, then the selected tab's header; the
@@ -18,7 +16,7 @@ Public Class tab_Configuration
             Dim ti As TabItem = CType(tc.SelectedItem, TabItem)
             Dim txt As String = ti.Header.ToString
 
-            Me.Tag = Me.DataContext.curLang.tabs_configuration & "   " & ChrW(&H25BA) & "   " & txt
+            Me.Tag = Me.DataContext.ui.curLang.tabs_configuration & "   " & ChrW(&H25BA) & "   " & txt
         End If
     End Sub
 End Class

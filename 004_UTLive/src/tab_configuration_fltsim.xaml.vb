@@ -4,6 +4,6 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_configuration_fltsim.xaml
 ''' </summary>
 Public Class tab_Configuration_FltSim
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 
 End Class

@@ -4,5 +4,5 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_configuration_installations.xaml
 ''' </summary>
 Public Class tab_Configuration_Installations
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 End Class

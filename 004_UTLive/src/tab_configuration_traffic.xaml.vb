@@ -4,6 +4,6 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_configuration_traffic.xaml
 ''' </summary>
 Public Class tab_Configuration_Traffic
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 
 End Class

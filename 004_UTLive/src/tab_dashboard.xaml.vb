@@ -4,6 +4,6 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_dashboard.xaml
 ''' </summary>
 Public Class tab_Dashboard
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 
 End Class

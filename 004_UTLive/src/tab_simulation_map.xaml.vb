@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_simulation_map.xaml
 ''' </summary>
 Public Class tab_Simulation_Map
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 
     ''' <summary>
     ''' Opens the map popup only when the tab is actually shown and popups are not hidden in

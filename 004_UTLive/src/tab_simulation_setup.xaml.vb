@@ -4,6 +4,6 @@ Imports System.Windows.Controls
 ''' Interaction logic for tab_simulation_setup.xaml
 ''' </summary>
 Public Class tab_Simulation_Setup
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 
 End Class

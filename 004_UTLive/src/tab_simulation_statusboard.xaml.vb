@@ -8,7 +8,7 @@ Imports System.Windows.Media
 ''' Interaction logic for tab_simulation_statusboard.xaml
 ''' </summary>
 Public Class tab_Simulation_Statusboard
-    Inherits UserControl
+    Inherits System.Windows.Controls.UserControl
 
     ''' <summary>
     ''' Font size last applied to the board; -1 means none has been applied yet.
@@ -146,7 +146,6 @@ Public Class tab_Simulation_Statusboard
         gv.Columns(idx).Width = setWidth
         Return setWidth
     End Function
-    Friend WithEvents lvStatusBoard As System.Windows.Controls.ListView
 
     Private Sub lvStatusBoard_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles lvStatusBoard.SizeChanged
         Me.SetSizingOptions()

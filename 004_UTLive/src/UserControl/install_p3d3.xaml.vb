@@ -100,9 +100,9 @@ Public Class install_p3d3
         Dim vm = CType(DataContext, utlive_ViewModel)
         If vm IsNot Nothing Then
 
-            ' This needs the control to sit inside a MainWindow. The handle makes the folder
+            ' This needs the control to sit inside a PrimaryWindow. The handle makes the folder
             ' dialog modal over that window.
-            Dim ancestor As MainWindow = FindAncestor(sender)
+            Dim ancestor As PrimaryWindow = FindAncestor(sender)
             Dim windowHelper = New WindowInteropHelper(ancestor)
             prvw = windowHelper.Handle
 
@@ -195,7 +195,7 @@ Public Class install_p3d3
         Dim vm = CType(DataContext, utlive_ViewModel)
         If vm IsNot Nothing Then
 
-            Dim ancestor As MainWindow = FindAncestor(sender)
+            Dim ancestor As PrimaryWindow = FindAncestor(sender)
             Dim windowHelper = New WindowInteropHelper(ancestor)
             prvw = windowHelper.Handle
 
@@ -347,13 +347,13 @@ Public Class install_p3d3
     End Sub
 
     ''' <summary>
-    ''' This walks up the visual tree one parent at a time. It returns Nothing if no MainWindow is
+    ''' This walks up the visual tree one parent at a time. It returns Nothing if no PrimaryWindow is
     ''' found before the root.
     ''' </summary>
-    Public Function FindAncestor(dependencyObject As DependencyObject) As MainWindow
+    Public Function FindAncestor(dependencyObject As DependencyObject) As PrimaryWindow
         Dim parent As DependencyObject = VisualTreeHelper.GetParent(dependencyObject)
         If parent Is Nothing Then Return Nothing
-        Dim ancestor As MainWindow = TryCast(parent, MainWindow)
+        Dim ancestor As PrimaryWindow = TryCast(parent, PrimaryWindow)
         Return If(ancestor IsNot Nothing, ancestor, FindAncestor(parent))
     End Function
 

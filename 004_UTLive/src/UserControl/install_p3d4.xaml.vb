@@ -312,16 +312,16 @@ Public Class install_p3d4
     End Sub
 
     ''' <summary>
-    ''' Walks visual parents upward; returns Nothing when no utlive_window is above the element.
+    ''' Walks visual parents upward; returns Nothing when no PrimaryWindow is above the element.
     ''' </summary>
-    Public Function FindAncestor(child As DependencyObject) As utlive_window
+    Public Function FindAncestor(child As DependencyObject) As PrimaryWindow
         Dim parent As DependencyObject = VisualTreeHelper.GetParent(child)
 
         If (parent Is Nothing) Then
             Return Nothing
         End If
 
-        Dim ancestor As utlive_window = TryCast(parent, utlive_window)
+        Dim ancestor As PrimaryWindow = TryCast(parent, PrimaryWindow)
         If ancestor IsNot Nothing Then
             Return ancestor
         End If
