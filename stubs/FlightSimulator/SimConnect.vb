@@ -225,7 +225,11 @@ Namespace Microsoft.FlightSimulator.SimConnect
             Dim box = Activator.CreateInstance(t)
             Dim fields = t.GetFields().OrderBy(Function(f) f.MetadataToken).ToList
             For i = 0 To Math.Min(fields.Count, names.Count) - 1
-                If values.ContainsKey(names(i)) Then fields(i).SetValue(box, Convert.ChangeType(values(names(i)), fields(i).FieldType))
+                If values.ContainsKey(names(i)) Then
+                    fields(i).SetValue(box, Convert.ChangeType(values(names(i)), fields(i).FieldType))
+                ElseIf fields(i).FieldType Is GetType(String) Then
+                    fields(i).SetValue(box, String.Empty)
+                End If
             Next
             data.dwData = New Object() {box}
             Post(data)

@@ -22,7 +22,7 @@ Public Class StatusSelector
         If TypeOf (item) Is DataContainers.simulation.sb_fs_flight Then
             Dim fltValue As DataContainers.simulation.sb_fs_flight = DirectCast(item, DataContainers.simulation.sb_fs_flight)
 
-            Select Case fltValue.status
+            Select Case fltValue.utlstatus
                 ' Scheduled, delayed and taxying all share the delayed-departure template.
                 Case DataContainers.fltinfo.flight_phase.Scheduled, DataContainers.fltinfo.flight_phase.delayed, DataContainers.fltinfo.flight_phase.taxying
                     Return delayedDeparture
