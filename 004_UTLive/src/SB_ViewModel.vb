@@ -22,6 +22,10 @@ Public Class SB_ViewModel
             searchAirports.Clear
             searchAirports.Add(settings.selectedAirport)
         End If
+        ' The saved board (departures / arrivals, airport) is handed on to the engine, as a change
+        ' of either setting would be.
+        boardType = settings.SetupBoardType
+        If settings.selectedAirport IsNot Nothing Then sim.boardAirport = settings.selectedAirport
 
         Initialize_Commands
     End Sub
@@ -94,7 +98,7 @@ Public Class SB_ViewModel
                 ' Only the time of day goes into the instant, put on the machine's current date.
                 ' The zone offset, daylight saving included, therefore follows today's real date,
                 ' not the simulated day.
-                Dim instant As NodaTime.Instant = NodaTime.Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(utlZulu))
+                Dim instant As NodaTime.Instant = NodaTime.Instant.FromUnixTimeSeconds(get_epoch_seconds(utlZulu))
                 Dim offset As NodaTime.Offset = dtz.GetUtcOffset(instant)
                 ' The offset is added in whole minutes. Example: 13:05 zulu (785) at an offset of
                 ' -5 h (-300) gives 485, which is 08:05.
@@ -113,7 +117,7 @@ Public Class SB_ViewModel
                 ' With no airport selected, the clock shows London local time.
                 Dim dtzProvider As NodaTime.IDateTimeZoneProvider = NodaTime.DateTimeZoneProviders.Tzdb
                 Dim dtz As NodaTime.DateTimeZone = dtzProvider.Item("Europe/London")
-                Dim instant As NodaTime.Instant = NodaTime.Instant.FromSecondsSinceUnixEpoch(get_epoch_seconds(utlZulu))
+                Dim instant As NodaTime.Instant = NodaTime.Instant.FromUnixTimeSeconds(get_epoch_seconds(utlZulu))
                 Dim offset As NodaTime.Offset = dtz.GetUtcOffset(instant)
                 Dim localMins As Integer = utlZulu + offset.ToTimeSpan.TotalMinutes
                 If localMins >= 10080 Then localMins -= 10080

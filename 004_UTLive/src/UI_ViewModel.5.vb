@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Windows.Threading
 
 Partial Public Class UI_ViewModel
-    Inherits PropertyChange
+    Inherits DataContainers.PropertyChange
 
 #Region "Settings saved event"
 

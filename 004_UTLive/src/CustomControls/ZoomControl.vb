@@ -451,7 +451,7 @@ Public Class ZoomControl
         bx.Mode = mode
         bx.UpdateSourceTrigger = System.Windows.Data.UpdateSourceTrigger.PropertyChanged
 
-        BindingOperations.SetBinding(Me, dp, bx)
+        System.Windows.Data.BindingOperations.SetBinding(Me, dp, bx)
     End Sub
 
 

@@ -7,8 +7,8 @@ Imports System.Windows.Data
 Imports System.Windows.Input
 Imports System.Windows.Media
 Imports AviationMath
-Imports UTLive.DataContainers.drawing_objects
-Imports UTLive.DataContainers.fltinfo
+Imports DataContainers.drawing_objects
+Imports DataContainers.fltinfo
 
 Namespace CustomControls
 	Public Class fvContainer

@@ -179,6 +179,7 @@ Namespace CustomControls
         ''' tree or it throws.
         ''' </summary>
         Sub New()
+            InitializeComponent()
             adornLayer = AdornerLayer.GetAdornerLayer(Me)
             visualChildren = New VisualCollection(Me)
             vm = DirectCast(FindResource("utlvm"), utlive_ViewModel)
