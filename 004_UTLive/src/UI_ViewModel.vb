@@ -398,7 +398,7 @@ Partial Public Class UI_ViewModel
     Private Function internetAvailable() As Boolean
         Try
             Using client = New Net.WebClient()
-                Using stream = client.OpenRead(My.Settings.connectivityProbe)
+                Using stream = client.OpenRead(settings.connectivityAddress)
                     Return True
                 End Using
             End Using

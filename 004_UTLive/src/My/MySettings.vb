@@ -1,7 +1,8 @@
 Namespace My
     ''' <summary>
-    ''' The program's settings. The network addresses the program opens are settings whose defaults
-    ''' are the addresses the code used, so a run can point them elsewhere (UTLive.exe.config).
+    ''' The program's settings. The welcome page's address is a setting whose default is the address
+    ''' the code used, so a run can point it elsewhere (UTLive.exe.config); the connectivity probe
+    ''' is the engine's, settings_information.connectivityAddress.
     ''' </summary>
     <Global.System.Configuration.SettingsProvider(GetType(Global.System.Configuration.LocalFileSettingsProvider))>
     Partial Friend NotInheritable Class MySettings
@@ -12,17 +13,6 @@ Namespace My
         Public Shared ReadOnly Property [Default]() As MySettings
             Get
                 Return defaultInstance
-            End Get
-        End Property
-
-        ''' <summary>
-        ''' Opened once at start; any answer counts as being online.
-        ''' </summary>
-        <Global.System.Configuration.ApplicationScopedSetting(),
-         Global.System.Configuration.DefaultSettingValue("http://www.google.com")>
-        Public ReadOnly Property connectivityProbe() As String
-            Get
-                Return CType(Me("connectivityProbe"), String)
             End Get
         End Property
 
