@@ -29,6 +29,7 @@ Public Class utlive_ViewModel
 
         sb = New SB_ViewModel(productPath, ui.curLang)
         stats = New Stats_ViewModel(sim.sched, ui.curLang)
+        stats.TaskUpdateStatistics(sim.info)
         fv = New FV_ViewModel(productPath)
 
         AddHandler ui.RefreshLanguage, AddressOf ui_RefreshLanguage
@@ -50,20 +51,14 @@ Public Class utlive_ViewModel
     ''' (MapType, DataType values) and the figures are counted again for the country.
     ''' </summary>
     Public Sub SetSelectedCountry(info As SelectedCountryData, map As MapType, data As DataType)
-        stats.selectedCountry = stats.FindAndSetSelectedCountry(info.Code)
-        stats.mapMode = map
-        stats.dataMode = data
-        stats.TaskUpdateStatistics(sim.info)
+        stats.SelectCountry(info, map, data, sim.info)
     End Sub
 
     ''' <summary>
     ''' An airport clicked on the statistics map; as SetSelectedCountry.
     ''' </summary>
     Public Sub SetSelectedAirport(icao As String, map As MapType, data As DataType)
-        stats.selectedAirport = stats.get_statisticsAirport(icao, True, sim.info)
-        stats.mapMode = map
-        stats.dataMode = data
-        stats.TaskUpdateStatistics(sim.info)
+        stats.SelectAirport(icao, map, data, sim.info)
     End Sub
 #End Region
 
