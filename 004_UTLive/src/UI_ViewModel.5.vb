@@ -388,6 +388,8 @@ Partial Public Class UI_ViewModel
         Set(ByVal value As UI.language_settings)
             _curLang = value
             OnPropertyChanged("curLang")
+            ' The dashboard texts come from curLang.
+            refresh_dashboard()
         End Set
     End Property
 
