@@ -11,6 +11,36 @@ Public Class FVmap_ViewModel
 
 #End Region
 
+#Region "Constructor"
+    ''' <summary>
+    ''' The map opens on the saved preset (else the whole world at zoom 0) and reads its data files:
+    ''' borders, fv_information.xml (presets, time zones, labels) and the airports of the schedule.
+    ''' </summary>
+    Public Sub New(thePath As String, ByRef sim As utlSimulator.utlSimulator)
+        productPath = thePath
+        fvdInformation_Serializer = New XmlSerializer(GetType(visualization.flightview.flightview_data))
+
+        settings = settings_information.GetSingleton(thePath)
+        AddHandler settings.PropertyChanged, AddressOf settings_PropertyChanged
+
+        mapLimits = New visualization.flightview.map_image_information
+        mapCoordinates = New visualization.flightview.map_coordinates
+        sunPoints = New List(Of System.Windows.Point)
+        fvData = New visualization.flightview.flightview_data
+        fvAircraftSelected = System.Windows.Visibility.Collapsed
+
+        If settings.selectedPreset IsNot Nothing AndAlso settings.selectedPreset.loc IsNot Nothing Then
+            mapCenter = settings.selectedPreset.loc.Clone
+            zoom = settings.selectedPreset.zoom
+        Else
+            mapCenter = New AviationMath.Location(0, 0)
+            zoom = 0
+        End If
+
+        load_data_files(sim)
+    End Sub
+#End Region
+
 #Region "Properties"
 
     Private _settings As settings_information
@@ -475,8 +505,9 @@ Public Class FVmap_ViewModel
         curFilename = curFolder & "\Data\Borders.utd"
 
         ' The file layout is an Int32 count followed by records parsed by border_information. A
-        ' missing file throws here, outside the Try. Read errors inside the Try are swallowed, and
-        ' the records read so far are returned.
+        ' missing file gives no borders. Read errors inside the Try are swallowed, and the records
+        ' read so far are returned.
+        If Not System.IO.File.Exists(curFilename) Then Return borderList
         Dim curReader As New System.IO.BinaryReader(System.IO.File.Open(curFilename, System.IO.FileMode.Open, System.IO.FileAccess.Read))
         Try
             curReader.BaseStream.Seek(0, System.IO.SeekOrigin.Begin)
@@ -535,9 +566,10 @@ Public Class FVmap_ViewModel
 
         For Each curApt As String In uniqueAptList
 
-            ' Every departure code must exist in sim.info.airports, because Clone is called on the
-            ' result with no Nothing check.
-            curAptList.Add(Find_AirportByICAO(sim.info.airports, curApt).Clone)
+            ' A departure code missing from sim.info.airports is left off the map (the engine
+            ' cancels such flights).
+            Dim foundApt As fltinfo.airport_information = Find_AirportByICAO(sim.info.airports, curApt)
+            If foundApt IsNot Nothing Then curAptList.Add(foundApt.Clone)
 
         Next
 
