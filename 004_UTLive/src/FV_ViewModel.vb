@@ -21,6 +21,8 @@ Public Class FV_ViewModel
         setupDay = sim.simClock.days
         setupHour = sim.simClock.hours
         setupMinute = sim.simClock.minutes
+        ' The map's tiles, corner and night outline exist before its first drawing.
+        map.TaskBuildFlightViewMaps(sim.zHr, sim.zMin, sim)
 
         Initialize_Commands()
     End Sub

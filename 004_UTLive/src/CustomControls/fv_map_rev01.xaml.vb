@@ -531,7 +531,7 @@ Namespace CustomControls
             End If
 
             ' Tiles are named zoom_row_column.png. A missing tile is replaced with blank.png, so
-            ' gaps in the imagery still take up their space.
+            ' gaps in the imagery still take up their space; without blank.png the gap stays empty.
             Dim thePic As String = fv.productPath & "\Imagery\Maps\" & fv.map.zoom.ToString & "_" & y.ToString & "_" & x.ToString & ".png"
             Dim blankPic As String = fv.productPath & "\Imagery\Maps\blank.png"
 
@@ -541,9 +541,11 @@ Namespace CustomControls
             If IO.File.Exists(thePic) Then
                 theURI = New Uri(thePic, UriKind.Absolute)
                 useImageSource = New BitmapImage(theURI)
-            Else
+            ElseIf IO.File.Exists(blankPic) Then
                 theURI = New Uri(blankPic, UriKind.Absolute)
                 useImageSource = New BitmapImage(theURI)
+            Else
+                Return
             End If
 
             Dim useRect As New Rect(curX, curY, usePixels, useSize)
