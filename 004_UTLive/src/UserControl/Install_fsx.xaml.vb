@@ -175,9 +175,11 @@ Partial Public Class install_fsx
         fbd.SelectedPath = _currentPath
         Dim result As System.Windows.Forms.DialogResult = fbd.ShowDialog(OldWindow)
         If result = Windows.Forms.DialogResult.OK Then
-            ' "fsx.cfg" is the file name checked and stored for every simulator type.
+            ' The cfg file of the simulator: fsx.cfg, fsx_se.cfg for the Steam edition, prepar3d.cfg.
             Dim LocPathCFGFile As String = "fsx.cfg"
-            Dim locPathCFGFileName As String = "fsx.cfg"
+            If _fsType = fltsim_type.steam Then LocPathCFGFile = "fsx_se.cfg"
+            If _fsType = fltsim_type.p3d2 OrElse _fsType = fltsim_type.p3d3 Then LocPathCFGFile = "prepar3d.cfg"
+            Dim locPathCFGFileName As String = LocPathCFGFile
             LocCFGPath = fbd.SelectedPath + "\"
             Dim LocAvail As Boolean = VM.ui.fscfg_exists(LocCFGPath, LocPathCFGFile)
             If Not LocAvail Then
