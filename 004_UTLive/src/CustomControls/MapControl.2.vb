@@ -4,6 +4,16 @@ Imports DataContainers.drawing_objects
 Namespace CustomControls
     Partial Public Class MapControl
 
+        ''' <summary>
+        ''' The zoom panel sizes the map on its first SizeChanged, before the map has been laid
+        ''' out, so that first RedrawMap finds no size and draws nothing; the map is drawn once it
+        ''' has one. Later size changes come with the panel's own redraws.
+        ''' </summary>
+        Protected Overrides Sub OnRenderSizeChanged(sizeInfo As SizeChangedInfo)
+            MyBase.OnRenderSizeChanged(sizeInfo)
+            If Not hasBeenDrawn AndAlso Not isAnimating Then RedrawMap(redrawType.fullDraw)
+        End Sub
+
 #Region "Placement Tests"
         ''' <summary>
         ''' Gap in pixels between an airport node and its label.
