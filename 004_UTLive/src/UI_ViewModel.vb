@@ -27,7 +27,6 @@ Partial Public Class UI_ViewModel
     Private _dash_actualRepaint As Integer = -1
     Private _dash_genericRepaint As Integer = -1
     Private _dash_useLimits As String = "true"
-    Private _dash_useLimitsColor As Media.Color
     Private _dash_limitBy As String = "exclude all except"
     Private _dash_limitEquipment As String = String.Empty
     Private _dash_limitAirline As String = String.Empty
