@@ -42,7 +42,7 @@ Public Module DataFolder
         Dim addon As New addon_schedule With {.name = AddonName}
         addon.airlines.Add(Airline("BBB", "USA"))
         addon.schedule.Add(Leg("BBB", "BBB", 500, "B738", "KBBB", "USA", 2030, "KAAA", "USA", 2090, 1))
-        Save(IO.Path.Combine(folder, "Schedules", "test_addon.xml"), addon)
+        WriteAddon(folder, addon)
 
         WriteRepaints(folder, New FltSim.repaints_information With {.repaints = New List(Of FltSim.repaint_fleet) From {
             Fleet("AAL", "AAL", "B738", "Test AAL B738"), Fleet("BBB", "BBB", "B738", "Test BBB B738"), Fleet("XXX", "XXX", "GL0", "Test XXX GL0")}})
@@ -51,7 +51,7 @@ Public Module DataFolder
             settings = New UI.settings_information With {.doWeatherDelay = False,
                 .connectivityAddress = "http://127.0.0.1:9/", .metarAddress = "http://127.0.0.1:9/metars.xml.gz"}
         End If
-        Save(IO.Path.Combine(folder, "ui_settings.xml"), settings)
+        WriteSettings(folder, settings)
         Return folder
     End Function
 
@@ -79,6 +79,14 @@ Public Module DataFolder
         Save(IO.Path.Combine(folder, "Data", "repaints.xml"), repaints)
     End Sub
 
+    Public Sub WriteAddon(folder As String, addon As addon_schedule)
+        Save(IO.Path.Combine(folder, "Schedules", addon.name & ".xml"), addon)
+    End Sub
+
+    Public Sub WriteSettings(folder As String, settings As UI.settings_information)
+        Save(IO.Path.Combine(folder, "ui_settings.xml"), settings)
+    End Sub
+
     ''' <summary>
     ''' Schedules\utl_airlines.utl: a header line and the legs, encrypted as the program keeps it.
     ''' </summary>
@@ -97,17 +105,21 @@ Public Module DataFolder
         Return String.Join("|", c, o, fltnum, e, dep, depIso, dTime, dTime, arr, arrIso, aTime, aTime, acftID)
     End Function
 
-    Public Function Airport(icao As String, iso As String, lat As Double, lon As Double) As airport_information
+    Public Function Airport(icao As String, iso As String, lat As Double, lon As Double, Optional maxRwyLen As Integer = 8000) As airport_information
         Dim apt As New airport_information With {.icao = icao, .iata = icao.Substring(1), .name = icao & " Field", .city = icao,
             .country = iso, .iso = iso, .isoTZ = "UTC", .location_name = icao & " City",
-            .loc = New AviationMath.Location(lat, lon), .defaultSet = True, .subMode = 1, .maxRwyLen = 8000}
+            .loc = New AviationMath.Location(lat, lon), .defaultSet = True, .subMode = 1, .maxRwyLen = maxRwyLen}
         apt.parking.sml_ramp = 1
         Return apt
     End Function
 
-    Public Function Airline(code As String, country As String) As airline_information
+    ''' <summary>
+    ''' Without rules the airline's tail numbers are N, 1-9, a digit and two letters.
+    ''' </summary>
+    Public Function Airline(code As String, country As String, ParamArray rules As String()) As airline_information
+        If rules.Length = 0 Then rules = {"N", "1-9", "0-9", "A-Z", "A-Z"}
         Return New airline_information With {.code = code, .name = code & " Air", .iata = code.Substring(0, 2), .callsign = code & "AIR",
-            .country = country, .isDomestic = True, .rules = New List(Of String) From {"N", "1-9", "0-9", "A-Z", "A-Z"}}
+            .country = country, .isDomestic = True, .rules = rules.ToList}
     End Function
 
     Public Function Aircraft(code As String) As aircraft_information
@@ -119,9 +131,9 @@ Public Module DataFolder
         Return New utlGlobal.country_information With {.code = iso, .name = iso, .iso = iso, .rules = rules.ToList}
     End Function
 
-    Public Function Fleet(car As String, oper As String, equip As String, title As String) As FltSim.repaint_fleet
+    Public Function Fleet(car As String, oper As String, equip As String, ParamArray titles As String()) As FltSim.repaint_fleet
         Return New FltSim.repaint_fleet With {.car = car, .oper = oper, .equip = equip,
-            .vis = New List(Of FltSim.repaint_visual) From {New FltSim.repaint_visual With {.title = title, .val = 1}}}
+            .vis = titles.Select(Function(t) New FltSim.repaint_visual With {.title = t, .val = 1}).ToList}
     End Function
 
     Public Sub Save(Of T)(path As String, value As T)

@@ -57,4 +57,63 @@ Public Class utlSimulatorTests
             Assert.Matches("^N[1-9][0-9]+[A-Z][A-Z]$", sim.tails.First(Function(t) t.acftID = id).tailNumber)
         Next
     End Sub
+
+    ''' <summary>
+    ''' Waits (up to 15 s) until the condition holds.
+    ''' </summary>
+    Private Shared Function WaitFor(condition As Func(Of Boolean)) As Boolean
+        Dim sw = Stopwatch.StartNew()
+        Do Until condition() OrElse sw.ElapsedMilliseconds > 15000
+            Threading.Thread.Sleep(5)
+        Loop
+        Return condition()
+    End Function
+
+    ''' <summary>
+    ''' Starts the simulation with the engine's clock running fast: a simulated second every 5 ms.
+    ''' </summary>
+    Private Sub StartAt(day As Integer, hour As Integer, minute As Integer)
+        engine.simClock.rateInterval = 5
+        engine.fv_start_simulation(day, hour, minute)
+    End Sub
+
+    <Fact>
+    Public Sub ClockTurnsLegsNearItsTimeIntoFlightsAndPausesMovesAndResets()
+        Dim sim = Load()
+        Dim seconds, intervals As Integer
+        AddHandler sim.clock_secondElapsed, Sub() Threading.Interlocked.Increment(seconds)
+        AddHandler sim.fv_intervalElapsed, Sub() Threading.Interlocked.Increment(intervals)
+        StartAt(1, 10, 20)
+        Assert.True(sim.isRunning)
+        Assert.Equal(2060, sim.zulu)
+        ' legs departing 08:20 to 12:20 become flights
+        Assert.Equal({100, 101, 201, 300, 500}, Nums(sim.flights))
+        Assert.True(WaitFor(Function() seconds > 3 AndAlso sim.drawFlights.Count = 2))
+        sim.fv_pause_simClock()
+        Threading.Thread.Sleep(50)
+        Assert.True(intervals >= seconds - 1)
+        ' the two flights in the air are drawn
+        Assert.Equal({"AAL 100", "BBB 500"}, sim.drawFlights.Select(Function(d) d.callsign).OrderBy(Function(c) c))
+        Assert.Equal(flight_phase.in_flight, sim.flights.Single(Function(f) f.fltNum = 100).status)
+        Assert.Equal(flight_phase.taxi_out, sim.flights.Single(Function(f) f.fltNum = 300).status)
+        Dim paused = seconds
+        Threading.Thread.Sleep(100)
+        Assert.Equal(paused, seconds)
+        sim.fv_unpause_simClock()
+        Assert.True(WaitFor(Function() seconds > paused))
+
+        ' moved on to 11:40, the minute's load adds the leg now near (AAL 301 at 12:20) once
+        sim.fv_adjust_simClock(1, 11, 40)
+        Assert.True(WaitFor(Function() sim.flights.Any(Function(f) f.fltNum = 301)))
+        Threading.Thread.Sleep(200)
+        sim.fv_pause_simClock()
+        Threading.Thread.Sleep(50)
+        Assert.Equal(1, sim.flights.Where(Function(f) f.fltNum = 301).Count)
+        Assert.Equal(1, sim.flights.Where(Function(f) f.fltNum = 101).Count)
+
+        ' reset clears the flights and loads again from the clock's time
+        sim.fv_reset_simulation()
+        sim.fv_pause_simClock()
+        Assert.Equal({100, 101, 201, 300, 301, 500}, Nums(sim.flights))
+    End Sub
 End Class
