@@ -468,16 +468,16 @@ Public Class simAircraft
         End Set
     End Property
     ''' <summary>
-    ''' Where the aircraft is on its current leg: 1 on the ground at its departure airport (parked,
-    ''' boarding, cleared, pushing back and taxiing out), 2 in the air, 3 on the ground at its
-    ''' arrival airport (landed, at the gate), 0 without a usable leg.
+    ''' Where the aircraft is on its current leg: 1 at the gate of its departure airport (parked,
+    ''' boarding, cleared), 2 departed (pushing back, taxiing out, in the air), 3 on the ground at
+    ''' its arrival airport (landed, at the gate), 0 without a usable leg.
     ''' </summary>
     Public ReadOnly Property flightphase As Integer
         Get
             Select Case status
-                Case flight_phase.PARKED, flight_phase.boarding, flight_phase.DEPARTING, flight_phase.clearance, flight_phase.push_start
+                Case flight_phase.PARKED, flight_phase.boarding, flight_phase.clearance
                     Return 1
-                Case flight_phase.FLYING, flight_phase.before_takeoff
+                Case flight_phase.DEPARTING, flight_phase.push_start, flight_phase.FLYING, flight_phase.before_takeoff
                     Return 2
                 Case flight_phase.ARRIVING, flight_phase.ARRIVED, flight_phase.disembark
                     Return 3
@@ -486,8 +486,8 @@ Public Class simAircraft
         End Get
     End Property
     ''' <summary>
-    ''' Where the aircraft is now: its departure airport on the ground before the leg and in the air
-    ''' until a position is worked out, then that position, and its arrival airport after landing.
+    ''' Where the aircraft is now: its departure airport until a position in the air is worked out,
+    ''' then that position, and its arrival airport after landing.
     ''' </summary>
     Public ReadOnly Property location As Location
         Get
@@ -504,8 +504,8 @@ Public Class simAircraft
         End Get
     End Property
     ''' <summary>
-    ''' Where the aircraft enters the simulator: as location, except that an aircraft in the air
-    ''' has none until its position is worked out (it then enters with its flight plan).
+    ''' Where the aircraft enters the simulator: as location, except that a departed aircraft has
+    ''' none until its position in the air is worked out (it enters with its flight plan).
     ''' </summary>
     Public ReadOnly Property fsEntryLoc As Location
         Get

@@ -15,11 +15,13 @@ Partial Public Class utlActiveSimulator
     End Function
 
     ''' <summary>
-    ''' Helicopters (equipment whose runway type is a helipad, "H") are not injected.
+    ''' Helicopters (equipment whose runway type is a helipad, "H" or "HELI...") are not injected.
     ''' </summary>
     Private Function remove_helicopters(ByVal f As flight_schedule) As Boolean
         Dim acft As aircraft_information = SearchRoutines.AircraftByCode(info.aircraft, f.eCode)
-        Return acft IsNot Nothing AndAlso acft.rwyType.Trim.ToUpper.StartsWith("H")
+        If acft Is Nothing Then Return False
+        Dim rwy As String = acft.rwyType.Trim.ToUpper
+        Return rwy = "H" OrElse rwy.StartsWith("HELI")
     End Function
 
     ''' <summary>

@@ -44,7 +44,7 @@ Partial Public Class utlActiveSimulator
                     last_id = item.acftID
 
                     ' The previous group is finished here. The first pass sees the empty starting
-                    ' group and adds nothing.
+                    ' group and adds nothing; the last group is finished after the loop.
                     If uniqueAircraft.flights.Count > 0 Then
                         ' Flights are sorted by departure so flights.First below is the earliest
                         ' flight.
@@ -58,8 +58,13 @@ Partial Public Class utlActiveSimulator
                 End If
             End If
         Next
+        If uniqueAircraft.flights.Count > 0 Then
+            sort.ascending.SortRoutines.ScheduleByDepartureZulu(0, uniqueAircraft.flights.Count - 1, uniqueAircraft.flights)
+            aircraft.Add(New simAircraft(uniqueAircraft, info, tailID, maint_pct(repaintID), maint_id, maintenanceMax, simRandom))
+        End If
 
-        aircraft.RemoveAll(Function(x) x.acftID < 0)
+        ' An aircraft whose data are incomplete (INVALID) has no usable times and is dropped.
+        aircraft.RemoveAll(Function(x) x.acftID < 0 OrElse x.status = flight_phase.INVALID)
 
 
         For Each item In aircraft

@@ -312,8 +312,9 @@ Partial Public Class utlActiveSimulator
         End If
 
         For Each sa In aircraft.Where(Function(pa)
-                                          Dim psT As Integer = pa.times(pa.curFlight_idx).local.board - 30
-                                          Dim csT As Integer = pa.times(pa.curFlight_idx).local.takeoff + 30
+                                          ' Each aircraft is updated at its own second of the minute.
+                                          Dim psT As Integer = pa.updateSecond - 30
+                                          Dim csT As Integer = pa.updateSecond + 30
 
                                           If (psT < 0) Then
                                               psT += 60
@@ -426,13 +427,12 @@ Partial Public Class utlActiveSimulator
                 End With
 
                 ' The next leg moves by the same amount only if it now boards before this leg
-                ' completes and the gap is under 1440. Example: complete 700, next board 690
-                ' cascades. Complete 10070, next board 30 differ by 10040, which counts as the
-                ' next cycle, so no cascade happens.
-                If depTime < arrTime Then
-                    If Math.Abs(arrTime - depTime) < 1440 Then
-                        utl_push_aircraft_back_by_time(acftID, amount, ni)
-                    End If
+                ' completes, both counted from this leg's boarding around the week. Example:
+                ' board 550, complete 700, next board 690 cascades; the first leg of the next
+                ' week, or the leg itself when it is the only one, does not.
+                Dim brdTime As Integer = aircraft(mid).times(ci).zulu.board
+                If ni <> ci AndAlso safe_ut_time(depTime - brdTime) < safe_ut_time(arrTime - brdTime) Then
+                    utl_push_aircraft_back_by_time(acftID, amount, ni)
                 End If
 
                 Exit Sub

@@ -272,7 +272,6 @@ Partial Public Class utlActiveSimulator
     End Function
 
 
-    Private _metarURI As String = "http://aviationweather.gov/adds/dataserver_current/current/metars.cache.xml.gz"
     Private _metarCompressed As String = "{0}\Data\metars.xml.gz"
     Private _metarXML As String = "{0}\Data\metars.xml"
     Public Property metars As Dictionary(Of String, Weather.METAR) = New Dictionary(Of String, Weather.METAR)()
@@ -281,7 +280,7 @@ Partial Public Class utlActiveSimulator
         Dim user As String = "..."
         Using client As New WebClient()
             client.Credentials = New NetworkCredential(user, pass)
-            client.DownloadFile(_metarURI, _metarCompressed)
+            client.DownloadFile(settings.metarAddress, _metarCompressed)
         End Using
     End Sub
     Private Sub Decompress(ByVal inName As System.IO.FileInfo, ByVal outName As String)

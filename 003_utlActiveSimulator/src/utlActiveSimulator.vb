@@ -62,7 +62,7 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
     Private Function internetAvailable() As Boolean
         Try
             Using Client As New System.Net.WebClient()
-                Using Stream As System.IO.Stream = Client.OpenRead("http://www.google.com")
+                Using Stream As System.IO.Stream = Client.OpenRead(settings.connectivityAddress)
                     Return True
                 End Using
             End Using
