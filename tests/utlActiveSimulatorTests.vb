@@ -22,17 +22,21 @@ Public Class UtlActiveSimulatorTests
 
     Private Shared Function NewEngine(Optional extraLegs As IEnumerable(Of String) = Nothing,
                                       Optional extraAirports As IEnumerable(Of airport_information) = Nothing,
-                                      Optional configure As Action(Of UI.settings_information) = Nothing) As Engine
+                                      Optional configure As Action(Of UI.settings_information) = Nothing,
+                                      Optional createGA As Boolean = False) As Engine
         Dim data = DataFolder.Prepare()
 
         Dim info As New default_information
         Dim tng = DataFolder.Airport("XTTT", "XA", 0, 0.25, maxRwyLen:=3000)
         tng.radioNavAid = True
         tng.parking.sml_ramp = 1
-        info.airports.AddRange({DataFolder.Airport("XBBB", "XA", 0, 3), DataFolder.Airport("XAAA", "XA", 0, 0), tng})
+        ' XAAA sends small general-aviation aircraft to XBBB.
+        Dim home = DataFolder.Airport("XAAA", "XA", 0, 0)
+        home.smlDestinations = "XBBB"
+        info.airports.AddRange({DataFolder.Airport("XBBB", "XA", 0, 3), home, tng})
         If extraAirports IsNot Nothing Then info.airports.AddRange(extraAirports)
-        info.airlines.Add(DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"))
-        info.aircraft.Add(DataFolder.Aircraft("B738"))
+        info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z")})
+        info.aircraft.AddRange({DataFolder.Aircraft("B738"), DataFolder.Aircraft("GM0")})
         info.country_rules.Add(DataFolder.Country("XA", "X", "A-Z", "A-Z", "A-Z"))
         DataFolder.WriteInformation(data, info)
 
@@ -45,7 +49,8 @@ Public Class UtlActiveSimulatorTests
 
         ' Repaint weights are percentages, as UTLive saves them.
         Dim paints As New repaints_information With {.repaints = New List(Of repaint_fleet) From {
-            DataFolder.Fleet("AAA", "AAA", "B738", "Paint One", "Paint Two"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint")}}
+            DataFolder.Fleet("AAA", "AAA", "B738", "Paint One", "Paint Two"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint"),
+            DataFolder.Fleet("XXX", "XXX", "GM0", "GA Single")}}
         For Each f In paints.repaints
             For Each v In f.vis
                 v.val = 100 \ f.vis.Count
@@ -61,7 +66,7 @@ Public Class UtlActiveSimulatorTests
         TestData.ResetSingleton(GetType(UI.settings_information))
 
         TestData.ResetSingleton(GetType(Engine))
-        Dim sim = Engine.GetSingleton(data, False)
+        Dim sim = Engine.GetSingleton(data, createGA)
         sim.userLocation = New AviationMath.Location(0, 0)
         sim.userAltitude = 0
         Return sim
@@ -100,6 +105,19 @@ Public Class UtlActiveSimulatorTests
             Assert.Contains(a.repaint, {"Paint One", "Paint Two"})
         Next
         Assert.Equal(3, sim.aircraft.Select(Function(a) a.tailNumber).Distinct.Count)
+
+        ' With general aviation, XAAA's small ramp gets an aircraft flying round trips to XBBB
+        ' between 07:00 and 20:00 every day, numbered after the schedule's aircraft.
+        sim = NewEngine(createGA:=True)
+        Dim ga = Assert.Single(sim.aircraft, Function(a) a.isGA)
+        Assert.Equal(4, ga.acftID)
+        Assert.Equal("GA Single", ga.repaint)
+        Assert.Equal(ga.tailNumber, ga.callsign)
+        Assert.All(ga.flights, Sub(f) Assert.Equal("XXX|GM0", f.cCode & "|" & f.eCode))
+        Assert.All(ga.flights, Sub(f) Assert.InRange(f.dZulu Mod 1440, 420, 1200))
+        Assert.All(ga.flights, Sub(f) Assert.InRange(f.aZulu Mod 1440, 420, 1200))
+        Assert.Equal(7, ga.flights.Where(Function(f) f.dep = "XAAA").Select(Function(f) f.dZulu \ 1440).Distinct.Count)
+        Assert.Equal(ga.flights.Where(Function(f) f.dep = "XAAA").Count, ga.flights.Where(Function(f) f.dep = "XBBB").Count)
     End Sub
 
     <Fact>
