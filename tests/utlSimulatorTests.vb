@@ -63,10 +63,15 @@ Public Class utlSimulatorTests
     ''' </summary>
     Private Shared Function WaitFor(condition As Func(Of Boolean)) As Boolean
         Dim sw = Stopwatch.StartNew()
-        Do Until condition() OrElse sw.ElapsedMilliseconds > 15000
+        Do Until sw.ElapsedMilliseconds > 15000
+            ' the lists may change under the test while the clock runs: a failed look is retried
+            Try
+                If condition() Then Return True
+            Catch ex As InvalidOperationException
+            End Try
             Threading.Thread.Sleep(5)
         Loop
-        Return condition()
+        Return False
     End Function
 
     ''' <summary>
@@ -75,6 +80,13 @@ Public Class utlSimulatorTests
     Private Sub StartAt(day As Integer, hour As Integer, minute As Integer)
         engine.simClock.rateInterval = 5
         engine.fv_start_simulation(day, hour, minute)
+    End Sub
+
+    ' The clock ticks on a timer thread: the test pauses it and lets a running tick end before it
+    ' changes the simulation itself.
+    Private Sub Pause()
+        engine.fv_pause_simClock()
+        Threading.Thread.Sleep(50)
     End Sub
 
     <Fact>
@@ -88,9 +100,8 @@ Public Class utlSimulatorTests
         Assert.Equal(2060, sim.zulu)
         ' legs departing 08:20 to 12:20 become flights
         Assert.Equal({100, 101, 201, 300, 500}, Nums(sim.flights))
-        Assert.True(WaitFor(Function() seconds > 3 AndAlso sim.drawFlights.Count = 2))
-        sim.fv_pause_simClock()
-        Threading.Thread.Sleep(50)
+        Assert.True(WaitFor(Function() seconds > 3 AndAlso sim.drawFlights.Count = 2), "wait 1")
+        Pause()
         Assert.True(intervals >= seconds - 1)
         ' the two flights in the air are drawn
         Assert.Equal({"AAL 100", "BBB 500"}, sim.drawFlights.Select(Function(d) d.callsign).OrderBy(Function(c) c))
@@ -100,20 +111,46 @@ Public Class utlSimulatorTests
         Threading.Thread.Sleep(100)
         Assert.Equal(paused, seconds)
         sim.fv_unpause_simClock()
-        Assert.True(WaitFor(Function() seconds > paused))
+        Assert.True(WaitFor(Function() seconds > paused), "wait 2")
+        Pause()
 
         ' moved on to 11:40, the minute's load adds the leg now near (AAL 301 at 12:20) once
         sim.fv_adjust_simClock(1, 11, 40)
-        Assert.True(WaitFor(Function() sim.flights.Any(Function(f) f.fltNum = 301)))
+        Assert.True(WaitFor(Function() sim.flights.Any(Function(f) f.fltNum = 301)), "wait 3")
         Threading.Thread.Sleep(200)
-        sim.fv_pause_simClock()
-        Threading.Thread.Sleep(50)
+        Pause()
         Assert.Equal(1, sim.flights.Where(Function(f) f.fltNum = 301).Count)
         Assert.Equal(1, sim.flights.Where(Function(f) f.fltNum = 101).Count)
 
         ' reset clears the flights and loads again from the clock's time
         sim.fv_reset_simulation()
-        sim.fv_pause_simClock()
+        Pause()
         Assert.Equal({100, 101, 201, 300, 301, 500}, Nums(sim.flights))
+    End Sub
+
+    <Fact>
+    Public Sub StatusBoardListsTheAirportsDeparturesThenArrivalsEveryMinute()
+        Dim sim = Load()
+        Dim updates As Integer
+        AddHandler sim.sb_boardUpdated, Sub() Threading.Interlocked.Increment(updates)
+        StartAt(1, 10, 20)
+        Pause()
+        sim.boardType = StatusBoardType.departure
+        sim.boardAirport = sim.info.airports.First(Function(a) a.icao = "KAAA")
+        ' from KAAA: AAL 100 left at 10:00 (in the air, shown for 30 minutes), AAL 300 taxis, AAL 201 is at the gate
+        Assert.Equal({100, 201, 300}, sim.sbFlights.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
+        Assert.Equal(New flight_phase() {flight_phase.in_flight, flight_phase.on_ground, flight_phase.taxi_out}, sim.sbFlights.OrderBy(Function(f) f.fltNum).Select(Function(f) f.status).ToArray)
+        Assert.Equal("KBBB City", sim.sbFlights.First.display_city)
+
+        sim.boardType = StatusBoardType.arrival
+        ' to KAAA: BBB 500 in the air, AAL 101 still at KBBB
+        Assert.Equal({101, 500}, sim.sbFlights.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
+
+        ' the board is raised again each simulated minute
+        Dim before = updates
+        sim.simClock.seconds = 50
+        sim.fv_unpause_simClock()
+        Assert.True(WaitFor(Function() sim.zMin = 21), "wait 4")
+        Assert.True(WaitFor(Function() updates > before), "wait 5")
     End Sub
 End Class
