@@ -128,6 +128,59 @@ Public Class utlSimulatorTests
         Assert.Equal({100, 101, 201, 300, 301, 500}, Nums(sim.flights))
     End Sub
 
+    ''' <summary>
+    ''' A small HTTP server on this machine: it answers every request with body (200).
+    ''' </summary>
+    Private Shared Function Serve(body As Byte()) As Net.HttpListener
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Dim server As New Net.HttpListener
+        server.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        server.Start()
+        Dim loopThread As New Threading.Thread(
+            Sub()
+                While server.IsListening
+                    Try
+                        Dim ctx = server.GetContext()
+                        ctx.Response.OutputStream.Write(body, 0, body.Length)
+                        ctx.Response.Close()
+                    Catch ex As Exception
+                    End Try
+                End While
+            End Sub) With {.IsBackground = True}
+        loopThread.Start()
+        Return server
+    End Function
+
+    <Fact>
+    Public Sub WeatherFromTheFeedDelaysAFlightFromAnIfrAirport()
+        Dim feed As New Weather.response With {.data = New Weather.data With {.METAR = {
+            New Weather.METAR With {.station_id = "KAAA", .flight_category = "LIFR", .latitude = 40, .longitude = -74},
+            New Weather.METAR With {.station_id = "KBBB", .flight_category = "VFR", .latitude = 40.5, .longitude = -73}}}}
+        Dim gz As New IO.MemoryStream
+        Using zip As New IO.Compression.GZipStream(gz, IO.Compression.CompressionMode.Compress)
+            Call New Xml.Serialization.XmlSerializer(GetType(Weather.response)).Serialize(zip, feed)
+        End Using
+        Dim server = Serve(gz.ToArray)
+        Try
+            Dim address = server.Prefixes.Single
+            Dim sim = Load(New UI.settings_information With {.doWeatherDelay = True, .connectivityAddress = address, .metarAddress = address & "metars.xml.gz"})
+            Assert.Equal({"LIFR", "VFR", "VFR"}, sim.info.airports.Select(Function(a) a.fltCategory))
+            StartAt(1, 10, 20)
+            Pause()
+            ' AAL 300 leaves KAAA: held 5 to 9 minutes past 10:18, so still at the gate at 10:20
+            Dim aal300 = sim.flights.Single(Function(f) f.fltNum = 300)
+            Assert.InRange(aal300.times.zulu.depart - aal300.times.zulu.schedDeparture, 5, 9)
+            Assert.Equal(flight_phase.delayed_on_ground, aal300.status)
+            ' BBB 500 flies from VFR KBBB into KAAA and is delayed as well
+            Assert.True(sim.flights.Single(Function(f) f.fltNum = 500).times.zulu.depart > 2030)
+        Finally
+            server.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub StatusBoardListsTheAirportsDeparturesThenArrivalsEveryMinute()
         Dim sim = Load()

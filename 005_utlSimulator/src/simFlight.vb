@@ -672,8 +672,6 @@ Public Class simFlight
                 delayAmount += (GetRandom(0, 3, SimRandom))
             Case "lifr"
                 delayAmount += (GetRandom(5, 10, SimRandom))
-            Case Else
-                delayAmount = 0
         End Select
         ' Every phase time shifts by the same delay, but schedDeparture and schedArrival do not.
         If (delayAmount > 0) Then
