@@ -36,6 +36,10 @@ Public Class UtlActiveSimulatorTests
         info.airports.AddRange({DataFolder.Airport("XBBB", "XA", 0, 3), home, tng})
         If extraAirports IsNot Nothing Then info.airports.AddRange(extraAirports)
         info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z")})
+        ' ZZZ has no tail-number rules.
+        Dim noRules = DataFolder.Airline("ZZZ", "XA")
+        noRules.rules.Clear()
+        info.airlines.Add(noRules)
         info.aircraft.AddRange({DataFolder.Aircraft("B738"), DataFolder.Aircraft("GM0")})
         info.country_rules.Add(DataFolder.Country("XA", "X", "A-Z", "A-Z", "A-Z"))
         DataFolder.WriteInformation(data, info)
@@ -304,6 +308,13 @@ Public Class UtlActiveSimulatorTests
         Dim e = Assert.Single(enroute)
         Assert.Equal(7, e.acftID)
         Assert.InRange(e.dist, 28, 32)
+    End Sub
+
+    <Fact>
+    Public Sub AnAirlineWithoutTailNumbersIsLeftOutWhileTheOthersLoad()
+        Dim sim = NewEngine(extraLegs:={DataFolder.Leg("ZZZ", "ZZZ", 901, "B738", "XAAA", "XA", 500, "XBBB", "XA", 560, 9)})
+        Assert.DoesNotContain(sim.sched.flight, Function(f) f.cCode = "ZZZ")
+        Assert.Equal({1, 2, 10}, sim.aircraft.Select(Function(a) a.acftID))
     End Sub
 
     <Fact>

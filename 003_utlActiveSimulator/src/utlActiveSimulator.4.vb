@@ -186,6 +186,12 @@ Partial Public Class utlActiveSimulator
                 tailsReq = rslt.Count - startPoint
                 airline = SearchRoutines.AirlineByCode(info.airlines, currentTail)
                 airlineTails = create_tail_bucket(airline, tailsReq)
+                ' The last run follows the same rule as the others: rules that cannot cover the
+                ' fleet record the code for removal.
+                If tailsReq > airlineTails.Count Then
+                    missing_tails.Add(currentTail)
+                    missingAirline.Add(airline.name)
+                Else
                 tailID = 0
                 For idx As Integer = startPoint To rslt.Count - 1
                     tailIdx = retrieve_available_tail(airlineTails, tailID, usedTails)
@@ -199,6 +205,7 @@ Partial Public Class utlActiveSimulator
                         idx -= 1
                     End If
                 Next
+                End If
 
             End If
             ' The second pass groups distinct (acftID, dep_iso) pairs by departure country in the
