@@ -275,7 +275,9 @@ Public Class UtlActiveSimulatorTests
         Tick(sim, 0, 12, 0, 2)
         Assert.Equal(1, ground.Where(Function(i) i = 1).Count)
         sim.fs_update_after_density_change()
-        Assert.Equal(2, ground.Where(Function(i) i = 1).Count)
+        ' Aircraft 2, by now in the air for XAAA, comes in at the gate there for its next leg.
+        Assert.Equal({1, 1, 2}, ground)
+        Assert.Equal({"XAAA", "XBBB"}, {sim.SimAircraftByID(2).dep.icao, sim.SimAircraftByID(2).arr.icao})
 
         sim.fs_remove_aircraft_from_sim(1)
         Tick(sim, 0, 12, 0, 3)
