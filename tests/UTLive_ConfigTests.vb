@@ -277,4 +277,28 @@ Public Class UTLive_ConfigTests
         Assert.Empty(vm.assignedRepaints)
         Assert.False(vm.saveAircraftRepaints.CanExecute(Nothing))
     End Sub
+
+    <Fact>
+    Public Sub TailRuleIsPreviewedEditedAndSavedWhereTheEngineReadsIt()
+        Dim product = DataFolder.Write(appData)
+        Dim sim = LoadEngine(product)
+        Dim vm = ViewModel(product, sim)
+
+        ' Choosing the airline (rules N, 1-9, 0-9, A-Z, A-Z) shows its flag and a tail it would give.
+        vm.tailAirline = sim.info.airlines.Single(Function(a) a.code = "AAL")
+        Assert.Equal(product & "\Imagery\Flags\USA.png", vm.tailFlag)
+        Assert.Matches("^N[1-9][0-9][A-Z][A-Z]$", vm.previewTail)
+        Assert.False(vm.saveRule.CanExecute(Nothing))
+
+        ' A rule box edits the chosen airline's rule; the engine reads the saved rule on its next load.
+        vm.tailAirline.rules(1) = "7"
+        vm.previewRule.Execute(Nothing)
+        Assert.Matches("^N7[0-9][A-Z][A-Z]$", vm.previewTail)
+        Assert.True(vm.saveRule.CanExecute(Nothing))
+        vm.saveRule.Execute(vm.tailAirline)
+        Assert.False(vm.saveRule.CanExecute(Nothing))
+
+        sim.simClock.stopClock()
+        Assert.Equal({"N", "7", "0-9", "A-Z", "A-Z"}, LoadEngine(product).info.airlines.Single(Function(a) a.code = "AAL").rules)
+    End Sub
 End Class
