@@ -105,7 +105,7 @@ Namespace CustomControls
 				' String.Format throw. Code itself is inserted literally.
 				Dim imgFile As String = Vars.ImageDirectory + "\Flags\{0}.png"
 				imgFile = String.Format(imgFile, Code)
-				Dim img As BitmapImage = New BitmapImage(New Uri(imgFile, UriKind.Relative))
+				Dim img As BitmapImage = New BitmapImage(New Uri(imgFile, UriKind.Absolute))
 				' The 58 by 34 black rectangle at offset 9 frames the 56 by 32 image at offset 10
 				' with a one-unit border.
 				Dim imgRct As Rect = New Rect(New Point(adornedElementRect.Left + 9, adornedElementRect.Top + 9),
