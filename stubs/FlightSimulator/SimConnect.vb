@@ -222,15 +222,19 @@ Namespace Microsoft.FlightSimulator.SimConnect
             Dim names = _datums(data.dwDefineID)
             Dim values As Dictionary(Of String, Object) = Nothing
             If Not Simulator.Current.Objects.TryGetValue(data.dwObjectID, values) Then Exit Sub
-            Dim box = Activator.CreateInstance(t)
-            Dim fields = t.GetFields().OrderBy(Function(f) f.MetadataToken).ToList
-            For i = 0 To Math.Min(fields.Count, names.Count) - 1
-                If values.ContainsKey(names(i)) Then
-                    fields(i).SetValue(box, Convert.ChangeType(values(names(i)), fields(i).FieldType))
-                ElseIf fields(i).FieldType Is GetType(String) Then
-                    fields(i).SetValue(box, String.Empty)
+            Dim fields = t.GetFields().OrderBy(Function(f) f.MetadataToken).ToArray
+            Dim filled(fields.Length - 1) As Object
+            For i = 0 To fields.Length - 1
+                Dim ft = fields(i).FieldType
+                If i < names.Count AndAlso values.ContainsKey(names(i)) Then
+                    filled(i) = Convert.ChangeType(values(names(i)), ft)
+                Else
+                    filled(i) = If(ft Is GetType(String), String.Empty, Activator.CreateInstance(ft))
                 End If
             Next
+            ' The structure is filled through the box that PopulateObjectMembers hands back (VB copies
+            ' a boxed structure where it passes it on).
+            Dim box = System.Runtime.Serialization.FormatterServices.PopulateObjectMembers(Activator.CreateInstance(t), fields, filled)
             data.dwData = New Object() {box}
             Post(data)
         End Sub
@@ -331,9 +335,12 @@ Namespace Microsoft.FlightSimulator.SimConnect
         Friend Function Create(name As String, title As String, tail As String, airport As String, plan As String, position As Double, touchAndGo As Boolean, Optional flightNumber As Integer = 0) As UInteger
             SyncLock Me
                 _nextID += 1UI
+                ' A new AI aircraft reports "sleep" when parked, "cruise" when created en route,
+                ' until a test sets another state.
                 Objects(_nextID) = New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
                     {"TITLE", title}, {"ATC ID", tail}, {"ATC FLIGHT NUMBER", flightNumber}, {"AI TRAFFIC FROMAIRPORT", airport},
-                    {"FLIGHT PLAN", plan}, {"FLIGHT PLAN POSITION", position}, {"TOUCH AND GO", touchAndGo}}
+                    {"FLIGHT PLAN", plan}, {"FLIGHT PLAN POSITION", position}, {"TOUCH AND GO", touchAndGo},
+                    {"AI TRAFFIC STATE", If(name = "AICreateParkedATCAircraft", "sleep", "cruise")}}
                 If name = "AICreateParkedATCAircraft" Then
                     Calls.Add(name & "|" & String.Join("|", title, tail, airport))
                 Else
