@@ -171,14 +171,152 @@ Public Class utlSimulatorTests
             StartAt(1, 10, 20)
             Pause()
             ' AAL 300 leaves KAAA: held 5 to 9 minutes past 10:18, so still at the gate at 10:20
+            ' (without weather it taxis then)
             Dim aal300 = sim.flights.Single(Function(f) f.fltNum = 300)
             Assert.InRange(aal300.times.zulu.depart - aal300.times.zulu.schedDeparture, 5, 9)
-            Assert.Equal(flight_phase.delayed_on_ground, aal300.status)
+            Assert.True(aal300.isParked)
             ' BBB 500 flies from VFR KBBB into KAAA and is delayed as well
             Assert.True(sim.flights.Single(Function(f) f.fltNum = 500).times.zulu.depart > 2030)
         Finally
             server.Stop()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub NewReferenceDataIsMergedBackedUpAndSaved()
+        Dim sim = Load(extra:=Sub(folder)
+                                  Dim update As New default_information
+                                  Dim renamed = DataFolder.Airport("KAAA", "USA", 40.0, -74.0)
+                                  renamed.name = "Alpha International"
+                                  update.airports.AddRange({renamed, DataFolder.Airport("KDDD", "USA", 41.0, -72.0)})
+                                  DataFolder.Save(IO.Path.Combine(folder, "Data", "information_NEW.xml"), update)
+                              End Sub)
+        Assert.Equal({"KAAA", "KBBB", "KCCC", "KDDD"}, sim.info.airports.Select(Function(a) a.icao))
+        Assert.Equal("Alpha International", sim.info.airports.First.name)
+        Dim data = IO.Path.Combine(sim.productPath, "Data")
+        Assert.False(IO.File.Exists(IO.Path.Combine(data, "information_NEW.xml")))
+        Assert.True(IO.File.Exists(IO.Path.Combine(data, "information.utb")))
+        Using r As New IO.StreamReader(IO.Path.Combine(data, "information.xml"))
+            Dim saved = CType(New Xml.Serialization.XmlSerializer(GetType(default_information)).Deserialize(r), default_information)
+            Assert.Equal(4, saved.airports.Count)
+            ' saved before the add-on's airline joins
+            Assert.Equal(2, saved.airlines.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddonScheduleIsTakenOutAndPutBackAndTheRunningSimulationRestarts()
+        Dim sim = Load()
+        StartAt(1, 10, 20)
+        Pause()
+        Assert.Contains(sim.flights, Function(f) f.fltNum = 500)
+        ' UTLive's list box records the choice in the shared settings and calls the engine
+        sim.settings.addons.Single.IsSelected = False
+        sim.remove_addon_schedule(DataFolder.AddonName, True)
+        Pause()
+        Assert.DoesNotContain(sim.sched.flight, Function(f) f.cCode = "BBB")
+        Assert.Equal({100, 101, 201, 300}, Nums(sim.flights))
+        sim.settings.addons.Single.IsSelected = True
+        sim.activate_addon_schedule(DataFolder.AddonName)
+        Pause()
+        Assert.Single(sim.sched.flight, Function(f) f.cCode = "BBB")
+        Assert.Equal({100, 101, 201, 300, 500}, Nums(sim.flights))
+    End Sub
+
+    <Fact>
+    Public Sub RepaintsAreReadAgainFromTheFileUTLiveSaves()
+        Dim sim = Load()
+        DataFolder.WriteRepaints(sim.productPath, New FltSim.repaints_information With {.repaints = New List(Of FltSim.repaint_fleet) From {
+            DataFolder.Fleet("AAL", "AAL", "B738", "New AAL one", "New AAL two")}})
+        sim.reload_repaints()
+        Dim fleet = sim.repaintsInfo.repaints.Single
+        Assert.Equal("AAL.AAL.B738", fleet.sortString)
+        Assert.Equal({"New AAL one", "New AAL two"}, fleet.repaintBucket.OrderBy(Function(t) t))
+    End Sub
+
+    <Fact>
+    Public Sub TwentyFourHourTimesChangeTheFlightsTimeFormat()
+        Dim sim = Load()
+        StartAt(1, 10, 20)
+        Pause()
+        Dim aal100 = sim.flights.Single(Function(f) f.fltNum = 100)
+        Assert.Equal("10:00a", aal100.schedDepTime)
+        sim.setUse24(True)
+        Assert.Equal("10:00", aal100.schedDepTime)
+        Assert.Equal("11:00", aal100.schedArrTime)
+    End Sub
+
+    <Fact>
+    Public Sub SimulatorGetsGroundTouchAndGoFlightPlanEnRouteAircraftAndItsBoard()
+        Dim sim = Load()
+        Dim ground As New List(Of FltSim.onGround_Information)
+        Dim tng, plans, enroute As New List(Of FltSim.enroute_Information)
+        Dim dep, arr As List(Of simulation.sb_fs_flight)
+        AddHandler sim.fs_groundAircraftReady, Sub(g) ground.AddRange(g)
+        AddHandler sim.fs_touchAndGoAircraftReady, Sub(g) tng.AddRange(g)
+        AddHandler sim.fs_flightPlanAircraftReady, Sub(g) plans.AddRange(g)
+        AddHandler sim.fs_enrouteAircraftReady, Sub(g) enroute.AddRange(g)
+        AddHandler sim.fs_boardUpdated, Sub(d, a)
+                                            dep = d.ToList
+                                            arr = a.ToList
+                                        End Sub
+        ' the user is on the ground at KAAA
+        sim.userLocation = New AviationMath.Location(40.0, -74.0)
+        sim.userAltitude = 0
+        sim.fs_start_simulator(1, 10, 20, 0)
+        sim.fs_adjust_simClock(1, 10, 21, 0)
+        sim.fs_update_enroute_simulator()
+
+        ' aircraft 2 stands at KAAA between AAL 200 (in at 10:00) and AAL 201 (out at 11:00)
+        Dim parked = Assert.Single(ground)
+        Assert.Equal("KAAA", parked.icao)
+        Assert.Equal("KBBB", parked.arr)
+        Assert.Equal("Test AAL B738", parked.title)
+        ' KCCC, 3.7 nm away, has no airline traffic: a GA aircraft flies circuits there
+        Assert.Equal("KCCC", tng.First.icao)
+        Assert.Equal("Test XXX GL0", tng.First.title)
+        ' AAL 300 taxis out for KBBB; AAL 100 and BBB 500 are in the air within 50 nm
+        Assert.Equal(300, plans.First.fltnum)
+        Assert.Equal({100, 500}, enroute.Select(Function(e) e.fltnum).Distinct.OrderBy(Function(n) n))
+        For Each plan In tng.Concat(plans).Concat(enroute)
+            Assert.True(IO.File.Exists(plan.planName), plan.planName)
+        Next
+
+        sim.fs_initiate_statusboard()
+        Assert.Equal({100, 201, 300}, dep.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
+        Assert.Equal(500, Assert.Single(arr).fltNum)
+    End Sub
+
+    <Fact>
+    Public Sub BrokenAddonIsSkippedAndALegThatArrivesBeforeItLeavesIsCancelled()
+        Dim sim = Load(extra:=Sub(folder)
+                                  IO.File.WriteAllText(IO.Path.Combine(folder, "Schedules", "broken.xml"), "<addon_schedule><name>")
+                                  Dim bad As New addon_schedule With {.name = "Bad leg"}
+                                  bad.schedule.Add(DataFolder.Leg("AAL", "AAL", 900, "B738", "KAAA", "USA", 2070, "KBBB", "USA", 2070, 1))
+                                  DataFolder.WriteAddon(folder, bad)
+                              End Sub)
+        Assert.Equal({"Bad leg", DataFolder.AddonName}, sim.addons.Select(Function(a) a.name).OrderBy(Function(n) n))
+        Assert.Contains(sim.sched.flight, Function(f) f.fltnum = 900)
+        StartAt(1, 10, 20)
+        Pause()
+        Assert.Equal({100, 101, 201, 300, 500}, Nums(sim.flights))
+    End Sub
+
+    <Fact>
+    Public Sub LegsAcrossTheEndOfTheWeekAreLoadedOnce()
+        Dim sim = Load(extra:=Sub(folder)
+                                  Dim late As New addon_schedule With {.name = "Late"}
+                                  late.schedule.Add(DataFolder.Leg("AAL", "AAL", 800, "B738", "KAAA", "USA", 10000, "KBBB", "USA", 10060, 1))
+                                  late.schedule.Add(DataFolder.Leg("AAL", "AAL", 801, "B738", "KBBB", "USA", 60, "KAAA", "USA", 120, 1))
+                                  DataFolder.WriteAddon(folder, late)
+                              End Sub)
+        ' Monday 00:20: the load window runs from Sunday 22:20 to Monday 02:20
+        sim.fs_start_simulator(0, 0, 20, 0)
+        Assert.Equal({800, 801}, Nums(sim.flights))
+        ' Sunday's leg is done and leaves the list; while it stays in the window it is not loaded again
+        sim.fs_adjust_simClock(0, 0, 21, 0)
+        sim.fs_adjust_simClock(0, 0, 22, 0)
+        Assert.Equal({801}, Nums(sim.flights))
     End Sub
 
     <Fact>

@@ -300,7 +300,7 @@ Partial Public Class utlSimulator
                     Else
                         retrieve_repaint = t_paint
                     End If
-                    r_fleet.curindex = IIf(r_fleet.curindex + 1 > 99, 0, r_fleet.curindex + 1)
+                    r_fleet.curindex = IIf(r_fleet.curindex + 1 >= r_fleet.repaintBucket.Count, 0, r_fleet.curindex + 1)
                 Else
                     retrieve_repaint = String.Empty
                 End If
