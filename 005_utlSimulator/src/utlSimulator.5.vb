@@ -563,8 +563,8 @@ Partial Public Class utlSimulator
         Dim schedList As List(Of fltinfo.flight_schedule) = get_scheduled_flights(fType)
         Try
             If schedList IsNot Nothing Then
-                ' A base load replaces the whole flight list, and other categories are
-                ' appended. Tail numbers are reassigned for every flight in the list, not only
+                ' A full load (All, SCHEDULED) replaces the whole flight list, and an active load
+                ' is appended. Tail numbers are reassigned for every flight in the list, not only
                 ' for the new ones.
                 If isBase Then flights.Clear()
                 flights.AddRange(create_flights_from_schedules(schedList))
