@@ -14,6 +14,8 @@ Public Enum simLimitType
     by_only
     by_not
     utLive_no_limit = by_only
+    ' utlSimulator's names: INCLUDE, domestic and MakingSimHarder apply the only-lists, EXCLUDE,
+    ' tracking and MakingSimEasier the not-lists.
     INCLUDE = by_only
     EXCLUDE = by_not
     domestic = by_only
