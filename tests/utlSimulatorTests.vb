@@ -58,6 +58,34 @@ Public Class utlSimulatorTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub LocalScheduleTimesGetZuluFromTheAirportsZoneAndTheFileIsRewritten()
+        Dim sim = Load(extra:=Sub(folder)
+                                  Dim info As New default_information
+                                  info.airports.AddRange({DataFolder.Airport("KAAA", "USA", 40.0, -74.0), DataFolder.Airport("KBBB", "USA", 40.5, -73.0)})
+                                  For Each a In info.airports
+                                      a.isoTZ = "America/New_York"
+                                  Next
+                                  info.airlines.AddRange({DataFolder.Airline("AAL", "USA"), DataFolder.Airline("XXX", "USA")})
+                                  info.aircraft.Add(DataFolder.Aircraft("B738"))
+                                  info.country_rules.Add(DataFolder.Country("USA", "N", "1-9", "0-9", "0-9", "A-Z", "A-Z"))
+                                  DataFolder.WriteInformation(folder, info)
+                              End Sub)
+        ' the zone's offset today (the engine takes today's), e.g. 10:00 EST is 15:00Z
+        Dim offset = CInt(TimeZoneInfo.FindSystemTimeZoneById("America/New_York").GetUtcOffset(Date.UtcNow.Date.AddHours(10)).TotalMinutes)
+        Dim aal100 = sim.sched.flight.Single(Function(f) f.fltnum = 100)
+        Assert.Equal(2040, aal100.dLocal)
+        Assert.Equal(2040 - offset, aal100.dZulu)
+        ' the corrected schedule replaces the file, still encrypted; the old one is kept as .bak
+        Dim schedules = IO.Path.Combine(sim.productPath, "Schedules")
+        Assert.True(IO.File.Exists(IO.Path.Combine(schedules, "utl_airlines.bak")))
+        Assert.False(IO.File.Exists(IO.Path.Combine(schedules, "utl_airlines.txt")))
+        Using r = New UI.FileProtection().DecryptFromFile(IO.Path.Combine(schedules, "utl_airlines.utl"))
+            Assert.Equal(";Test schedule|1.0", r.ReadLine)
+            Assert.Equal("AAL|AAL|100|B738|KAAA|USA|2040|" & (2040 - offset) & "|KBBB|USA|2100|" & (2100 - offset) & "|1", r.ReadLine)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Waits (up to 15 s) until the condition holds.
     ''' </summary>

@@ -36,30 +36,6 @@ Namespace UserControl
             End If
         End Sub
 
-
-        ''' <summary>
-        ''' The departures / arrivals choice is settings.SetupBoardType; SB_ViewModel hands it on to
-        ''' the engine (sim.boardType).
-        ''' </summary>
-        Private Sub sb_Options_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-            Dim uVM As utlive_ViewModel = TryCast(DataContext, utlive_ViewModel)
-            If uVM Is Nothing Then Return
-            If uVM.sb.settings.SetupBoardType = DataContainers.StatusBoardType.arrivals Then
-                radioArrival.IsChecked = True
-            Else
-                radioDeparture.IsChecked = True
-            End If
-        End Sub
-
-        Private Sub radioDeparture_Checked(sender As Object, e As RoutedEventArgs) Handles radioDeparture.Checked
-            Dim uVM As utlive_ViewModel = TryCast(DataContext, utlive_ViewModel)
-            If uVM IsNot Nothing Then uVM.sb.settings.SetupBoardType = DataContainers.StatusBoardType.departures
-        End Sub
-
-        Private Sub radioArrival_Checked(sender As Object, e As RoutedEventArgs) Handles radioArrival.Checked
-            Dim uVM As utlive_ViewModel = TryCast(DataContext, utlive_ViewModel)
-            If uVM IsNot Nothing Then uVM.sb.settings.SetupBoardType = DataContainers.StatusBoardType.arrivals
-        End Sub
     End Class
 #End Region
 
