@@ -35,7 +35,8 @@ Public Class utlClientTests
             DataFolder.Fleet("AAA", "AAA", "B738", "Paint One"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint")}}
         paints.repaints.ForEach(Sub(f) f.vis.Single.val = 100)
         DataFolder.WriteRepaints(data, paints)
-        DataFolder.WriteSettings(data, New UI.settings_information With {.doWeatherDelay = False, .densityGenAv = 0,
+        ' The client's settings are those UTLive keeps in the program's folder.
+        DataFolder.WriteSettings(AppDomain.CurrentDomain.BaseDirectory, New UI.settings_information With {.doWeatherDelay = False, .densityGenAv = 0,
             .connectivityAddress = "http://127.0.0.1:9/", .metarAddress = "http://127.0.0.1:9/metars.xml.gz"})
         TestData.ResetSingleton(GetType(UI.settings_information))
         TestData.ResetSingleton(GetType(Engine))

@@ -100,8 +100,9 @@ Public Class utLive_fsModel
     Private _arrDirection As StatusBoardSortDirection = StatusBoardSortDirection.ascending
 
     Public Sub New()
-        ' The same product folder as UTLive: ui_settings.xml, Data\information.xml, the schedules.
-        productPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
+        ' The simulator starts the client from UTLive's own folder, which holds ui_settings.xml; the
+        ' engine reads the rest from the data folder under ApplicationData.
+        productPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
         Dim settings = UI.settings_information.GetSingleton(productPath)
         sim = utlActiveSimulator.utlActiveSimulator.GetSingleton(productPath, settings.densityGenAv > 0)
 
@@ -239,13 +240,13 @@ Public Class utLive_fsModel
     End Sub
 
     ''' <summary>
-    ''' The aircraft's next leg: the engine writes its plans as DEP_ARR_altitude.pln in the product's
-    ''' Flight Plans folder, and the aircraft gets the one for its new airports.
+    ''' The aircraft's next leg: the engine writes its plans as DEP_ARR_altitude.pln in the data
+    ''' folder's Flight Plans folder, and the aircraft gets the one for its new airports.
     ''' </summary>
     Private Sub sim_fs_updateAircraftPlan(tailNum As String, newDep As String, newArr As String) Handles sim.fs_updateAircraftPlan
         Dim objectID As UInteger
         If Not _objectByTail.TryGetValue(tailNum.Trim, objectID) Then Exit Sub
-        Dim planFolder = IO.Path.Combine(productPath, "Flight Plans", "Flight Simulator")
+        Dim planFolder = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "VelmeVik", "utLive", "Flight Plans", "Flight Simulator")
         If Not IO.Directory.Exists(planFolder) Then Exit Sub
         Dim plan = IO.Directory.GetFiles(planFolder, newDep & "_" & newArr & "_*.pln").FirstOrDefault
         If plan IsNot Nothing Then fsConnect.AISetAircraftFlightPlan(objectID, plan, new_request(Nothing))
