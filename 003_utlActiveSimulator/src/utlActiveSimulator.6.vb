@@ -423,14 +423,14 @@ Partial Public Class utlActiveSimulator
                 Case simLimitType.All
                     If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = settings.showDomestic).ToList
                     If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = settings.showInternational).ToList
-                    If limits.eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.eqpList.Contains(t.equipcode) = True).ToList
-                    If limits.airList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.airList.Contains(t.carcode) = True OrElse limits.airList.Contains(t.oprcode)).ToList
+                    If limits.eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.eqpList.Contains(t.eCode) = True).ToList
+                    If limits.airList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.airList.Contains(t.cCode) = True OrElse limits.airList.Contains(t.oCode)).ToList
                     If limits.aptList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.aptList.Contains(t.dep) = True OrElse limits.aptList.Contains(t.arr) = True).ToList
                 Case simLimitType.Except
                     If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = Not settings.showDomestic).ToList
                     If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = Not settings.showInternational).ToList
-                    If limits.not_eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_eqpList.Contains(t.equipcode) = False).ToList
-                    If limits.not_airList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_airList.Contains(t.carcode) = False AndAlso limits.not_airList.Contains(t.oprcode) = False).ToList
+                    If limits.not_eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_eqpList.Contains(t.eCode) = False).ToList
+                    If limits.not_airList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_airList.Contains(t.cCode) = False AndAlso limits.not_airList.Contains(t.oCode) = False).ToList
                     If limits.not_aptList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_aptList.Contains(t.dep) = False AndAlso limits.not_aptList.Contains(t.arr) = False).ToList
             End Select
         End If

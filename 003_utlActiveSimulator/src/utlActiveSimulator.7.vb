@@ -696,8 +696,8 @@ Partial Public Class utlActiveSimulator
                 Next
 
                 ' take all flights scheduled to arrive in the next 6 hours 
-                aList_fsSched = sched.flight.Where(Function(fs) fs.arrAirport.Trim = currentAirport.Trim AndAlso fs.arrival_time <> -1).ToList
-                aList_fsSched = aList_fsSched.Where(Function(fs) fs.arrival_time >= mod_zulu AndAlso fs.arrival_time <= mod_12_zulu).ToList
+                aList_fsSched = sched.flight.Where(Function(fs) fs.arr.Trim = currentAirport.Trim AndAlso fs.aZulu <> -1).ToList
+                aList_fsSched = aList_fsSched.Where(Function(fs) fs.aZulu >= mod_zulu AndAlso fs.aZulu <= mod_12_zulu).ToList
                 aList_fsSched = limit_query_with_lists(aList_fsSched)
 
                 If (aList_fsSched.Count > 0) Then
@@ -743,9 +743,9 @@ Partial Public Class utlActiveSimulator
                 ' (1) flights that have departed (really we are on the 15 min walk back
                 ' from schedule y blocks etc...) 
                 ' ==============================================================
-                aList_fsSched = sched.flight.Where(Function(fs) fs.depAirport.Trim = currentAirport.Trim).ToList
+                aList_fsSched = sched.flight.Where(Function(fs) fs.dep.Trim = currentAirport.Trim).ToList
                 ' Only a lower bound on departure time applies here.
-                aList_fsSched = aList_fsSched.Where(Function(fs) fs.departure_time >= mod_zulu).ToList
+                aList_fsSched = aList_fsSched.Where(Function(fs) fs.dZulu >= mod_zulu).ToList
                 aList_fsSched = limit_query_with_lists(aList_fsSched)
 
                 If (aList_fsSched.Count > 0) Then
@@ -764,9 +764,9 @@ Partial Public Class utlActiveSimulator
                 ' (2) flights that have arrived and will be deplaning 30 + 
                 ' get all flights scheduled to arrive in the past hour within the next 6 hours
                 ' ==============================================================
-                aList_fsSchedArrivals = sched.flight.Where(Function(fs) fs.arrAirport.Trim = currentAirport.Trim).ToList
+                aList_fsSchedArrivals = sched.flight.Where(Function(fs) fs.arr.Trim = currentAirport.Trim).ToList
                 ' Only an upper bound on arrival time applies here.
-                aList_fsSchedArrivals = aList_fsSchedArrivals.Where(Function(fs) fs.arrival_time <= mod_12_zulu).ToList
+                aList_fsSchedArrivals = aList_fsSchedArrivals.Where(Function(fs) fs.aZulu <= mod_12_zulu).ToList
                 aList_fsSchedArrivals = limit_query_with_lists(aList_fsSchedArrivals)
 
                 If (aList_fsSchedArrivals.Count > 0) Then

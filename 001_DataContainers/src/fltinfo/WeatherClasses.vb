@@ -52,46 +52,8 @@ Public Class flight_schedule
     <XmlIgnore>
     Property sim As Boolean = False    'leg is loaded as a simulated flight
     ''' <summary>
-    ''' The names utlActiveSimulator's board and limit filters read: the same airports, zulu times
-    ''' and codes as dep, arr, dZulu, aZulu, eCode, cCode and oCode.
-    ''' </summary>
-    <XmlIgnore> ReadOnly Property depAirport As String
-        Get
-            Return dep
-        End Get
-    End Property
-    <XmlIgnore> ReadOnly Property arrAirport As String
-        Get
-            Return arr
-        End Get
-    End Property
-    <XmlIgnore> ReadOnly Property departure_time As Integer
-        Get
-            Return dZulu
-        End Get
-    End Property
-    <XmlIgnore> ReadOnly Property arrival_time As Integer
-        Get
-            Return aZulu
-        End Get
-    End Property
-    <XmlIgnore> ReadOnly Property equipcode As String
-        Get
-            Return eCode
-        End Get
-    End Property
-    <XmlIgnore> ReadOnly Property carcode As String
-        Get
-            Return cCode
-        End Get
-    End Property
-    <XmlIgnore> ReadOnly Property oprcode As String
-        Get
-            Return oCode
-        End Get
-    End Property
-    ''' <summary>
-    ''' The carrier's airline_information.isDomestic, set by the engine that knows the airlines.
+    ''' Whether the carrier flies domestic only (its airline_information.isDomestic), which
+    ''' utlActiveSimulator's limit filter reads; nothing sets it yet, so it stays False.
     ''' </summary>
     <XmlIgnore>
     Property carIsDomestic As Boolean = False
