@@ -37,11 +37,13 @@ Public Class utlive_ViewModel
 
     ''' <summary>
     ''' The status board, statistics and map keep their own copy of the texts: each gets the new
-    ''' language's.
+    ''' language's, and the statistics panels are drawn again with it.
     ''' </summary>
     Private Sub ui_RefreshLanguage()
         sb.curLang = CType(ui.curLang.Clone, language_settings)
         stats.curLang = CType(ui.curLang.Clone, language_settings)
+        stats.SetStatisticsLabels()
+        stats.TriggerUpdates()
         If fv.map IsNot Nothing Then fv.map.curLang = CType(ui.curLang.Clone, language_settings)
     End Sub
 
