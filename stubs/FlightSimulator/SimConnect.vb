@@ -11,70 +11,42 @@ Imports System.Threading
 Namespace Microsoft.FlightSimulator.SimConnect
 
     Public Enum SIMCONNECT_DATATYPE
-        INVALID
         INT32
-        INT64
-        FLOAT32
         FLOAT64
-        STRING8
-        STRING32
         STRING64
-        STRING128
         STRING256
-        STRING260
     End Enum
 
     Public Enum SIMCONNECT_PERIOD
-        NEVER
-        ONCE
-        VISUAL_FRAME
-        SIM_FRAME
         SECOND
     End Enum
 
     Public Enum SIMCONNECT_DATA_REQUEST_FLAG
         [DEFAULT] = 0
-        CHANGED = 1
-        TAGGED = 2
     End Enum
 
     Public Enum SIMCONNECT_SIMOBJECT_TYPE
-        USER
-        ALL
         AIRCRAFT
-        HELICOPTER
-        BOAT
-        GROUND
     End Enum
 
     Public Class SIMCONNECT_RECV
-        Public dwSize As UInteger
-        Public dwVersion As UInteger
-        Public dwID As UInteger
     End Class
 
     Public Class SIMCONNECT_RECV_OPEN : Inherits SIMCONNECT_RECV
-        Public szApplicationName As String
     End Class
 
     Public Class SIMCONNECT_RECV_EVENT : Inherits SIMCONNECT_RECV
-        Public uGroupID As UInteger
         Public uEventID As UInteger
         Public dwData As UInteger
     End Class
 
     Public Class SIMCONNECT_RECV_EVENT_OBJECT_ADDREMOVE : Inherits SIMCONNECT_RECV_EVENT
-        Public eObjType As SIMCONNECT_SIMOBJECT_TYPE
     End Class
 
     Public Class SIMCONNECT_RECV_SIMOBJECT_DATA : Inherits SIMCONNECT_RECV
         Public dwRequestID As UInteger
         Public dwObjectID As UInteger
         Public dwDefineID As UInteger
-        Public dwFlags As UInteger
-        Public dwentrynumber As UInteger
-        Public dwoutof As UInteger
-        Public dwDefineCount As UInteger
         Public dwData As Object()
     End Class
 
@@ -114,7 +86,7 @@ Namespace Microsoft.FlightSimulator.SimConnect
         Public Sub New(szName As String, hWnd As IntPtr, UserEventWin32 As UInteger, hEventHandle As WaitHandle, ConfigIndex As UInteger)
             _signal = hEventHandle
             Simulator.Current.Connect(Me)
-            Post(New SIMCONNECT_RECV_OPEN With {.szApplicationName = "Flight Simulator"})
+            Post(New SIMCONNECT_RECV_OPEN)
         End Sub
 
         Public Sub AddToDataDefinition(DefineID As [Enum], DatumName As String, UnitsName As String, DatumType As SIMCONNECT_DATATYPE, fEpsilon As Single, DatumID As UInteger)
@@ -133,12 +105,12 @@ Namespace Microsoft.FlightSimulator.SimConnect
 
         Public Sub RequestDataOnSimObject(RequestID As [Enum], DefineID As [Enum], ObjectID As UInteger, Period As SIMCONNECT_PERIOD, Flags As SIMCONNECT_DATA_REQUEST_FLAG, origin As UInteger, interval As UInteger, limit As UInteger)
             Dim request As New SIMCONNECT_RECV_SIMOBJECT_DATA With {.dwRequestID = Convert.ToUInt32(RequestID), .dwDefineID = Convert.ToUInt32(DefineID),
-                .dwObjectID = If(ObjectID = SIMCONNECT_OBJECT_ID_USER, Simulator.UserObjectID, ObjectID), .dwentrynumber = 1, .dwoutof = 1, .dwDefineCount = 1}
+                .dwObjectID = If(ObjectID = SIMCONNECT_OBJECT_ID_USER, Simulator.UserObjectID, ObjectID)}
             If Period = SIMCONNECT_PERIOD.SECOND Then
                 SyncLock _queue
                     _everySecond.Add(request)
                 End SyncLock
-            ElseIf Period <> SIMCONNECT_PERIOD.NEVER Then
+            Else
                 Answer(request)
             End If
         End Sub
@@ -148,7 +120,7 @@ Namespace Microsoft.FlightSimulator.SimConnect
             Dim objects = Simulator.Current.ObjectIDs
             For i = 0 To objects.Count - 1
                 Answer(New SIMCONNECT_RECV_SIMOBJECT_DATA_BYTYPE With {.dwRequestID = Convert.ToUInt32(RequestID), .dwDefineID = Convert.ToUInt32(DefineID),
-                    .dwObjectID = objects(i), .dwentrynumber = CUInt(i + 1), .dwoutof = CUInt(objects.Count), .dwDefineCount = 1})
+                    .dwObjectID = objects(i)})
             Next
         End Sub
 
@@ -204,14 +176,13 @@ Namespace Microsoft.FlightSimulator.SimConnect
                 requests = _everySecond.ToList
             End SyncLock
             For Each r In requests
-                Answer(New SIMCONNECT_RECV_SIMOBJECT_DATA With {.dwRequestID = r.dwRequestID, .dwDefineID = r.dwDefineID, .dwObjectID = r.dwObjectID,
-                    .dwentrynumber = 1, .dwoutof = 1, .dwDefineCount = 1})
+                Answer(New SIMCONNECT_RECV_SIMOBJECT_DATA With {.dwRequestID = r.dwRequestID, .dwDefineID = r.dwDefineID, .dwObjectID = r.dwObjectID})
             Next
         End Sub
 
         Friend Sub ObjectRemoved(objectID As UInteger)
             If _events.ContainsKey("ObjectRemoved") Then
-                Post(New SIMCONNECT_RECV_EVENT_OBJECT_ADDREMOVE With {.uEventID = _events("ObjectRemoved"), .dwData = objectID, .eObjType = SIMCONNECT_SIMOBJECT_TYPE.AIRCRAFT})
+                Post(New SIMCONNECT_RECV_EVENT_OBJECT_ADDREMOVE With {.uEventID = _events("ObjectRemoved"), .dwData = objectID})
             End If
         End Sub
 
