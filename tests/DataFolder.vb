@@ -136,6 +136,25 @@ Public Module DataFolder
             .vis = titles.Select(Function(t) New FltSim.repaint_visual With {.title = t, .val = 1}).ToList}
     End Function
 
+    ''' <summary>
+    ''' UTLive's engine, loaded afresh (its settings too) from a data folder.
+    ''' </summary>
+    Public Function LoadEngine(folder As String) As utlSimulator.utlSimulator
+        TestData.ResetSingleton(GetType(UI.settings_information))
+        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
+        Return utlSimulator.utlSimulator.GetSingleton(folder, False)
+    End Function
+
+    ''' <summary>
+    ''' Stops the engine's clock and forgets the engine, the settings and the ApplicationData folder.
+    ''' </summary>
+    Public Sub Release(engine As utlSimulator.utlSimulator)
+        If engine IsNot Nothing Then engine.simClock.stopClock()
+        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
+        TestData.ResetSingleton(GetType(UI.settings_information))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
+    End Sub
+
     Public Sub Save(Of T)(path As String, value As T)
         Using w As New IO.StreamWriter(path)
             Call New Xml.Serialization.XmlSerializer(GetType(T)).Serialize(w, value)

@@ -28,10 +28,7 @@ Public Class UTLive_ConfigTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Registry.CurrentUser.DeleteSubKeyTree(FsxKey, False)
         Registry.CurrentUser.DeleteSubKeyTree(SteamKey, False)
-        If engine IsNot Nothing Then engine.simClock.stopClock()
-        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
-        TestData.ResetSingleton(GetType(UI.settings_information))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
+        DataFolder.Release(engine)
     End Sub
 
     Private Shared Sub SetField(vm As Object, name As String, value As Object)
@@ -71,8 +68,7 @@ Public Class UTLive_ConfigTests
         End Using
         info.fallbacks.Add(New utlGlobal.fallback_information With {.code = "B738", .fallback = New List(Of String) From {"B737"}})
         DataFolder.WriteInformation(folder, info)
-        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
-        engine = utlSimulator.utlSimulator.GetSingleton(folder, False)
+        engine = DataFolder.LoadEngine(folder)
         Return engine
     End Function
 

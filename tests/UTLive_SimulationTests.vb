@@ -18,17 +18,12 @@ Public Class UTLive_SimulationTests
     Private Function Load(Optional settings As UI.settings_information = Nothing) As UTLive.SB_ViewModel
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", appData)
         Dim folder = DataFolder.Write(appData, settings)
-        TestData.ResetSingleton(GetType(UI.settings_information))
-        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
-        engine = utlSimulator.utlSimulator.GetSingleton(folder, False)
+        engine = DataFolder.LoadEngine(folder)
         Return New UTLive.SB_ViewModel(folder, New UI.language_settings)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If engine IsNot Nothing Then engine.simClock.stopClock()
-        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
-        TestData.ResetSingleton(GetType(UI.settings_information))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
+        DataFolder.Release(engine)
     End Sub
 
     ''' <summary>

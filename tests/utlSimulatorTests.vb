@@ -21,17 +21,12 @@ Public Class utlSimulatorTests
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", appData)
         Dim folder = DataFolder.Write(appData, settings)
         If extra IsNot Nothing Then extra(folder)
-        TestData.ResetSingleton(GetType(UI.settings_information))
-        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
-        engine = utlSimulator.utlSimulator.GetSingleton(folder, False)
+        engine = DataFolder.LoadEngine(folder)
         Return engine
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If engine IsNot Nothing Then engine.simClock.stopClock()
-        TestData.ResetSingleton(GetType(utlSimulator.utlSimulator))
-        TestData.ResetSingleton(GetType(UI.settings_information))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
+        DataFolder.Release(engine)
     End Sub
 
     Private Shared Function Nums(list As IEnumerable(Of simFlight)) As List(Of Integer)
