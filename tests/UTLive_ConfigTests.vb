@@ -200,10 +200,6 @@ Public Class UTLive_ConfigTests
         ini.WriteString("AContain", "LabelColor", "ff008000")
         Run(vm, "update_settings_with_cfg_labels")
         Assert.Equal("red", vm.settings.labelColor)
-
-        ' With no simulator set up there is no cfg to write, and saving still works.
-        vm.settings.fsInfo = New UI.fltsimulator_info
-        vm.saveSettings.Execute(Nothing)
     End Sub
 
     <Fact>

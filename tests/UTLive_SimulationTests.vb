@@ -15,9 +15,9 @@ Public Class UTLive_SimulationTests
     Private ReadOnly appData As String = TestData.NewFolder()
     Private engine As utlSimulator.utlSimulator
 
-    Private Function Load(Optional settings As UI.settings_information = Nothing) As UTLive.SB_ViewModel
+    Private Function Load() As UTLive.SB_ViewModel
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", appData)
-        Dim folder = DataFolder.Write(appData, settings)
+        Dim folder = DataFolder.Write(appData)
         engine = DataFolder.LoadEngine(folder)
         Return New UTLive.SB_ViewModel(folder, New UI.language_settings)
     End Function
@@ -74,17 +74,6 @@ Public Class UTLive_SimulationTests
         sb.settings.SetupBoardType = StatusBoardType.arrivals
         Assert.Equal(StatusBoardType.arrival, sb.boardType)
         Assert.Equal(StatusBoardType.arrival, engine.boardType)
-    End Sub
-
-    <Fact>
-    Public Sub SavedBoardIsHandedToTheEngineAtStart()
-        Dim saved As New UI.settings_information With {.doWeatherDelay = False, .SetupBoardType = StatusBoardType.arrivals,
-            .selectedAirport = DataFolder.Airport("KBBB", "USA", 40.5, -73.0),
-            .connectivityAddress = "http://127.0.0.1:9/", .metarAddress = "http://127.0.0.1:9/metars.xml.gz"}
-        Dim sb = Load(saved)
-        Assert.Equal("KBBB", engine.boardAirport.icao)
-        Assert.Equal(StatusBoardType.arrival, engine.boardType)
-        Assert.Equal("KBBB", sb.searchAirports.Single.icao)
     End Sub
 
     <Fact>

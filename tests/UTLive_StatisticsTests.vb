@@ -29,12 +29,12 @@ Public Class UTLive_StatisticsTests
 
     ''' <summary>
     ''' ApplicationData points at a new folder; the country outlines are written there in the
-    ''' layout load_country_polygon_data reads, unless withPolygons is False.
+    ''' layout load_country_polygon_data reads.
     ''' </summary>
-    Private Function MakeViewModel(withPolygons As Boolean) As UTLive.Stats_ViewModel
+    Private Function MakeViewModel() As UTLive.Stats_ViewModel
         Dim appData = TestData.NewFolder()
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", appData)
-        If withPolygons Then WritePolygons(IO.Path.Combine(appData, "VelmeVik", "utLive", "Data"))
+        WritePolygons(IO.Path.Combine(appData, "VelmeVik", "utLive", "Data"))
 
         Dim sched As New schedule_information
         For Each line In scheduleLines
@@ -71,9 +71,8 @@ Public Class UTLive_StatisticsTests
     End Sub
 
     <Fact>
-    Public Sub HourlyCountsWholeWorldWithoutPolygonFile()
-        Dim vm = MakeViewModel(False)
-        Assert.Empty(vm.country_poly)
+    Public Sub HourlyCountsWholeWorld()
+        Dim vm = MakeViewModel()
         Assert.Equal("XXX", vm.selectedCountry.Code)
 
         vm.SelectGraphMode(GraphType.hourly, MakeInfo())
@@ -102,7 +101,7 @@ Public Class UTLive_StatisticsTests
 
     <Fact>
     Public Sub DailyThenWeeklyCountsAndWorldShare()
-        Dim vm = MakeViewModel(False)
+        Dim vm = MakeViewModel()
         Dim info = MakeInfo()
 
         vm.SelectGraphMode(GraphType.daily, info)
@@ -125,7 +124,7 @@ Public Class UTLive_StatisticsTests
 
     <Fact>
     Public Sub ClickedCountryShowsItsFiguresAndAirports()
-        Dim vm = MakeViewModel(True)
+        Dim vm = MakeViewModel()
         Assert.Equal(2, vm.country_poly.Count)
 
         vm.SelectCountry(New SelectedCountryData With {.Code = "AAA"}, MapType.Country, DataType.Countries, MakeInfo())
@@ -154,7 +153,7 @@ Public Class UTLive_StatisticsTests
 
     <Fact>
     Public Sub ClickedAirportShowsItsRoutesAndHourlyCounts()
-        Dim vm = MakeViewModel(False)
+        Dim vm = MakeViewModel()
         Dim info = MakeInfo()
         vm.SelectGraphMode(GraphType.hourly, info)
 
@@ -179,7 +178,7 @@ Public Class UTLive_StatisticsTests
 
     <Fact>
     Public Sub ChosenAirlineShowsItsRoutesAndCounts()
-        Dim vm = MakeViewModel(False)
+        Dim vm = MakeViewModel()
         Dim info = MakeInfo()
         vm.SelectGraphMode(GraphType.daily, info)
         Dim item = vm.stats.AirlineList.First(Function(a) a.cCode = "XA" AndAlso a.oCode = "XA")

@@ -505,9 +505,8 @@ Public Class FVmap_ViewModel
         curFilename = curFolder & "\Data\Borders.utd"
 
         ' The file layout is an Int32 count followed by records parsed by border_information. A
-        ' missing file gives no borders. Read errors inside the Try are swallowed, and the records
-        ' read so far are returned.
-        If Not System.IO.File.Exists(curFilename) Then Return borderList
+        ' missing file throws here, outside the Try. Read errors inside the Try are swallowed, and
+        ' the records read so far are returned.
         Dim curReader As New System.IO.BinaryReader(System.IO.File.Open(curFilename, System.IO.FileMode.Open, System.IO.FileAccess.Read))
         Try
             curReader.BaseStream.Seek(0, System.IO.SeekOrigin.Begin)
@@ -566,10 +565,9 @@ Public Class FVmap_ViewModel
 
         For Each curApt As String In uniqueAptList
 
-            ' A departure code missing from sim.info.airports is left off the map (the engine
-            ' cancels such flights).
-            Dim foundApt As fltinfo.airport_information = Find_AirportByICAO(sim.info.airports, curApt)
-            If foundApt IsNot Nothing Then curAptList.Add(foundApt.Clone)
+            ' Every departure code must exist in sim.info.airports, because Clone is called on the
+            ' result with no Nothing check.
+            curAptList.Add(Find_AirportByICAO(sim.info.airports, curApt).Clone)
 
         Next
 

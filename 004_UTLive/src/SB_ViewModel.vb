@@ -22,10 +22,6 @@ Public Class SB_ViewModel
             searchAirports.Clear
             searchAirports.Add(settings.selectedAirport)
         End If
-        ' The saved board (departures / arrivals, airport) is handed on to the engine, as a change
-        ' of either setting would be.
-        boardType = settings.SetupBoardType
-        If settings.selectedAirport IsNot Nothing Then sim.boardAirport = settings.selectedAirport
 
         Initialize_Commands
     End Sub

@@ -79,8 +79,6 @@ Partial Public Class Stats_ViewModel
 
         base = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
         filePath = base & "\Data\polygonMap.utd"
-        ' Without the file the map has no countries; the statistics still work.
-        If Not File.Exists(filePath) Then Exit Sub
 
         Dim reader As New FileStream(filePath, FileMode.Open, FileAccess.Read)
         Dim binReader As New BinaryReader(reader)

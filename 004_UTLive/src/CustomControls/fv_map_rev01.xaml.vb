@@ -531,7 +531,7 @@ Namespace CustomControls
             End If
 
             ' Tiles are named zoom_row_column.png. A missing tile is replaced with blank.png, so
-            ' gaps in the imagery still take up their space; without blank.png the gap stays empty.
+            ' gaps in the imagery still take up their space.
             Dim thePic As String = fv.productPath & "\Imagery\Maps\" & fv.map.zoom.ToString & "_" & y.ToString & "_" & x.ToString & ".png"
             Dim blankPic As String = fv.productPath & "\Imagery\Maps\blank.png"
 
@@ -541,11 +541,9 @@ Namespace CustomControls
             If IO.File.Exists(thePic) Then
                 theURI = New Uri(thePic, UriKind.Absolute)
                 useImageSource = New BitmapImage(theURI)
-            ElseIf IO.File.Exists(blankPic) Then
+            Else
                 theURI = New Uri(blankPic, UriKind.Absolute)
                 useImageSource = New BitmapImage(theURI)
-            Else
-                Return
             End If
 
             Dim useRect As New Rect(curX, curY, usePixels, useSize)
