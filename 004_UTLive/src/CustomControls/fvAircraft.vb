@@ -197,6 +197,9 @@ Public Class fvAircraft
             ' zoom changes. _prevZoom starts at -1 so that the first draw always builds them.
             If _prevZoom <> zoom Then reset_aircraft_geometry()
 
+            ' A selection the view model has dropped (reset) is dropped here too.
+            If fv.map.selectedSimFlight Is Nothing Then _selectedID = String.Empty
+
             ' Child order sets the drawing order: route and waypoints go first so aircraft cover
             ' them, and the centre crosshair is added last so it stays on top.
             If _selectedID <> String.Empty Then
