@@ -294,7 +294,12 @@ Public Class UTLive_ConfigTests
         vm.saveRule.Execute(vm.tailAirline)
         Assert.False(vm.saveRule.CanExecute(Nothing))
 
+        ' A second save on the same airline writes its rules again.
+        vm.tailAirline.rules(2) = "5"
+        vm.saveRule.Execute(vm.tailAirline)
+        Assert.Equal(5, sim.info.airlines.Single(Function(a) a.code = "AAL").rules.Count)
+
         sim.simClock.stopClock()
-        Assert.Equal({"N", "7", "0-9", "A-Z", "A-Z"}, LoadEngine(product).info.airlines.Single(Function(a) a.code = "AAL").rules)
+        Assert.Equal({"N", "7", "5", "A-Z", "A-Z"}, LoadEngine(product).info.airlines.Single(Function(a) a.code = "AAL").rules)
     End Sub
 End Class

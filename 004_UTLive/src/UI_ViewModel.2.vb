@@ -302,7 +302,7 @@ Partial Public Class UI_ViewModel
                 ' non-null.
                 If airline.code = tailAirline.code Then
                     airline.rules.Clear()
-                    airline.rules = tailAirline.rules
+                    airline.rules.AddRange(tailAirline.rules)
                     Exit For
                 End If
             Next
