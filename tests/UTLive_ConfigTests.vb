@@ -167,6 +167,7 @@ Public Class UTLive_ConfigTests
         Dim cfg = IO.Path.Combine(Folder(appData, "p3d4"), "prepar3d.cfg")
         IO.File.WriteAllLines(cfg, {"[Display]", "Fullscreen=0"})
         Dim vm = ViewModel(product)
+        vm.labelDelay = Enumerable.Range(1, 5).Select(Function(i) New UI.label_time_information With {.val = i}).ToList
         vm.settings.p3d4_info.cfgPath = cfg
         vm.settings.fsInfo = vm.settings.p3d4_info
         With vm.settings.labelSelect
@@ -175,7 +176,7 @@ Public Class UTLive_ConfigTests
             .plan = False
         End With
         vm.settings.labelColor = "green"
-        vm.settings.labelDelay.val = 3
+        vm.settings.labelDelay = vm.labelDelay(2)
 
         vm.saveSettings.Execute(Nothing)
 
@@ -197,6 +198,8 @@ Public Class UTLive_ConfigTests
         Assert.False(vm.settings.labelSelect.plan)
         Assert.Equal("green", vm.settings.labelColor)
         Assert.Equal(4, vm.settings.labelDelay.val)
+        ' The delay combo's items keep their values.
+        Assert.Equal({1, 2, 3, 4, 5}, vm.labelDelay.Select(Function(d) d.val))
         ini.WriteString("AContain", "LabelColor", "ff008000")
         Run(vm, "update_settings_with_cfg_labels")
         Assert.Equal("red", vm.settings.labelColor)

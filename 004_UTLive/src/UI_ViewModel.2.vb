@@ -450,6 +450,7 @@ Partial Public Class UI_ViewModel
 
                                                            If doMessage Then
                                                                update_settings_with_cfg_labels() 'Update settings with config labels
+                                                               select_label_items() 'The label combos show the labels read
                                                                update_repaints_for_missing() 'Update repaints to remove any missing assigned in new sim version
 
                                                                infoMessage = curLang.status_modify & vbCrLf & settings.fsInfo.desc
@@ -482,6 +483,7 @@ Partial Public Class UI_ViewModel
 
             If doMessage Then
                 update_settings_with_cfg_labels() 'Update settings with config labels
+                select_label_items() 'The label combos show the labels read
                 update_repaints_for_missing() 'Update repaints to remove any missing assigned in new sim version
 
                 infoMessage = curLang.status_modify & vbCrLf & settings.fsInfo.desc

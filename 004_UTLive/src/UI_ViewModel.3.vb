@@ -778,7 +778,9 @@ Partial Public Class UI_ViewModel
         If delayVal <> String.Empty Then
             ' The delay is read in milliseconds and divided by 1000 with integer division. For
             ' example, 2500 gives 2, so 2 seconds, and 500 gives 0, which falls to the 5
-            ' second default. A value that is not a number makes Integer.Parse throw.
+            ' second default. A value that is not a number makes Integer.Parse throw. It is
+            ' written into a new object, not into the delay combo's item.
+            settings.labelDelay = New DataContainers.UI.label_time_information
             Select Case Integer.Parse(delayVal) \ 1000
                 Case 1
                     settings.labelDelay.val = 1

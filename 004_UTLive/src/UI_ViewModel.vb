@@ -180,6 +180,15 @@ Partial Public Class UI_ViewModel
         labelDelay.Add(New label_time_information With {.val = 4, .desc = "4 " & curLang.config_fltsim_label_second})
         labelDelay.Add(New label_time_information With {.val = 5, .desc = "5 " & curLang.config_fltsim_label_second})
 
+        select_label_items()
+
+        OnPropertyChanged("labelColor")
+        OnPropertyChanged("labelDelay")
+    End Sub
+    ''' <summary>
+    ''' The combos show the list items that match settings.labelColor and settings.labelDelay.
+    ''' </summary>
+    Private Sub select_label_items()
         ' Matching ignores case and surrounding spaces, and the setting is rewritten to the list's
         ' spelling. If nothing matches, the setting stays as it is and selectedColor is not
         ' changed.
@@ -198,9 +207,6 @@ Partial Public Class UI_ViewModel
                 Exit For
             End If
         Next
-
-        OnPropertyChanged("labelColor")
-        OnPropertyChanged("labelDelay")
     End Sub
     Private Sub settings_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
         ' Names are lower-cased and trimmed before matching, so every Case label must be written
