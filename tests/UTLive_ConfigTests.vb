@@ -119,6 +119,8 @@ Public Class UTLive_ConfigTests
         Dim fsx = FsxInstall()
         Registry.CurrentUser.CreateSubKey(FsxKey).SetValue("AppPath", fsx)
         Dim vm = ViewModel(product)
+        Dim changed As New List(Of String)
+        AddHandler vm.settings.PropertyChanged, Sub(s, e) changed.Add(e.PropertyName)
 
         vm.validate_fs_installations()
         vm.count_aircraft_installed_sims()
@@ -136,9 +138,35 @@ Public Class UTLive_ConfigTests
         Assert.Equal((product & "\utLive Aircraft").Replace("/", "\"), New FltSim.IniFile(cfg).GetString("Main", "SimObjectPaths.1", ""))
         Assert.Equal({"Microsoft® FSX"}, vm.simulatorList.Select(Function(s) s.desc))
         Assert.Equal("Microsoft® FSX", vm.settings.fsInfo.desc)
+        ' Only the choice of the simulator found (not the save after the search) starts loading one.
+        Assert.Equal(1, changed.Where(Function(n) n = "fsInfo").Count)
         ' The search saved what it found.
         TestData.ResetSingleton(GetType(UI.settings_information))
         Assert.Equal(fsx, UI.settings_information.GetSingleton(product).fsx_info.path)
+    End Sub
+
+    <Fact>
+    Public Sub HandChosenFolderAndCfgAreSavedAndKeptAtTheNextStart()
+        Dim product = Folder(appData, "VelmeVik", "utLive")
+        Dim fsx = FsxInstall()
+        Dim cfg = Folder(appData, "elsewhere") & "\fsx.cfg"
+        IO.File.Copy(IO.Path.Combine(appData, "Microsoft", "FSX", "fsx.cfg"), cfg)
+        Dim vm = ViewModel(product)
+        SetField(vm, "_prevSettings", vm.settings.Clone)
+
+        ' install_fsx: the main folder, then the cfg folder.
+        vm.setSimulatorInformation.Execute(New UI.fltsimulator_info With {.desc = "Microsoft® FSX", .path = fsx & "\", .fsType = fltsim_type.fsx})
+        Assert.True(vm.saveSettings.CanExecute(Nothing))
+        vm.settings.fsx_info.objPath = cfg
+        vm.settings.fsx_info.cfgPath = cfg
+        vm.build_available_simulators()
+        vm.saveSettings.Execute(Nothing)
+
+        TestData.ResetSingleton(GetType(UI.settings_information))
+        Dim restarted = ViewModel(product)
+        restarted.validate_fs_installations()
+        Assert.Equal(fsx & "\", restarted.settings.fsx_info.path)
+        Assert.Equal(cfg, restarted.settings.fsx_info.cfgPath)
     End Sub
 
     <Fact>

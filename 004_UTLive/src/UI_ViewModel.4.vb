@@ -566,6 +566,9 @@ Partial Public Class UI_ViewModel
 
         cfg_path = clean_path_of_null(cfg_path)
         obj_path = clean_path_of_null(obj_path)
+        ' A cfg chosen by hand elsewhere (install_fsx) is kept while it is there.
+        If My.Computer.FileSystem.FileExists(info.cfgPath) Then cfg_path = Left(info.cfgPath, InStrRev(info.cfgPath, "\"))
+        If My.Computer.FileSystem.FileExists(info.objPath) Then obj_path = Left(info.objPath, InStrRev(info.objPath, "\"))
 
         ' If the ssim.cfg file can't be found it may not be recognized as a valid installation.
         If info.path <> String.Empty Then
@@ -583,7 +586,7 @@ Partial Public Class UI_ViewModel
             End If
 
             ' cfgPath and objPath are set together or cleared together. Both point to fsx.cfg in
-            ' the user's AppData FSX folder.
+            ' the user's AppData FSX folder, unless one was chosen by hand.
             If is_file_path_valid(cfg_path, cfg_name) Then
                 If is_file_path_valid(obj_path, obj_name) Then
                     info.cfgPath = cfg_path & cfg_name

@@ -605,6 +605,9 @@ Partial Public Class UI_ViewModel
 
         cf = clean_path_of_null(cf)
         [of] = clean_path_of_null([of])
+        ' A cfg chosen by hand elsewhere (install_fsx, install_p3d3, install_p3d4) is kept while it is there.
+        If My.Computer.FileSystem.FileExists(info.cfgPath) Then cf = Left(info.cfgPath, InStrRev(info.cfgPath, "\"))
+        If My.Computer.FileSystem.FileExists(info.objPath) Then [of] = Left(info.objPath, InStrRev(info.objPath, "\"))
 
         If info.path <> String.Empty Then
             'now check for cfg existance
@@ -669,6 +672,9 @@ Partial Public Class UI_ViewModel
 
         cf = clean_path_of_null(cf)
         [of] = clean_path_of_null([of])
+        ' A cfg chosen by hand elsewhere (install_fsx, install_p3d3, install_p3d4) is kept while it is there.
+        If My.Computer.FileSystem.FileExists(info.cfgPath) Then cf = Left(info.cfgPath, InStrRev(info.cfgPath, "\"))
+        If My.Computer.FileSystem.FileExists(info.objPath) Then [of] = Left(info.objPath, InStrRev(info.objPath, "\"))
 
         If info.path <> String.Empty Then
             'now check for cfg existance

@@ -790,7 +790,7 @@ Namespace UI
             theWriter.Close()
         End Sub
 
-        Private Sub remove_null_characters(ByRef info As fltsimulator_info)
+        Private Sub remove_null_characters(ByVal info As fltsimulator_info)
             ' info.path must not be Nothing here.
             Dim originalPath As String = info.path.Trim
             ' An empty path, or one made only of whitespace, is left as it is.
@@ -842,14 +842,13 @@ Namespace UI
                 .use24Hour = Me.use24Hour
                 .simKeystrokes = CType(Me.simKeystrokes.Clone, simulator_keystrokes)
                 .simSettings = CType(Me.simSettings.Clone, simulator_settings)
-                ' The simulator info objects, labelDelay and simInfo are assigned by reference.
-                ' The clone and the original share them, so a path change made on either one,
-                ' including the cleaning done by save_settings, shows on both.
-                .fsx_info = Me.fsx_info
-                .p3d2_info = Me.p3d2_info
-                .p3d3_info = Me.p3d3_info
-                .p3d4_info = Me.p3d4_info
-                .steam_info = Me.steam_info
+                ' The simulator info objects are cloned, so a path chosen on the original
+                ' differs from the copy. labelDelay and simInfo are assigned by reference.
+                .fsx_info = CType(Me.fsx_info.Clone, fltsimulator_info)
+                .p3d2_info = CType(Me.p3d2_info.Clone, fltsimulator_info)
+                .p3d3_info = CType(Me.p3d3_info.Clone, fltsimulator_info)
+                .p3d4_info = CType(Me.p3d4_info.Clone, fltsimulator_info)
+                .steam_info = CType(Me.steam_info.Clone, fltsimulator_info)
                 .contrails = Me.contrails
                 .densityAirlines = Me.densityAirlines
                 .densityGenAv = Me.densityGenAv
