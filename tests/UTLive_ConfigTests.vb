@@ -140,6 +140,10 @@ Public Class UTLive_ConfigTests
         Assert.Equal("Microsoft® FSX", vm.settings.fsInfo.desc)
         ' Only the choice of the simulator found (not the save after the search) starts loading one.
         Assert.Equal(1, changed.Where(Function(n) n = "fsInfo").Count)
+        ' The texts, taken again when the simulator changes, name it and break their lines.
+        vm.curLang = New UI.language_settings
+        vm.displayHelp.Execute("help_dash_fs")
+        Assert.StartsWith("Dashboard Microsoft® FSX Settings" & vbCrLf & vbCrLf & "An overview", vm.helpText)
         ' The search saved what it found.
         TestData.ResetSingleton(GetType(UI.settings_information))
         Assert.Equal(fsx, UI.settings_information.GetSingleton(product).fsx_info.path)

@@ -41,4 +41,16 @@ Public Module Languages
         Return If(choice, langs.First)
     End Function
 
+    ''' <summary>
+    ''' A copy of the language as it is shown: in every text {lf} becomes a line break, {fs} the
+    ''' active simulator's name and {title} the program's title.
+    ''' </summary>
+    Public Function shown_texts(lang As language_settings, fsName As String) As language_settings
+        Dim shown = CType(lang.Clone, language_settings)
+        For Each p In GetType(language_settings).GetProperties.Where(Function(x) Not x.IsDefined(GetType(XmlIgnoreAttribute), False) AndAlso x.PropertyType Is GetType(String))
+            p.SetValue(shown, CStr(p.GetValue(lang)).Replace("{lf}", vbCrLf).Replace("{fs}", fsName).Replace("{title}", "utLive"))
+        Next
+        Return shown
+    End Function
+
 End Module

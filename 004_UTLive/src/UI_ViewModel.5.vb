@@ -386,7 +386,7 @@ Partial Public Class UI_ViewModel
             Return _curLang
         End Get
         Set(ByVal value As UI.language_settings)
-            _curLang = value
+            _curLang = shown_texts(value, settings.fsInfo.desc)
             OnPropertyChanged("curLang")
             ' The dashboard texts come from curLang.
             refresh_dashboard()

@@ -213,7 +213,10 @@ Partial Public Class UI_ViewModel
         ' in lower case.
         Select Case e.PropertyName.ToLower.Trim
             Case "siminfo" : execute_setSimulatorSelection()
-            Case "fsinfo" : execute_setActiveSimulator(Nothing)
+            Case "fsinfo"
+                ' The texts name the active simulator.
+                curLang = selectedLanguage
+                execute_setActiveSimulator(Nothing)
             ' sim can be Nothing if the constructor failed before assigning it.
             Case "use24hour" : If Not sim Is Nothing Then sim.setUse24(settings.use24Hour)
             ' labelDelay.val is in seconds; for example, 3 becomes a 3000 ms interval.
