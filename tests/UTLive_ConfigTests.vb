@@ -119,6 +119,8 @@ Public Class UTLive_ConfigTests
         Dim fsx = FsxInstall()
         Registry.CurrentUser.CreateSubKey(FsxKey).SetValue("AppPath", fsx)
         Dim vm = ViewModel(product)
+        Dim changed As New List(Of String)
+        AddHandler vm.settings.PropertyChanged, Sub(s, e) changed.Add(e.PropertyName)
 
         vm.validate_fs_installations()
         vm.count_aircraft_installed_sims()
@@ -136,9 +138,39 @@ Public Class UTLive_ConfigTests
         Assert.Equal((product & "\utLive Aircraft").Replace("/", "\"), New FltSim.IniFile(cfg).GetString("Main", "SimObjectPaths.1", ""))
         Assert.Equal({"Microsoft® FSX"}, vm.simulatorList.Select(Function(s) s.desc))
         Assert.Equal("Microsoft® FSX", vm.settings.fsInfo.desc)
+        ' Only the choice of the simulator found (not the save after the search) starts loading one.
+        Assert.Equal(1, changed.Where(Function(n) n = "fsInfo").Count)
+        ' The texts, taken again when the simulator changes, name it and break their lines.
+        vm.curLang = New UI.language_settings
+        vm.displayHelp.Execute("help_dash_fs")
+        Assert.StartsWith("Dashboard Microsoft® FSX Settings" & vbCrLf & vbCrLf & "An overview", vm.helpText)
         ' The search saved what it found.
         TestData.ResetSingleton(GetType(UI.settings_information))
         Assert.Equal(fsx, UI.settings_information.GetSingleton(product).fsx_info.path)
+    End Sub
+
+    <Fact>
+    Public Sub HandChosenFolderAndCfgAreSavedAndKeptAtTheNextStart()
+        Dim product = Folder(appData, "VelmeVik", "utLive")
+        Dim fsx = FsxInstall()
+        Dim cfg = Folder(appData, "elsewhere") & "\fsx.cfg"
+        IO.File.Copy(IO.Path.Combine(appData, "Microsoft", "FSX", "fsx.cfg"), cfg)
+        Dim vm = ViewModel(product)
+        SetField(vm, "_prevSettings", vm.settings.Clone)
+
+        ' install_fsx: the main folder, then the cfg folder.
+        vm.setSimulatorInformation.Execute(New UI.fltsimulator_info With {.desc = "Microsoft® FSX", .path = fsx & "\", .fsType = fltsim_type.fsx})
+        Assert.True(vm.saveSettings.CanExecute(Nothing))
+        vm.settings.fsx_info.objPath = cfg
+        vm.settings.fsx_info.cfgPath = cfg
+        vm.build_available_simulators()
+        vm.saveSettings.Execute(Nothing)
+
+        TestData.ResetSingleton(GetType(UI.settings_information))
+        Dim restarted = ViewModel(product)
+        restarted.validate_fs_installations()
+        Assert.Equal(fsx & "\", restarted.settings.fsx_info.path)
+        Assert.Equal(cfg, restarted.settings.fsx_info.cfgPath)
     End Sub
 
     <Fact>
@@ -167,6 +199,7 @@ Public Class UTLive_ConfigTests
         Dim cfg = IO.Path.Combine(Folder(appData, "p3d4"), "prepar3d.cfg")
         IO.File.WriteAllLines(cfg, {"[Display]", "Fullscreen=0"})
         Dim vm = ViewModel(product)
+        vm.labelDelay = Enumerable.Range(1, 5).Select(Function(i) New UI.label_time_information With {.val = i}).ToList
         vm.settings.p3d4_info.cfgPath = cfg
         vm.settings.fsInfo = vm.settings.p3d4_info
         With vm.settings.labelSelect
@@ -175,7 +208,7 @@ Public Class UTLive_ConfigTests
             .plan = False
         End With
         vm.settings.labelColor = "green"
-        vm.settings.labelDelay.val = 3
+        vm.settings.labelDelay = vm.labelDelay(2)
 
         vm.saveSettings.Execute(Nothing)
 
@@ -197,6 +230,8 @@ Public Class UTLive_ConfigTests
         Assert.False(vm.settings.labelSelect.plan)
         Assert.Equal("green", vm.settings.labelColor)
         Assert.Equal(4, vm.settings.labelDelay.val)
+        ' The delay combo's items keep their values.
+        Assert.Equal({1, 2, 3, 4, 5}, vm.labelDelay.Select(Function(d) d.val))
         ini.WriteString("AContain", "LabelColor", "ff008000")
         Run(vm, "update_settings_with_cfg_labels")
         Assert.Equal("red", vm.settings.labelColor)
@@ -290,7 +325,12 @@ Public Class UTLive_ConfigTests
         vm.saveRule.Execute(vm.tailAirline)
         Assert.False(vm.saveRule.CanExecute(Nothing))
 
+        ' A second save on the same airline writes its rules again.
+        vm.tailAirline.rules(2) = "5"
+        vm.saveRule.Execute(vm.tailAirline)
+        Assert.Equal(5, sim.info.airlines.Single(Function(a) a.code = "AAL").rules.Count)
+
         sim.simClock.stopClock()
-        Assert.Equal({"N", "7", "0-9", "A-Z", "A-Z"}, LoadEngine(product).info.airlines.Single(Function(a) a.code = "AAL").rules)
+        Assert.Equal({"N", "7", "5", "A-Z", "A-Z"}, LoadEngine(product).info.airlines.Single(Function(a) a.code = "AAL").rules)
     End Sub
 End Class

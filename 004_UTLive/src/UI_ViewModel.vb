@@ -180,6 +180,15 @@ Partial Public Class UI_ViewModel
         labelDelay.Add(New label_time_information With {.val = 4, .desc = "4 " & curLang.config_fltsim_label_second})
         labelDelay.Add(New label_time_information With {.val = 5, .desc = "5 " & curLang.config_fltsim_label_second})
 
+        select_label_items()
+
+        OnPropertyChanged("labelColor")
+        OnPropertyChanged("labelDelay")
+    End Sub
+    ''' <summary>
+    ''' The combos show the list items that match settings.labelColor and settings.labelDelay.
+    ''' </summary>
+    Private Sub select_label_items()
         ' Matching ignores case and surrounding spaces, and the setting is rewritten to the list's
         ' spelling. If nothing matches, the setting stays as it is and selectedColor is not
         ' changed.
@@ -198,16 +207,16 @@ Partial Public Class UI_ViewModel
                 Exit For
             End If
         Next
-
-        OnPropertyChanged("labelColor")
-        OnPropertyChanged("labelDelay")
     End Sub
     Private Sub settings_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
         ' Names are lower-cased and trimmed before matching, so every Case label must be written
         ' in lower case.
         Select Case e.PropertyName.ToLower.Trim
             Case "siminfo" : execute_setSimulatorSelection()
-            Case "fsinfo" : execute_setActiveSimulator(Nothing)
+            Case "fsinfo"
+                ' The texts name the active simulator.
+                curLang = selectedLanguage
+                execute_setActiveSimulator(Nothing)
             ' sim can be Nothing if the constructor failed before assigning it.
             Case "use24hour" : If Not sim Is Nothing Then sim.setUse24(settings.use24Hour)
             ' labelDelay.val is in seconds; for example, 3 becomes a 3000 ms interval.
