@@ -20,6 +20,13 @@ Public Class UtlActiveSimulatorTests
         DataFolder.Leg("AAA", "AAA", 201, "B738", "XBBB", "XA", 600, "XAAA", "XA", 740, 2),
         DataFolder.Leg("AAA", "AAA", 202, "B738", "XAAA", "XA", 800, "XBBB", "XA", 940, 2)}
 
+    ' Aircraft 7 leaves XBBB at 23:50 on the last day, lands at XAAA at 00:50 and leaves again at
+    ' 03:20; aircraft 8 has a leg of more than a day across the week's end and cannot be flown.
+    Private Shared ReadOnly WeekEndLegs As String() = {
+        DataFolder.Leg("AAA", "AAA", 701, "B738", "XBBB", "XA", 10030, "XAAA", "XA", 50, 7),
+        DataFolder.Leg("AAA", "AAA", 702, "B738", "XAAA", "XA", 200, "XBBB", "XA", 290, 7),
+        DataFolder.Leg("AAA", "AAA", 801, "B738", "XAAA", "XA", 9000, "XBBB", "XA", 1000, 8)}
+
     Private Shared Function NewEngine(Optional extraLegs As IEnumerable(Of String) = Nothing,
                                       Optional extraAirports As IEnumerable(Of airport_information) = Nothing,
                                       Optional configure As Action(Of UI.settings_information) = Nothing,
@@ -231,7 +238,7 @@ Public Class UtlActiveSimulatorTests
 
     <Fact>
     Public Sub StatusBoardListsTheUsersAirportUntilClosed()
-        Dim sim = NewEngine()
+        Dim sim = NewEngine(extraLegs:=WeekEndLegs.Take(2))
         Dim boards As New List(Of Tuple(Of List(Of simulation.sb_fs_flight), List(Of simulation.sb_fs_flight)))
         AddHandler sim.fs_boardUpdated, Sub(d, a) boards.Add(Tuple.Create(d.ToList, a.ToList))
         sim.fs_start_simulator(0, 12, 0, 0)
@@ -256,6 +263,13 @@ Public Class UtlActiveSimulatorTests
         sim.fs_close_statusboard()
         Tick(sim, 0, 12, 0, 4, 3)
         Assert.Equal(4, boards.Count)
+
+        ' At 23:30 on the last day the board runs on past the week's end: aircraft 7 lands at
+        ' 00:50 and leaves again at 03:20.
+        sim.fs_start_simulator(6, 23, 30, 0)
+        sim.fs_initiate_statusboard()
+        Assert.Equal({702}, boards.Last.Item1.Select(Function(f) f.fltNum))
+        Assert.Equal({701}, boards.Last.Item2.Select(Function(f) f.fltNum))
     End Sub
 
     <Fact>
@@ -289,12 +303,7 @@ Public Class UtlActiveSimulatorTests
 
     <Fact>
     Public Sub LegsAcrossTheEndOfTheWeekWrapAndTooLongLegsDropOnlyTheirAircraft()
-        ' Aircraft 7 left XBBB at 23:50 on the last day and lands at XAAA at 00:50; aircraft 8 has a
-        ' leg of more than a day across the week's end and cannot be flown.
-        Dim sim = NewEngine(extraLegs:={
-            DataFolder.Leg("AAA", "AAA", 701, "B738", "XBBB", "XA", 10030, "XAAA", "XA", 50, 7),
-            DataFolder.Leg("AAA", "AAA", 702, "B738", "XAAA", "XA", 200, "XBBB", "XA", 290, 7),
-            DataFolder.Leg("AAA", "AAA", 801, "B738", "XAAA", "XA", 9000, "XBBB", "XA", 1000, 8)})
+        Dim sim = NewEngine(extraLegs:=WeekEndLegs)
         Assert.Null(sim.SimAircraftByID(8))
         Dim a7 = sim.SimAircraftByID(7)
         Assert.Equal({10035, 45}, {a7.times(1).zulu.takeoff, a7.times(1).zulu.land})

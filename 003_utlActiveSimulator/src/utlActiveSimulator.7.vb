@@ -744,8 +744,7 @@ Partial Public Class utlActiveSimulator
                 ' from schedule y blocks etc...) 
                 ' ==============================================================
                 aList_fsSched = sched.flight.Where(Function(fs) fs.dep.Trim = currentAirport.Trim).ToList
-                ' Only a lower bound on departure time applies here.
-                aList_fsSched = aList_fsSched.Where(Function(fs) fs.dZulu >= mod_zulu).ToList
+                aList_fsSched = aList_fsSched.Where(Function(fs) isTimeBetween(mod_zulu, mod_12_zulu, fs.dZulu)).ToList
                 aList_fsSched = limit_query_with_lists(aList_fsSched)
 
                 If (aList_fsSched.Count > 0) Then
@@ -765,8 +764,7 @@ Partial Public Class utlActiveSimulator
                 ' get all flights scheduled to arrive in the past hour within the next 6 hours
                 ' ==============================================================
                 aList_fsSchedArrivals = sched.flight.Where(Function(fs) fs.arr.Trim = currentAirport.Trim).ToList
-                ' Only an upper bound on arrival time applies here.
-                aList_fsSchedArrivals = aList_fsSchedArrivals.Where(Function(fs) fs.aZulu <= mod_12_zulu).ToList
+                aList_fsSchedArrivals = aList_fsSchedArrivals.Where(Function(fs) isTimeBetween(safe_ut_time(zulu - 60), mod_12_zulu, fs.aZulu)).ToList
                 aList_fsSchedArrivals = limit_query_with_lists(aList_fsSchedArrivals)
 
                 If (aList_fsSchedArrivals.Count > 0) Then
