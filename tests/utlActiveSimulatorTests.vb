@@ -37,10 +37,12 @@ Public Class UtlActiveSimulatorTests
         Dim tng = DataFolder.Airport("XTTT", "XA", 0, 0.25, maxRwyLen:=3000)
         tng.radioNavAid = True
         tng.parking.sml_ramp = 1
-        ' XAAA sends small general-aviation aircraft to XBBB.
+        ' XAAA sends small general-aviation aircraft to XBBB, whose clocks run three hours ahead.
         Dim home = DataFolder.Airport("XAAA", "XA", 0, 0)
         home.smlDestinations = "XBBB"
-        info.airports.AddRange({DataFolder.Airport("XBBB", "XA", 0, 3), home, tng})
+        Dim away = DataFolder.Airport("XBBB", "XA", 0, 3)
+        away.isoTZ = "Etc/GMT-3"
+        info.airports.AddRange({away, home, tng})
         If extraAirports IsNot Nothing Then info.airports.AddRange(extraAirports)
         info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z")})
         ' ZZZ has no tail-number rules.
@@ -129,6 +131,8 @@ Public Class UtlActiveSimulatorTests
         Assert.All(ga.flights, Sub(f) Assert.InRange(f.aZulu Mod 1440, 420, 1200))
         Assert.Equal(7, ga.flights.Where(Function(f) f.dep = "XAAA").Select(Function(f) f.dZulu \ 1440).Distinct.Count)
         Assert.Equal(ga.flights.Where(Function(f) f.dep = "XAAA").Count, ga.flights.Where(Function(f) f.dep = "XBBB").Count)
+        ' The schedule's GA legs, which the board shows, carry local times.
+        Assert.All(sim.sched.flight.Where(Function(f) f.acftID = 4), Sub(f) Assert.Equal({If(f.dep = "XBBB", 180, 0), If(f.arr = "XBBB", 180, 0)}, {f.dLocal - f.dZulu, f.aLocal - f.aZulu}))
     End Sub
 
     <Fact>

@@ -389,6 +389,7 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
         create_genav(acftNum, gaSchedule, 30, 1200, 420, 130, "sml", "GM0")
         create_genav(acftNum, gaSchedule, 45, 1200, 360, 200, "med", "GH0")
         create_genav(acftNum, gaSchedule, 60, 1320, 360, 400, "lrg", "BH0")
+        update_schedule_local_times(gaSchedule)
         Return gaSchedule
     End Function
 
@@ -550,8 +551,8 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
         Dim tzProvider As IDateTimeZoneProvider = DateTimeZoneProviders.Tzdb
         Dim newFlight As flight_schedule
         For Each entry As scheduleEntry In newFlights
-            ' By this point entry times have already been converted to zulu, so the zulu and local
-            ' fields both receive the zulu minute.
+            ' By this point entry times have already been converted to zulu; the local fields
+            ' receive the zulu minute until update_schedule_local_times sets them.
             newFlight = New flight_schedule With {.cCode = "XXX", .oCode = "XXX", .eCode = eCode, .fltnum = -1, .dep = entry.dep, .dep_iso = entry.dISO, .dZulu = entry.dTime, .dLocal = entry.dTime, .arr = entry.arr, .arr_iso = entry.aISO, .aZulu = entry.aTime, .aLocal = entry.aTime, .acftID = entry.acftNum}
             sched.Add(newFlight)
         Next
