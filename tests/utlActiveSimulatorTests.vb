@@ -44,7 +44,10 @@ Public Class UtlActiveSimulatorTests
         away.isoTZ = "Etc/GMT-3"
         info.airports.AddRange({away, home, tng})
         If extraAirports IsNot Nothing Then info.airports.AddRange(extraAirports)
-        info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z")})
+        ' BBB is an international carrier, the others domestic.
+        Dim intl = DataFolder.Airline("BBB", "XB", "B", "1-9", "A-Z")
+        intl.isDomestic = False
+        info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z"), intl})
         ' ZZZ has no tail-number rules.
         Dim noRules = DataFolder.Airline("ZZZ", "XA")
         noRules.rules.Clear()
@@ -62,7 +65,7 @@ Public Class UtlActiveSimulatorTests
 
         ' Repaint weights are percentages, as UTLive saves them.
         Dim paints As New repaints_information With {.repaints = New List(Of repaint_fleet) From {
-            DataFolder.Fleet("AAA", "AAA", "B738", "Paint One", "Paint Two"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint"),
+            DataFolder.Fleet("AAA", "AAA", "B738", "Paint One", "Paint Two"), DataFolder.Fleet("BBB", "BBB", "B738", "Paint B"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint"),
             DataFolder.Fleet("XXX", "XXX", "GM0", "GA Single")}}
         For Each f In paints.repaints
             For Each v In f.vis
@@ -369,6 +372,25 @@ Public Class UtlActiveSimulatorTests
         Tick(sim, 0, 12, 0, 1, 59)
         sim.fs_update_enroute_simulator()
         Assert.Empty(enroute)
+
+        ' Aircraft 1 (AAA, domestic) and 6 (BBB, international) wait at XAAA: "All" mode without
+        ' the international carriers keeps AAA, "Except" mode without the domestic ones keeps BBB,
+        ' on the ground and on the board.
+        For Each mode In {simLimitType.All, simLimitType.Except}
+            Dim domestic = mode = simLimitType.All
+            Dim limit = Sub(s As UI.settings_information)
+                            s.limitType = mode
+                            s.showDomestic = domestic
+                            s.showInternational = Not domestic
+                        End Sub
+            sim = NewEngine({DataFolder.Leg("BBB", "BBB", 601, "B738", "XAAA", "XA", 790, "XBBB", "XA", 850, 6)}, configure:=limit)
+            ground.Clear()
+            AddHandler sim.fs_groundAircraftReady, Sub(l) ground.AddRange(l.Select(Function(a) a.acftID))
+            sim.fs_start_simulator(0, 12, 0, 0)
+            Assert.Equal({If(domestic, 1, 6)}, ground)
+            sim.fs_initiate_statusboard()
+            Assert.Equal(If(domestic, {101, 202}, {601}), sim.sbDepFlights.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
+        Next
     End Sub
 
     <Fact>

@@ -198,6 +198,11 @@ Partial Public Class utlActiveSimulator
         End If
 
         sched.flight.RemoveAll(AddressOf remove_no_demand)
+        ' The board's limit filter reads each leg's carrier flag.
+        For Each F In sched.flight
+            Dim car As airline_information = search.SearchRoutines.AirlineByCode(info.airlines, F.cCode)
+            If car IsNot Nothing Then F.carIsDomestic = car.isDomestic
+        Next F
         ' The final sort by acftID runs after every add and removal, so later code sees each
         ' aircraft's flights together.
         sort.ascending.SortRoutines.ScheduleByAcftID(0, sched.flight.Count - 1, sched.flight)

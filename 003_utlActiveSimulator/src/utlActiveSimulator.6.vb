@@ -395,14 +395,14 @@ Partial Public Class utlActiveSimulator
             Select Case settings.limitType
                 Case simLimitType.All
                     If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.car.isDomestic = settings.showDomestic).ToList
-                    If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.car.isDomestic = settings.showInternational).ToList
+                    If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.car.isDomestic = Not settings.showInternational).ToList
                     If limits.eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.eqpList.Contains(t.equip.code) = True).ToList
                     ' An aircraft passes if either its carrier or its operator is listed.
                     If limits.airList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.airList.Contains(t.car.code) OrElse limits.airList.Contains(t.oper.code)).ToList
                     ' Either end of the flight being listed is enough to pass.
                     If limits.aptList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.aptList.Contains(t.dep.icao) OrElse limits.aptList.Contains(t.arr.icao)).ToList
                 Case simLimitType.Except
-                    If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.car.isDomestic = Not settings.showDomestic).ToList
+                    If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.car.isDomestic = settings.showDomestic).ToList
                     If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.car.isDomestic = Not settings.showInternational).ToList
                     If limits.not_eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_eqpList.Contains(t.equip.code) = False).ToList
                     ' An aircraft is excluded if either its carrier or its operator is listed.
@@ -422,12 +422,12 @@ Partial Public Class utlActiveSimulator
             Select Case settings.limitType
                 Case simLimitType.All
                     If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = settings.showDomestic).ToList
-                    If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = settings.showInternational).ToList
+                    If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = Not settings.showInternational).ToList
                     If limits.eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.eqpList.Contains(t.eCode) = True).ToList
                     If limits.airList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.airList.Contains(t.cCode) = True OrElse limits.airList.Contains(t.oCode)).ToList
                     If limits.aptList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.aptList.Contains(t.dep) = True OrElse limits.aptList.Contains(t.arr) = True).ToList
                 Case simLimitType.Except
-                    If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = Not settings.showDomestic).ToList
+                    If settings.showDomestic = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = settings.showDomestic).ToList
                     If settings.showInternational = False Then theQueryResult = (From t In theQueryResult Where t.carIsDomestic = Not settings.showInternational).ToList
                     If limits.not_eqpList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_eqpList.Contains(t.eCode) = False).ToList
                     If limits.not_airList IsNot Nothing Then theQueryResult = (From t In theQueryResult Where limits.not_airList.Contains(t.cCode) = False AndAlso limits.not_airList.Contains(t.oCode) = False).ToList

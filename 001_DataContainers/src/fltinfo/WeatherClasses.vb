@@ -53,7 +53,7 @@ Public Class flight_schedule
     Property sim As Boolean = False    'leg is loaded as a simulated flight
     ''' <summary>
     ''' Whether the carrier flies domestic only (its airline_information.isDomestic), which
-    ''' utlActiveSimulator's limit filter reads; nothing sets it yet, so it stays False.
+    ''' utlActiveSimulator sets when it loads the schedule and its limit filter reads.
     ''' </summary>
     <XmlIgnore>
     Property carIsDomestic As Boolean = False
