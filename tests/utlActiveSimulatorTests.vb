@@ -283,7 +283,9 @@ Public Class UtlActiveSimulatorTests
     Public Sub DensityChangeAndResetBringAircraftBack()
         Dim sim = NewEngine()
         Dim ground As New List(Of Integer)
+        Dim tng As New List(Of String)
         AddHandler sim.fs_groundAircraftReady, Sub(l) ground.AddRange(l.Select(Function(a) a.acftID))
+        AddHandler sim.fs_touchAndGoAircraftReady, Sub(l) tng.AddRange(l.Select(Function(a) a.dep))
         sim.fs_start_simulator(0, 12, 0, 0)
         Assert.Equal({1}, ground)
 
@@ -306,6 +308,7 @@ Public Class UtlActiveSimulatorTests
         sim.fs_reset_simulator(0, 12, 1, 0)
         Assert.NotNull(sim.SimAircraftByID(1))
         Assert.Equal(3, ground.Where(Function(i) i = 1).Count)
+        Assert.Equal({"XTTT", "XTTT"}, tng)
     End Sub
 
     <Fact>

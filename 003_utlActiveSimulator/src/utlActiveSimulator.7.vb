@@ -282,6 +282,10 @@ Partial Public Class utlActiveSimulator
     Private Sub utl_reset_simulator()
 
         create_simAircraft()
+        ' Touch-and-go traffic is sent again, as at start.
+        For Each apt In info.airports
+            apt.tgSet = False
+        Next
         ' -1 makes the first minute check differ from the minute reported, so the per-minute work
         ' runs on the first update after a reset.
         _prevMinute = -1

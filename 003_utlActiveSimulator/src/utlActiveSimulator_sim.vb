@@ -761,7 +761,7 @@ Partial Public Class utlActiveSimulator
             If airport_has_commercial(apt) = False Then
 
                 ' tgSet is set for every airport visited, whether or not it has commercial
-                ' traffic, so the tgSet = False test excludes it from then on.
+                ' traffic, so the tgSet = False test excludes it until the next reset.
                 apt.tgSet = True
 
                 ' sml_ramp 1 or 2 creates one aircraft and 3 or 4 creates two. Any other value, 0
