@@ -197,7 +197,7 @@ Public Class UtlActiveSimulatorTests
         Dim sim = NewEngine()
         Dim planChanges As New List(Of String)
         Dim removed As New List(Of String)
-        AddHandler sim.fs_updateAircraftPlan, Sub(tail, dep, arr) planChanges.Add(tail & ":" & dep & "-" & arr)
+        AddHandler sim.fs_updateAircraftPlan, Sub(tail, dep, arr, plan) planChanges.Add(tail & ":" & dep & "-" & arr)
         AddHandler sim.fs_removeAircraftByTailNumber, Sub(tail) removed.Add(tail)
         sim.fs_start_simulator(0, 12, 0, 0)
         Dim a1 = sim.SimAircraftByID(1)

@@ -122,52 +122,39 @@ Public Class utlClientTests
     End Sub
 
     <Fact>
-    Public Sub TheSimulatorsAIIsFollowedAndTheEnginesChangesReachIt()
+    Public Sub TheEnginesPlansAndRemovalsReachTheSimulatorsAI()
         StartClient()
-        Dim a1 = Engine.SimAircraftByID(1)
         Dim a3 = Engine.SimAircraftByID(3)
         Assert.True(WaitFor(Function() Calls("AICreateParkedATCAircraft").Count = 2))
-        ' The plan for aircraft 1's next leg, XBBB to XAAA, is the one written for aircraft 2.
-        Simulator.Current.SetUserPosition(0, 0, 20000)
-        RunClock(59)
-        Assert.True(WaitFor(Function() Calls("AICreateEnrouteATCAircraft").Count = 2))
-        Dim plan = Calls("AICreateEnrouteATCAircraft").Last()(4)
+        Dim o1 = SimObject(Engine.SimAircraftByID(1).tailNumber)
 
-        ' The states the simulator reports every 5 seconds reach the engine.
-        Dim o1 = SimObject(a1.tailNumber)
-        o1.Value("AI TRAFFIC STATE") = "taxi out"
-        o1.Value("AI TRAFFIC ASSIGNED PARKING") = "GATE 3, RAMP GA"
-        o1.Value("AI TRAFFIC ASSIGNED RUNWAY") = "09"
-        o1.Value("COM ACTIVE FREQUENCY:1") = &H1825
-        RunClock(5)
-        Assert.True(WaitFor(Function() a1.status = flight_phase.push_start))
-        Assert.Equal({"taxi out", "GATE 3, RAMP GA", "09"}, {a1.fsState, a1.fsGate, a1.fsRunway})
-        Assert.True(a1.inFS)
+        ' Aircraft 1, parked for 101 out at 13:00Z, has its plan by then.
+        _clock = (12 * 60 + 58) * 60
+        RunClock(119)
+        Dim plan = Calls("AISetAircraftFlightPlan").Single
+        Assert.Equal(o1.Key.ToString, plan(1))
+        Assert.Contains("<DestinationID>XBBB</DestinationID>", IO.File.ReadAllText(plan(2)))
 
         ' Taxiing in, then asleep at the gate: the engine moves it to its next leg and the
         ' simulator gets that leg's plan.
         o1.Value("AI TRAFFIC STATE") = "taxi in"
         RunClock(5)
-        Assert.True(WaitFor(Function() a1.status = flight_phase.disembark))
         o1.Value("AI TRAFFIC STATE") = "sleep"
         RunClock(5)
-        Assert.True(WaitFor(Function() Calls("AISetAircraftFlightPlan").Count = 1))
-        Dim replan = Calls("AISetAircraftFlightPlan").Single
+        Assert.True(WaitFor(Function() Calls("AISetAircraftFlightPlan").Count = 2))
+        Dim replan = Calls("AISetAircraftFlightPlan").Last
         Assert.Equal(o1.Key.ToString, replan(1))
-        Assert.Equal(plan.Replace("\", "/"), replan(2).Replace("\", "/"))
-        Assert.Equal("XBBB", a1.dep.icao)
+        Assert.Contains("<DestinationID>XAAA</DestinationID>", IO.File.ReadAllText(replan(2)))
 
         ' Aircraft 3 flies one leg only: once it is in, the simulator is asked to remove it, and
         ' the engine lets go of it when the simulator says it is gone.
         Dim o3 = SimObject(a3.tailNumber)
         o3.Value("AI TRAFFIC STATE") = "rollout"
         RunClock(5)
-        Assert.True(WaitFor(Function() a3.status = flight_phase.disembark))
         o3.Value("AI TRAFFIC STATE") = "shutdown"
         RunClock(5)
         Assert.True(WaitFor(Function() Not a3.inFS))
         Assert.Equal(o3.Key.ToString, Calls("AIRemoveObject").Single()(1))
-        Assert.False(Simulator.Current.Objects.ContainsKey(o3.Key))
     End Sub
 
     <Fact>

@@ -239,17 +239,10 @@ Public Class utLive_fsModel
         Next
     End Sub
 
-    ''' <summary>
-    ''' The aircraft's next leg: the engine writes its plans as DEP_ARR_altitude.pln in the data
-    ''' folder's Flight Plans folder, and the aircraft gets the one for its new airports.
-    ''' </summary>
-    Private Sub sim_fs_updateAircraftPlan(tailNum As String, newDep As String, newArr As String) Handles sim.fs_updateAircraftPlan
+    ''' <summary>The aircraft gets the plan the engine wrote for its leg (a parked aircraft's, or its next one).</summary>
+    Private Sub sim_fs_updateAircraftPlan(tailNum As String, newDep As String, newArr As String, planName As String) Handles sim.fs_updateAircraftPlan
         Dim objectID As UInteger
-        If Not _objectByTail.TryGetValue(tailNum.Trim, objectID) Then Exit Sub
-        Dim planFolder = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "VelmeVik", "utLive", "Flight Plans", "Flight Simulator")
-        If Not IO.Directory.Exists(planFolder) Then Exit Sub
-        Dim plan = IO.Directory.GetFiles(planFolder, newDep & "_" & newArr & "_*.pln").FirstOrDefault
-        If plan IsNot Nothing Then fsConnect.AISetAircraftFlightPlan(objectID, plan, new_request(Nothing))
+        If _objectByTail.TryGetValue(tailNum.Trim, objectID) Then fsConnect.AISetAircraftFlightPlan(objectID, planName, new_request(Nothing))
     End Sub
 
     Private Sub sim_fs_removeAircraftByTailNumber(tailNum As String) Handles sim.fs_removeAircraftByTailNumber

@@ -47,7 +47,8 @@ Partial Public Class utlActiveSimulator
     ''' <param name="tailNum">String. Tail number of aircraft on the ground</param>
     ''' <param name="newDep">String. re-planned departure point.  Empty string if not changed</param>
     ''' <param name="newArr">String. re-planned destinationation. Empty string if not changed</param>
-    Public Delegate Sub fs_updateAircraftPlanEventHandler(tailNum As String, newDep As String, newArr As String)
+    ''' <param name="planName">String. The flight plan file written for the aircraft's leg</param>
+    Public Delegate Sub fs_updateAircraftPlanEventHandler(tailNum As String, newDep As String, newArr As String, planName As String)
     
 #End Region 'Delegates and Events
 

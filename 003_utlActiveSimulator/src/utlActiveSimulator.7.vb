@@ -543,11 +543,17 @@ Partial Public Class utlActiveSimulator
 
                             .set_current_flight(info, _plansDictionary)
 
-                            ' Raised after set_current_flight, so listeners get the airports of
-                            ' the new leg.
-                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim)
+                            ' Raised after set_current_flight, so listeners get the airports and
+                            ' the plan of the new leg.
+                            .flights(nci).haveSent = True
+                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim, write_ai_flight_plan(aircraft(acftIDX)))
 
                         End If
+                    ElseIf .status = flight_phase.boarding AndAlso Not .havesent Then
+                        ' Parked without a plan (created parked) and its leg is boarding: the
+                        ' simulator gets the leg's plan before its departure time.
+                        .flights(.curFlight_idx).haveSent = True
+                        RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .dep.icao.Trim, .arr.icao.Trim, write_ai_flight_plan(aircraft(acftIDX)))
                     End If
                 Case "flt plan", "startup", "preflight support", "clearance"
                     .fsControlled = True
@@ -598,7 +604,8 @@ Partial Public Class utlActiveSimulator
 
                             .set_current_flight(info, _plansDictionary)
 
-                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim)
+                            .flights(nci).haveSent = True
+                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim, write_ai_flight_plan(aircraft(acftIDX)))
 
                         End If
                     End If
