@@ -63,20 +63,33 @@ Public Class utLive_fsModel
         Public wpt As Integer
     End Structure
 
-    Private Shared ReadOnly UserDatums As (name As String, units As String, kind As SIMCONNECT_DATATYPE)() = {
-        ("ZULU TIME", "seconds", SIMCONNECT_DATATYPE.INT32), ("ZULU DAY OF WEEK", "number", SIMCONNECT_DATATYPE.INT32),
-        ("LOCAL TIME", "seconds", SIMCONNECT_DATATYPE.INT32), ("LOCAL DAY OF WEEK", "number", SIMCONNECT_DATATYPE.INT32),
-        ("SIMULATION RATE", "number", SIMCONNECT_DATATYPE.FLOAT64), ("PLANE LATITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64),
-        ("PLANE LONGITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64), ("PLANE ALTITUDE", "feet", SIMCONNECT_DATATYPE.FLOAT64)}
-    Private Shared ReadOnly AIDatums As (name As String, units As String, kind As SIMCONNECT_DATATYPE)() = {
-        ("ATC ID", Nothing, SIMCONNECT_DATATYPE.STRING64), ("ATC FLIGHT NUMBER", Nothing, SIMCONNECT_DATATYPE.STRING64),
-        ("AI TRAFFIC STATE", Nothing, SIMCONNECT_DATATYPE.STRING64), ("AI TRAFFIC ASSIGNED RUNWAY", Nothing, SIMCONNECT_DATATYPE.STRING64),
-        ("AI TRAFFIC FROMAIRPORT", Nothing, SIMCONNECT_DATATYPE.STRING64), ("AI TRAFFIC TOAIRPORT", Nothing, SIMCONNECT_DATATYPE.STRING64),
-        ("AI TRAFFIC ASSIGNED PARKING", Nothing, SIMCONNECT_DATATYPE.STRING64), ("COM ACTIVE FREQUENCY:1", "Frequency BCD16", SIMCONNECT_DATATYPE.INT32),
-        ("TITLE", Nothing, SIMCONNECT_DATATYPE.STRING256), ("PLANE ALTITUDE", "feet", SIMCONNECT_DATATYPE.INT32),
-        ("AIRSPEED INDICATED", "knots", SIMCONNECT_DATATYPE.INT32), ("PLANE HEADING DEGREES MAGNETIC", "degrees", SIMCONNECT_DATATYPE.INT32),
-        ("PLANE LATITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64), ("PLANE LONGITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64),
-        ("AI CURRENT WAYPOINT", "number", SIMCONNECT_DATATYPE.INT32)}
+    ''' <summary>A simulation variable of a data definition: its name, units and type.</summary>
+    Private Structure Datum
+        Public name As String
+        Public units As String
+        Public kind As SIMCONNECT_DATATYPE
+
+        Public Sub New(name As String, units As String, kind As SIMCONNECT_DATATYPE)
+            Me.name = name
+            Me.units = units
+            Me.kind = kind
+        End Sub
+    End Structure
+
+    Private Shared ReadOnly UserDatums As Datum() = {
+        New Datum("ZULU TIME", "seconds", SIMCONNECT_DATATYPE.INT32), New Datum("ZULU DAY OF WEEK", "number", SIMCONNECT_DATATYPE.INT32),
+        New Datum("LOCAL TIME", "seconds", SIMCONNECT_DATATYPE.INT32), New Datum("LOCAL DAY OF WEEK", "number", SIMCONNECT_DATATYPE.INT32),
+        New Datum("SIMULATION RATE", "number", SIMCONNECT_DATATYPE.FLOAT64), New Datum("PLANE LATITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64),
+        New Datum("PLANE LONGITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64), New Datum("PLANE ALTITUDE", "feet", SIMCONNECT_DATATYPE.FLOAT64)}
+    Private Shared ReadOnly AIDatums As Datum() = {
+        New Datum("ATC ID", Nothing, SIMCONNECT_DATATYPE.STRING64), New Datum("ATC FLIGHT NUMBER", Nothing, SIMCONNECT_DATATYPE.STRING64),
+        New Datum("AI TRAFFIC STATE", Nothing, SIMCONNECT_DATATYPE.STRING64), New Datum("AI TRAFFIC ASSIGNED RUNWAY", Nothing, SIMCONNECT_DATATYPE.STRING64),
+        New Datum("AI TRAFFIC FROMAIRPORT", Nothing, SIMCONNECT_DATATYPE.STRING64), New Datum("AI TRAFFIC TOAIRPORT", Nothing, SIMCONNECT_DATATYPE.STRING64),
+        New Datum("AI TRAFFIC ASSIGNED PARKING", Nothing, SIMCONNECT_DATATYPE.STRING64), New Datum("COM ACTIVE FREQUENCY:1", "Frequency BCD16", SIMCONNECT_DATATYPE.INT32),
+        New Datum("TITLE", Nothing, SIMCONNECT_DATATYPE.STRING256), New Datum("PLANE ALTITUDE", "feet", SIMCONNECT_DATATYPE.INT32),
+        New Datum("AIRSPEED INDICATED", "knots", SIMCONNECT_DATATYPE.INT32), New Datum("PLANE HEADING DEGREES MAGNETIC", "degrees", SIMCONNECT_DATATYPE.INT32),
+        New Datum("PLANE LATITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64), New Datum("PLANE LONGITUDE", "degrees", SIMCONNECT_DATATYPE.FLOAT64),
+        New Datum("AI CURRENT WAYPOINT", "number", SIMCONNECT_DATATYPE.INT32)}
 
     ''' <summary>SimConnect answers AI states within this radius (its largest).</summary>
     Private Const AIRadiusMeters As UInteger = 200000
@@ -98,16 +111,18 @@ Public Class utLive_fsModel
     Private _depDirection As StatusBoardSortDirection = StatusBoardSortDirection.ascending
     Private _arrSort As StatusBoardSortType = StatusBoardSortType.none
     Private _arrDirection As StatusBoardSortDirection = StatusBoardSortDirection.ascending
+    Private ReadOnly _sortStatusBoardDep As ICommand
+    Private ReadOnly _sortStatusBoardArr As ICommand
 
     Public Sub New()
         ' The simulator starts the client from UTLive's own folder, which holds ui_settings.xml; the
         ' engine reads the rest from the data folder under ApplicationData.
-        productPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
+        Dim productPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
         Dim settings = UI.settings_information.GetSingleton(productPath)
         sim = utlActiveSimulator.utlActiveSimulator.GetSingleton(productPath, settings.densityGenAv > 0)
 
-        sortStatusBoardDep = New RelayCommand(Of StatusBoardSortType)(Sub(s) sort_board(_sbDepFlights, s, _depSort, _depDirection))
-        sortStatusBoardArr = New RelayCommand(Of StatusBoardSortType)(Sub(s) sort_board(_sbArrFlights, s, _arrSort, _arrDirection))
+        _sortStatusBoardDep = New RelayCommand(Of StatusBoardSortType)(Sub(s) sort_board(_sbDepFlights, s, _depSort, _depDirection))
+        _sortStatusBoardArr = New RelayCommand(Of StatusBoardSortType)(Sub(s) sort_board(_sbArrFlights, s, _arrSort, _arrDirection))
 
         Try
             fsConnect = New SimConnect("utLive", IntPtr.Zero, 0, _fsSignal, 0)
@@ -119,9 +134,17 @@ Public Class utLive_fsModel
         receiver.Start()
     End Sub
 
-    Public ReadOnly Property productPath As String
     Public ReadOnly Property sortStatusBoardDep As ICommand
+        Get
+            Return _sortStatusBoardDep
+        End Get
+    End Property
+
     Public ReadOnly Property sortStatusBoardArr As ICommand
+        Get
+            Return _sortStatusBoardArr
+        End Get
+    End Property
 
     Public ReadOnly Property sbDepFlights As ObservableCollection(Of sb_fs_flight)
         Get
@@ -154,7 +177,7 @@ Public Class utLive_fsModel
                                          SIMCONNECT_PERIOD.SECOND, SIMCONNECT_DATA_REQUEST_FLAG.DEFAULT, 0, 0, 0)
     End Sub
 
-    Private Sub add_definition(def As DEFINITIONS, datums As (name As String, units As String, kind As SIMCONNECT_DATATYPE)())
+    Private Sub add_definition(def As DEFINITIONS, datums As Datum())
         For Each d In datums
             fsConnect.AddToDataDefinition(def, d.name, d.units, d.kind, 0, UInteger.MaxValue)
         Next
