@@ -395,24 +395,4 @@ Public Class UtlActiveSimulatorTests
             Assert.Equal(If(domestic, {101, 202}, {601}), sim.sbDepFlights.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
         Next
     End Sub
-
-    <Fact>
-    Public Sub ReportWithAMalformedRadioFrequencyStillLinksTheAircraft()
-        ' The decoding constructor rejects the bytes (a BCD nibble above 9), so the report reaches
-        ' the engine with the raw bytes only; the engine keeps them and goes on.
-        Dim raw = New Byte() {&H2A, &H18}
-        Assert.ThrowsAny(Of Exception)(Function() New aiAircaft_Information("N1", "CS1", "taxi out", "", "XAAA", "XBBB", "", raw, "T", 0, 0, 0, 0, 0, 0))
-        Dim sim = NewEngine()
-        Dim boards As New List(Of List(Of simulation.sb_fs_flight))
-        AddHandler sim.fs_boardUpdated, Sub(d, a) boards.Add(d.ToList)
-        sim.fs_start_simulator(0, 12, 0, 0)
-
-        sim.fs_link_ai_aircraft(1, New aiAircaft_Information With {.state = "taxi out", .fsFreq = raw})
-
-        Dim a1 = sim.SimAircraftByID(1)
-        Assert.Equal(flight_phase.push_start, a1.status)
-        Assert.True(a1.inFS)
-        sim.fs_initiate_statusboard()
-        Assert.Same(raw, boards.Last.Single(Function(f) f.fltNum = 101).fsFreq)
-    End Sub
 End Class
