@@ -36,7 +36,6 @@ Namespace Microsoft.FlightSimulator.SimConnect
     End Class
 
     Public Class SIMCONNECT_RECV_EVENT : Inherits SIMCONNECT_RECV
-        Public uEventID As UInteger
         Public dwData As UInteger
     End Class
 
@@ -81,7 +80,7 @@ Namespace Microsoft.FlightSimulator.SimConnect
         Private ReadOnly _structs As New Dictionary(Of UInteger, Type)
         Private ReadOnly _datums As New Dictionary(Of UInteger, List(Of String))
         Private ReadOnly _everySecond As New List(Of SIMCONNECT_RECV_SIMOBJECT_DATA)
-        Private ReadOnly _events As New Dictionary(Of String, UInteger)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly _events As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
         Public Sub New(szName As String, hWnd As IntPtr, UserEventWin32 As UInteger, hEventHandle As WaitHandle, ConfigIndex As UInteger)
             _signal = hEventHandle
@@ -100,7 +99,7 @@ Namespace Microsoft.FlightSimulator.SimConnect
         End Sub
 
         Public Sub SubscribeToSystemEvent(EventID As [Enum], SystemEventName As String)
-            _events(SystemEventName) = Convert.ToUInt32(EventID)
+            _events.Add(SystemEventName)
         End Sub
 
         Public Sub RequestDataOnSimObject(RequestID As [Enum], DefineID As [Enum], ObjectID As UInteger, Period As SIMCONNECT_PERIOD, Flags As SIMCONNECT_DATA_REQUEST_FLAG, origin As UInteger, interval As UInteger, limit As UInteger)
@@ -141,7 +140,10 @@ Namespace Microsoft.FlightSimulator.SimConnect
 
         Public Sub AIRemoveObject(ObjectID As UInteger, RequestID As [Enum])
             Simulator.Current.Record("AIRemoveObject", ObjectID)
-            Simulator.Current.Remove(ObjectID)
+            SyncLock Simulator.Current
+                Simulator.Current.Objects.Remove(ObjectID)
+            End SyncLock
+            ObjectRemoved(ObjectID)
         End Sub
 
         ''' <summary>Hands every waiting answer to the events, on the caller's thread.</summary>
@@ -180,9 +182,9 @@ Namespace Microsoft.FlightSimulator.SimConnect
             Next
         End Sub
 
-        Friend Sub ObjectRemoved(objectID As UInteger)
-            If _events.ContainsKey("ObjectRemoved") Then
-                Post(New SIMCONNECT_RECV_EVENT_OBJECT_ADDREMOVE With {.uEventID = _events("ObjectRemoved"), .dwData = objectID})
+        Private Sub ObjectRemoved(objectID As UInteger)
+            If _events.Contains("ObjectRemoved") Then
+                Post(New SIMCONNECT_RECV_EVENT_OBJECT_ADDREMOVE With {.dwData = objectID})
             End If
         End Sub
 
@@ -241,7 +243,7 @@ Namespace Microsoft.FlightSimulator.SimConnect
             Objects(UserObjectID) = New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         End Sub
 
-        Public ReadOnly Property User As Dictionary(Of String, Object)
+        Private ReadOnly Property User As Dictionary(Of String, Object)
             Get
                 Return Objects(UserObjectID)
             End Get
@@ -273,16 +275,6 @@ Namespace Microsoft.FlightSimulator.SimConnect
             User("PLANE LATITUDE") = lat
             User("PLANE LONGITUDE") = lon
             User("PLANE ALTITUDE") = altitudeFeet
-        End Sub
-
-        ''' <summary>Takes an AI object out of the simulator, as the simulator itself does.</summary>
-        Public Sub Remove(objectID As UInteger)
-            SyncLock Me
-                Objects.Remove(objectID)
-            End SyncLock
-            For Each c In Connections()
-                c.ObjectRemoved(objectID)
-            Next
         End Sub
 
         Friend Sub Connect(c As SimConnect)
