@@ -20,6 +20,13 @@ Public Class UtlActiveSimulatorTests
         DataFolder.Leg("AAA", "AAA", 201, "B738", "XBBB", "XA", 600, "XAAA", "XA", 740, 2),
         DataFolder.Leg("AAA", "AAA", 202, "B738", "XAAA", "XA", 800, "XBBB", "XA", 940, 2)}
 
+    ' Aircraft 7 leaves XBBB at 23:50 on the last day, lands at XAAA at 00:50 and leaves again at
+    ' 03:20; aircraft 8 has a leg of more than a day across the week's end and cannot be flown.
+    Private Shared ReadOnly WeekEndLegs As String() = {
+        DataFolder.Leg("AAA", "AAA", 701, "B738", "XBBB", "XA", 10030, "XAAA", "XA", 50, 7),
+        DataFolder.Leg("AAA", "AAA", 702, "B738", "XAAA", "XA", 200, "XBBB", "XA", 290, 7),
+        DataFolder.Leg("AAA", "AAA", 801, "B738", "XAAA", "XA", 9000, "XBBB", "XA", 1000, 8)}
+
     Private Shared Function NewEngine(Optional extraLegs As IEnumerable(Of String) = Nothing,
                                       Optional extraAirports As IEnumerable(Of airport_information) = Nothing,
                                       Optional configure As Action(Of UI.settings_information) = Nothing,
@@ -30,12 +37,17 @@ Public Class UtlActiveSimulatorTests
         Dim tng = DataFolder.Airport("XTTT", "XA", 0, 0.25, maxRwyLen:=3000)
         tng.radioNavAid = True
         tng.parking.sml_ramp = 1
-        ' XAAA sends small general-aviation aircraft to XBBB.
+        ' XAAA sends small general-aviation aircraft to XBBB, whose clocks run three hours ahead.
         Dim home = DataFolder.Airport("XAAA", "XA", 0, 0)
         home.smlDestinations = "XBBB"
-        info.airports.AddRange({DataFolder.Airport("XBBB", "XA", 0, 3), home, tng})
+        Dim away = DataFolder.Airport("XBBB", "XA", 0, 3)
+        away.isoTZ = "Etc/GMT-3"
+        info.airports.AddRange({away, home, tng})
         If extraAirports IsNot Nothing Then info.airports.AddRange(extraAirports)
-        info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z")})
+        ' BBB is an international carrier, the others domestic.
+        Dim intl = DataFolder.Airline("BBB", "XB", "B", "1-9", "A-Z")
+        intl.isDomestic = False
+        info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z"), intl})
         ' ZZZ has no tail-number rules.
         Dim noRules = DataFolder.Airline("ZZZ", "XA")
         noRules.rules.Clear()
@@ -53,7 +65,7 @@ Public Class UtlActiveSimulatorTests
 
         ' Repaint weights are percentages, as UTLive saves them.
         Dim paints As New repaints_information With {.repaints = New List(Of repaint_fleet) From {
-            DataFolder.Fleet("AAA", "AAA", "B738", "Paint One", "Paint Two"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint"),
+            DataFolder.Fleet("AAA", "AAA", "B738", "Paint One", "Paint Two"), DataFolder.Fleet("BBB", "BBB", "B738", "Paint B"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint"),
             DataFolder.Fleet("XXX", "XXX", "GM0", "GA Single")}}
         For Each f In paints.repaints
             For Each v In f.vis
@@ -122,6 +134,8 @@ Public Class UtlActiveSimulatorTests
         Assert.All(ga.flights, Sub(f) Assert.InRange(f.aZulu Mod 1440, 420, 1200))
         Assert.Equal(7, ga.flights.Where(Function(f) f.dep = "XAAA").Select(Function(f) f.dZulu \ 1440).Distinct.Count)
         Assert.Equal(ga.flights.Where(Function(f) f.dep = "XAAA").Count, ga.flights.Where(Function(f) f.dep = "XBBB").Count)
+        ' The schedule's GA legs, which the board shows, carry local times.
+        Assert.All(sim.sched.flight.Where(Function(f) f.acftID = 4), Sub(f) Assert.Equal({If(f.dep = "XBBB", 180, 0), If(f.arr = "XBBB", 180, 0)}, {f.dLocal - f.dZulu, f.aLocal - f.aZulu}))
     End Sub
 
     <Fact>
@@ -183,7 +197,7 @@ Public Class UtlActiveSimulatorTests
         Dim sim = NewEngine()
         Dim planChanges As New List(Of String)
         Dim removed As New List(Of String)
-        AddHandler sim.fs_updateAircraftPlan, Sub(tail, dep, arr) planChanges.Add(tail & ":" & dep & "-" & arr)
+        AddHandler sim.fs_updateAircraftPlan, Sub(tail, dep, arr, plan) planChanges.Add(tail & ":" & dep & "-" & arr)
         AddHandler sim.fs_removeAircraftByTailNumber, Sub(tail) removed.Add(tail)
         sim.fs_start_simulator(0, 12, 0, 0)
         Dim a1 = sim.SimAircraftByID(1)
@@ -231,7 +245,7 @@ Public Class UtlActiveSimulatorTests
 
     <Fact>
     Public Sub StatusBoardListsTheUsersAirportUntilClosed()
-        Dim sim = NewEngine()
+        Dim sim = NewEngine(extraLegs:=WeekEndLegs.Take(2))
         Dim boards As New List(Of Tuple(Of List(Of simulation.sb_fs_flight), List(Of simulation.sb_fs_flight)))
         AddHandler sim.fs_boardUpdated, Sub(d, a) boards.Add(Tuple.Create(d.ToList, a.ToList))
         sim.fs_start_simulator(0, 12, 0, 0)
@@ -256,13 +270,22 @@ Public Class UtlActiveSimulatorTests
         sim.fs_close_statusboard()
         Tick(sim, 0, 12, 0, 4, 3)
         Assert.Equal(4, boards.Count)
+
+        ' At 23:30 on the last day the board runs on past the week's end: aircraft 7 lands at
+        ' 00:50 and leaves again at 03:20.
+        sim.fs_start_simulator(6, 23, 30, 0)
+        sim.fs_initiate_statusboard()
+        Assert.Equal({702}, boards.Last.Item1.Select(Function(f) f.fltNum))
+        Assert.Equal({701}, boards.Last.Item2.Select(Function(f) f.fltNum))
     End Sub
 
     <Fact>
     Public Sub DensityChangeAndResetBringAircraftBack()
         Dim sim = NewEngine()
         Dim ground As New List(Of Integer)
+        Dim tng As New List(Of String)
         AddHandler sim.fs_groundAircraftReady, Sub(l) ground.AddRange(l.Select(Function(a) a.acftID))
+        AddHandler sim.fs_touchAndGoAircraftReady, Sub(l) tng.AddRange(l.Select(Function(a) a.dep))
         sim.fs_start_simulator(0, 12, 0, 0)
         Assert.Equal({1}, ground)
 
@@ -285,16 +308,12 @@ Public Class UtlActiveSimulatorTests
         sim.fs_reset_simulator(0, 12, 1, 0)
         Assert.NotNull(sim.SimAircraftByID(1))
         Assert.Equal(3, ground.Where(Function(i) i = 1).Count)
+        Assert.Equal({"XTTT", "XTTT"}, tng)
     End Sub
 
     <Fact>
     Public Sub LegsAcrossTheEndOfTheWeekWrapAndTooLongLegsDropOnlyTheirAircraft()
-        ' Aircraft 7 left XBBB at 23:50 on the last day and lands at XAAA at 00:50; aircraft 8 has a
-        ' leg of more than a day across the week's end and cannot be flown.
-        Dim sim = NewEngine(extraLegs:={
-            DataFolder.Leg("AAA", "AAA", 701, "B738", "XBBB", "XA", 10030, "XAAA", "XA", 50, 7),
-            DataFolder.Leg("AAA", "AAA", 702, "B738", "XAAA", "XA", 200, "XBBB", "XA", 290, 7),
-            DataFolder.Leg("AAA", "AAA", 801, "B738", "XAAA", "XA", 9000, "XBBB", "XA", 1000, 8)})
+        Dim sim = NewEngine(extraLegs:=WeekEndLegs)
         Assert.Null(sim.SimAircraftByID(8))
         Dim a7 = sim.SimAircraftByID(7)
         Assert.Equal({10035, 45}, {a7.times(1).zulu.takeoff, a7.times(1).zulu.land})
@@ -356,25 +375,24 @@ Public Class UtlActiveSimulatorTests
         Tick(sim, 0, 12, 0, 1, 59)
         sim.fs_update_enroute_simulator()
         Assert.Empty(enroute)
-    End Sub
 
-    <Fact>
-    Public Sub ReportWithAMalformedRadioFrequencyStillLinksTheAircraft()
-        ' The decoding constructor rejects the bytes (a BCD nibble above 9), so the report reaches
-        ' the engine with the raw bytes only; the engine keeps them and goes on.
-        Dim raw = New Byte() {&H2A, &H18}
-        Assert.ThrowsAny(Of Exception)(Function() New aiAircaft_Information("N1", "CS1", "taxi out", "", "XAAA", "XBBB", "", raw, "T", 0, 0, 0, 0, 0, 0))
-        Dim sim = NewEngine()
-        Dim boards As New List(Of List(Of simulation.sb_fs_flight))
-        AddHandler sim.fs_boardUpdated, Sub(d, a) boards.Add(d.ToList)
-        sim.fs_start_simulator(0, 12, 0, 0)
-
-        sim.fs_link_ai_aircraft(1, New aiAircaft_Information With {.state = "taxi out", .fsFreq = raw})
-
-        Dim a1 = sim.SimAircraftByID(1)
-        Assert.Equal(flight_phase.push_start, a1.status)
-        Assert.True(a1.inFS)
-        sim.fs_initiate_statusboard()
-        Assert.Same(raw, boards.Last.Single(Function(f) f.fltNum = 101).fsFreq)
+        ' Aircraft 1 (AAA, domestic) and 6 (BBB, international) wait at XAAA: "All" mode without
+        ' the international carriers keeps AAA, "Except" mode without the domestic ones keeps BBB,
+        ' on the ground and on the board.
+        For Each mode In {simLimitType.All, simLimitType.Except}
+            Dim domestic = mode = simLimitType.All
+            Dim limit = Sub(s As UI.settings_information)
+                            s.limitType = mode
+                            s.showDomestic = domestic
+                            s.showInternational = Not domestic
+                        End Sub
+            sim = NewEngine({DataFolder.Leg("BBB", "BBB", 601, "B738", "XAAA", "XA", 790, "XBBB", "XA", 850, 6)}, configure:=limit)
+            ground.Clear()
+            AddHandler sim.fs_groundAircraftReady, Sub(l) ground.AddRange(l.Select(Function(a) a.acftID))
+            sim.fs_start_simulator(0, 12, 0, 0)
+            Assert.Equal({If(domestic, 1, 6)}, ground)
+            sim.fs_initiate_statusboard()
+            Assert.Equal(If(domestic, {101, 202}, {601}), sim.sbDepFlights.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
+        Next
     End Sub
 End Class

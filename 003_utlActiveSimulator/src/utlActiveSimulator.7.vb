@@ -282,6 +282,10 @@ Partial Public Class utlActiveSimulator
     Private Sub utl_reset_simulator()
 
         create_simAircraft()
+        ' Touch-and-go traffic is sent again, as at start.
+        For Each apt In info.airports
+            apt.tgSet = False
+        Next
         ' -1 makes the first minute check differ from the minute reported, so the per-minute work
         ' runs on the first update after a reset.
         _prevMinute = -1
@@ -539,11 +543,17 @@ Partial Public Class utlActiveSimulator
 
                             .set_current_flight(info, _plansDictionary)
 
-                            ' Raised after set_current_flight, so listeners get the airports of
-                            ' the new leg.
-                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim)
+                            ' Raised after set_current_flight, so listeners get the airports and
+                            ' the plan of the new leg.
+                            .flights(nci).haveSent = True
+                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim, write_ai_flight_plan(aircraft(acftIDX)))
 
                         End If
+                    ElseIf .status = flight_phase.boarding AndAlso Not .havesent Then
+                        ' Parked without a plan (created parked) and its leg is boarding: the
+                        ' simulator gets the leg's plan before its departure time.
+                        .flights(.curFlight_idx).haveSent = True
+                        RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .dep.icao.Trim, .arr.icao.Trim, write_ai_flight_plan(aircraft(acftIDX)))
                     End If
                 Case "flt plan", "startup", "preflight support", "clearance"
                     .fsControlled = True
@@ -594,7 +604,8 @@ Partial Public Class utlActiveSimulator
 
                             .set_current_flight(info, _plansDictionary)
 
-                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim)
+                            .flights(nci).haveSent = True
+                            RaiseEvent fs_updateAircraftPlan(.tailNumber.Trim, .flights(nci).dep.Trim, .flights(nci).arr.Trim, write_ai_flight_plan(aircraft(acftIDX)))
 
                         End If
                     End If
@@ -744,8 +755,7 @@ Partial Public Class utlActiveSimulator
                 ' from schedule y blocks etc...) 
                 ' ==============================================================
                 aList_fsSched = sched.flight.Where(Function(fs) fs.dep.Trim = currentAirport.Trim).ToList
-                ' Only a lower bound on departure time applies here.
-                aList_fsSched = aList_fsSched.Where(Function(fs) fs.dZulu >= mod_zulu).ToList
+                aList_fsSched = aList_fsSched.Where(Function(fs) isTimeBetween(mod_zulu, mod_12_zulu, fs.dZulu)).ToList
                 aList_fsSched = limit_query_with_lists(aList_fsSched)
 
                 If (aList_fsSched.Count > 0) Then
@@ -765,8 +775,7 @@ Partial Public Class utlActiveSimulator
                 ' get all flights scheduled to arrive in the past hour within the next 6 hours
                 ' ==============================================================
                 aList_fsSchedArrivals = sched.flight.Where(Function(fs) fs.arr.Trim = currentAirport.Trim).ToList
-                ' Only an upper bound on arrival time applies here.
-                aList_fsSchedArrivals = aList_fsSchedArrivals.Where(Function(fs) fs.aZulu <= mod_12_zulu).ToList
+                aList_fsSchedArrivals = aList_fsSchedArrivals.Where(Function(fs) isTimeBetween(safe_ut_time(zulu - 60), mod_12_zulu, fs.aZulu)).ToList
                 aList_fsSchedArrivals = limit_query_with_lists(aList_fsSchedArrivals)
 
                 If (aList_fsSchedArrivals.Count > 0) Then
