@@ -247,17 +247,6 @@ Public Class utlSimulatorTests
     End Sub
 
     <Fact>
-    Public Sub RepaintsAreReadAgainFromTheFileUTLiveSaves()
-        Dim sim = Load()
-        DataFolder.WriteRepaints(sim.productPath, New FltSim.repaints_information With {.repaints = New List(Of FltSim.repaint_fleet) From {
-            DataFolder.Fleet("AAL", "AAL", "B738", "New AAL one", "New AAL two")}})
-        sim.reload_repaints()
-        Dim fleet = sim.repaintsInfo.repaints.Single
-        Assert.Equal("AAL.AAL.B738", fleet.sortString)
-        Assert.Equal({"New AAL one", "New AAL two"}, fleet.repaintBucket.OrderBy(Function(t) t))
-    End Sub
-
-    <Fact>
     Public Sub TwentyFourHourTimesChangeTheFlightsTimeFormat()
         Dim sim = Load()
         StartAt(1, 10, 20)

@@ -162,8 +162,7 @@ Partial Class utlSimulator
                 Dim not_aptList As List(Of String) = create_limit_list(settings.notAirport)
                 drawFlights.Clear()
 
-                ' INCLUDE uses only the only* lists and EXCLUDE only the not* lists; any other
-                ' limit type leaves drawFlights empty.
+                ' INCLUDE uses only the only* lists and EXCLUDE only the not* lists.
                 Select Case settings.limitType
                     Case simLimitType.INCLUDE
                         ' Only flights in the air have a position to draw.

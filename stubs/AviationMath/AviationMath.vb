@@ -24,7 +24,7 @@ Namespace AviationMath
 
     Public Module AviationMath
 
-        Public Const EarthRadiusNm As Double = 3440.065
+        Private Const EarthRadiusNm As Double = 3440.065
 
         Public Function DegreesToRadians(degrees As Double) As Double
             Return degrees * Math.PI / 180.0
