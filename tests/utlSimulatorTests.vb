@@ -25,6 +25,10 @@ Public Class utlSimulatorTests
         Return engine
     End Function
 
+    Private Function LoadWithAddon(name As String, ParamArray legs As String()) As utlSimulator.utlSimulator
+        Return Load(extra:=Sub(folder) DataFolder.WriteAddon(folder, New addon_schedule With {.name = name, .schedule = legs.ToList}))
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         DataFolder.Release(engine)
     End Sub
@@ -123,12 +127,15 @@ Public Class utlSimulatorTests
         Assert.Equal(2060, sim.zulu)
         ' legs departing 08:20 to 12:20 become flights
         Assert.Equal({100, 101, 201, 300, 500}, Nums(sim.flights))
-        Assert.True(WaitFor(Function() seconds > 3 AndAlso sim.drawFlights.Count = 2), "wait 1")
+        Assert.True(WaitFor(Function() seconds > 30 AndAlso sim.drawFlights.Count = 2), "wait 1")
         Pause()
         Assert.True(intervals >= seconds - 1)
         ' the two flights in the air are drawn
         Assert.Equal({"AAL 100", "BBB 500"}, sim.drawFlights.Select(Function(d) d.callsign).OrderBy(Function(c) c))
-        Assert.Equal(flight_phase.in_flight, sim.flights.Single(Function(f) f.fltNum = 100).status)
+        Dim aal100 = sim.flights.Single(Function(f) f.fltNum = 100)
+        Assert.Equal(flight_phase.in_flight, aal100.status)
+        ' AAL 100 flies the 55 nm to KBBB in its 50 minutes in the air: 15 to 15.5 minutes out, 16.5 to 17 nm
+        Assert.InRange(AviationMath.AviationMath.DistanceBetweenPoints(aal100.dep.loc, aal100.curSimPos.loc), 16, 18)
         Assert.Equal(flight_phase.taxi_out, sim.flights.Single(Function(f) f.fltNum = 300).status)
         Dim paused = seconds
         Threading.Thread.Sleep(100)
@@ -228,22 +235,29 @@ Public Class utlSimulatorTests
     End Sub
 
     <Fact>
-    Public Sub AddonScheduleIsTakenOutAndPutBackAndTheRunningSimulationRestarts()
-        Dim sim = Load()
+    Public Sub AddonScheduleIsPutBackAndTakenOutAndTheRunningSimulationRestarts()
+        ' the settings have the add-on switched off
+        Dim off As New UI.settings_information With {.doWeatherDelay = False}
+        off.addons.Add(New addon_schedule_information With {.name = DataFolder.AddonName})
+        Dim sim = Load(off)
+        ' its aircraft keeps an id of its own: the GA placeholders start above it
+        Dim bbbID = sim.addons.Single.flight.Single.acftID
+        Assert.DoesNotContain(sim.sched.flight, Function(f) f.acftID = bbbID)
         StartAt(1, 10, 20)
         Pause()
-        Assert.Contains(sim.flights, Function(f) f.fltNum = 500)
-        ' UTLive's list box records the choice in the shared settings and calls the engine
-        sim.settings.addons.Single.IsSelected = False
-        sim.remove_addon_schedule(DataFolder.AddonName, True)
-        Pause()
-        Assert.DoesNotContain(sim.sched.flight, Function(f) f.cCode = "BBB")
         Assert.Equal({100, 101, 201, 300}, Nums(sim.flights))
+        ' UTLive's list box records the choice in the shared settings and calls the engine
         sim.settings.addons.Single.IsSelected = True
         sim.activate_addon_schedule(DataFolder.AddonName)
         Pause()
         Assert.Single(sim.sched.flight, Function(f) f.cCode = "BBB")
         Assert.Equal({100, 101, 201, 300, 500}, Nums(sim.flights))
+        Assert.Matches("^N[1-9][0-9]+[A-Z][A-Z]$", sim.flights.Single(Function(f) f.fltNum = 500).tailNumber)
+        sim.settings.addons.Single.IsSelected = False
+        sim.remove_addon_schedule(DataFolder.AddonName, True)
+        Pause()
+        Assert.DoesNotContain(sim.sched.flight, Function(f) f.cCode = "BBB")
+        Assert.Equal({100, 101, 201, 300}, Nums(sim.flights))
     End Sub
 
     <Fact>
@@ -253,14 +267,21 @@ Public Class utlSimulatorTests
         Pause()
         Dim aal100 = sim.flights.Single(Function(f) f.fltNum = 100)
         Assert.Equal("10:00a", aal100.schedDepTime)
+        ' UTLive changes the setting and passes it on
+        sim.settings.use24Hour = True
         sim.setUse24(True)
         Assert.Equal("10:00", aal100.schedDepTime)
         Assert.Equal("11:00", aal100.schedArrTime)
+        ' flights made after a reset take it too
+        sim.fv_reset_simulation()
+        Pause()
+        Assert.Equal("10:00", sim.flights.Single(Function(f) f.fltNum = 100).schedDepTime)
     End Sub
 
     <Fact>
     Public Sub SimulatorGetsGroundTouchAndGoFlightPlanEnRouteAircraftAndItsBoard()
-        Dim sim = Load()
+        Dim sim = LoadWithAddon("Parked", DataFolder.Leg("AAL", "AAL", 400, "B738", "KBBB", "USA", 1740, "KAAA", "USA", 1800, 1),
+                                DataFolder.Leg("AAL", "AAL", 401, "B738", "KAAA", "USA", 2340, "KBBB", "USA", 2400, 1))
         Dim ground As New List(Of FltSim.onGround_Information)
         Dim tng, plans, enroute As New List(Of FltSim.enroute_Information)
         Dim dep, arr As List(Of simulation.sb_fs_flight)
@@ -279,14 +300,17 @@ Public Class utlSimulatorTests
         sim.fs_adjust_simClock(1, 10, 21, 0)
         sim.fs_update_enroute_simulator()
 
-        ' aircraft 2 stands at KAAA between AAL 200 (in at 10:00) and AAL 201 (out at 11:00)
+        ' aircraft 2 (AAL 201 out at 11:00) is a flight already; the add-on's aircraft stands at KAAA
+        ' between AAL 400 (in at 06:00) and AAL 401 (out at 13:00)
         Dim parked = Assert.Single(ground)
+        Assert.Equal(401, parked.fltnum)
         Assert.Equal("KAAA", parked.icao)
         Assert.Equal("KBBB", parked.arr)
         Assert.Equal("Test AAL B738", parked.title)
-        ' KCCC, 3.7 nm away, has no airline traffic: a GA aircraft flies circuits there
-        Assert.Equal("KCCC", tng.First.icao)
-        Assert.Equal("Test XXX GL0", tng.First.title)
+        ' KCCC, 3.7 nm away, has no airline traffic: a GA aircraft flies circuits there, sent once
+        Dim circuits = Assert.Single(tng)
+        Assert.Equal("KCCC", circuits.icao)
+        Assert.Equal("Test XXX GL0", circuits.title)
         ' AAL 300 taxis out for KBBB; AAL 100 and BBB 500 are in the air within 50 nm
         Assert.Equal(300, plans.First.fltnum)
         Assert.Equal({100, 500}, enroute.Select(Function(e) e.fltnum).Distinct.OrderBy(Function(n) n))
@@ -297,6 +321,12 @@ Public Class utlSimulatorTests
         sim.fs_initiate_statusboard()
         Assert.Equal({100, 201, 300}, dep.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
         Assert.Equal(500, Assert.Single(arr).fltNum)
+
+        ' the simulator reports aircraft 1 on the airports of one of its legs (AAL 100, AAL 101): that
+        ' leg is linked, not the first one with its tail
+        Dim leg = sim.flights.Last(Function(f) f.fltNum = 100 OrElse f.fltNum = 101)
+        sim.fs_link_ai_aircraft(leg.tailNumber, New FltSim.aiAircaft_Information With {.dep = leg.dep.icao, .arr = leg.arr.icao})
+        Assert.True(leg.inFS)
     End Sub
 
     <Fact>
@@ -305,29 +335,38 @@ Public Class utlSimulatorTests
                                   IO.File.WriteAllText(IO.Path.Combine(folder, "Schedules", "broken.xml"), "<addon_schedule><name>")
                                   Dim bad As New addon_schedule With {.name = "Bad leg"}
                                   bad.schedule.Add(DataFolder.Leg("AAL", "AAL", 900, "B738", "KAAA", "USA", 2070, "KBBB", "USA", 2070, 1))
+                                  ' 55 nm at 450 kt take 7.3 minutes: AAL 600 (in the air 10:12 to 10:20) is at KBBB
+                                  ' when it is first placed, AAL 601 (10:13 to 10:21) gets there on its way
+                                  bad.schedule.Add(DataFolder.Leg("AAL", "AAL", 600, "B738", "KAAA", "USA", 2047, "KBBB", "USA", 2065, 2))
+                                  bad.schedule.Add(DataFolder.Leg("AAL", "AAL", 601, "B738", "KAAA", "USA", 2048, "KBBB", "USA", 2066, 3))
                                   DataFolder.WriteAddon(folder, bad)
                               End Sub)
         Assert.Equal({"Bad leg", DataFolder.AddonName}, sim.addons.Select(Function(a) a.name).OrderBy(Function(n) n))
         Assert.Contains(sim.sched.flight, Function(f) f.fltnum = 900)
+        ' both add-ons number their aircraft from 1: each keeps an id of its own
+        Assert.NotEqual(sim.sched.flight.Single(Function(f) f.fltnum = 900).acftID, sim.sched.flight.Single(Function(f) f.fltnum = 500).acftID)
+        Dim seconds As Integer
+        AddHandler sim.clock_secondElapsed, Sub() Threading.Interlocked.Increment(seconds)
         StartAt(1, 10, 20)
+        Assert.True(WaitFor(Function() seconds > 90), "wait 6")
         Pause()
-        Assert.Equal({100, 101, 201, 300, 500}, Nums(sim.flights))
+        ' both wait at KBBB until their landing minute (AAL 600 taxis in since 10:21)
+        Assert.Equal({100, 101, 201, 300, 500, 600, 601}, Nums(sim.flights))
+        Dim aal601 = sim.flights.Single(Function(f) f.fltNum = 601)
+        Assert.Equal(flight_phase.in_flight, aal601.status)
+        Assert.Equal(0, AviationMath.AviationMath.DistanceBetweenPoints(aal601.arr.loc, aal601.curSimPos.loc), 3)
     End Sub
 
     <Fact>
     Public Sub LegsAcrossTheEndOfTheWeekAreLoadedOnce()
-        Dim sim = Load(extra:=Sub(folder)
-                                  Dim late As New addon_schedule With {.name = "Late"}
-                                  late.schedule.Add(DataFolder.Leg("AAL", "AAL", 800, "B738", "KAAA", "USA", 10000, "KBBB", "USA", 10060, 1))
-                                  late.schedule.Add(DataFolder.Leg("AAL", "AAL", 801, "B738", "KBBB", "USA", 60, "KAAA", "USA", 120, 1))
-                                  DataFolder.WriteAddon(folder, late)
-                              End Sub)
-        ' Monday 00:20: the load window runs from Sunday 22:20 to Monday 02:20
+        Dim sim = LoadWithAddon("Late", DataFolder.Leg("AAL", "AAL", 800, "B738", "KAAA", "USA", 10030, "KBBB", "USA", 50, 1),
+                                DataFolder.Leg("AAL", "AAL", 801, "B738", "KBBB", "USA", 60, "KAAA", "USA", 120, 1))
+        ' Monday 00:20: the load window runs from Sunday 22:20 to Monday 02:20; AAL 800 is in the air
         sim.fs_start_simulator(0, 0, 20, 0)
         Assert.Equal({800, 801}, Nums(sim.flights))
-        ' Sunday's leg is done and leaves the list; while it stays in the window it is not loaded again
-        sim.fs_adjust_simClock(0, 0, 21, 0)
-        sim.fs_adjust_simClock(0, 0, 22, 0)
+        ' Sunday's leg is done at 00:55 and leaves the list; while it stays in the window it is not loaded again
+        sim.fs_adjust_simClock(0, 0, 56, 0)
+        sim.fs_adjust_simClock(0, 0, 57, 0)
         Assert.Equal({801}, Nums(sim.flights))
     End Sub
 
@@ -355,5 +394,9 @@ Public Class utlSimulatorTests
         sim.fv_unpause_simClock()
         Assert.True(WaitFor(Function() sim.zMin = 21), "wait 4")
         Assert.True(WaitFor(Function() updates > before), "wait 5")
+
+        ' BBB 500 is at the gate from 10:50 to 10:55 and stays on KAAA's arrivals board
+        sim.fv_adjust_simClock(1, 10, 52)
+        Assert.True(WaitFor(Function() sim.sbFlights.Any(Function(f) f.fltNum = 500 AndAlso f.status = flight_phase.deplaning)), "wait 6")
     End Sub
 End Class

@@ -289,8 +289,8 @@ Public Class simFlight
     End Sub
     ''' <summary>
     ''' Replays the route from takeoff one minute at a time until ctime equals zulu. Each minute
-    ''' covers useSpeed/60, so 480 per hour gives 8 per minute. Returns Nothing if zulu is never
-    ''' reached on the route.
+    ''' covers useSpeed/60, so 480 per hour gives 8 per minute. If the route ends before zulu, the
+    ''' flight waits at its destination.
     ''' </summary>
     Private Function find_intial_position(ByVal zulu As Integer) As position
         Try
@@ -337,6 +337,7 @@ Public Class simFlight
                         End If
                     End If
                 Next
+                Return (create_position(flightPlan.legs.Last.loc, useSpeed, flightPlan.legs.Last.hdg, (flightPlan.legs.Count - 1)))
             End If
         Catch ex As Exception
             [status] = flight_phase.cancelled
@@ -345,8 +346,7 @@ Public Class simFlight
     End Function
     ''' <summary>
     ''' Advances curSimPos by useSpeed/120 per call, half the per-minute distance of
-    ''' find_intial_position; 480 per hour gives 4. Once _curWaypointIndex reaches legs.Count this
-    ''' returns Nothing, which update_simulated_flight turns into cancelled.
+    ''' find_intial_position; 480 per hour gives 4. Past the last waypoint the flight waits there.
     ''' </summary>
     Private Function find_incremental_position() As position
         Try
@@ -392,7 +392,7 @@ Public Class simFlight
     ''' Moves _curWaypointIndex past the reached waypoint and past any later legs shorter than the
     ''' leftover step. It then returns the distance still to go to the new waypoint. Example: a step
     ''' of 4 with 1 remaining leaves 3, and a next leg of 10 returns 7. PositiveInfinity means the
-    ''' route ran out.
+    ''' route ran out, and the index stays on the last waypoint.
     ''' </summary>
     Private Function next_active_remainder(ByVal stepDistance As Double, _
                                            ByVal remain As Double, ByVal idx As Integer) As Double
@@ -417,6 +417,7 @@ Public Class simFlight
                 Return Double.PositiveInfinity
             End If
         Else
+            _curWaypointIndex = (flightPlan.legs.Count - 1)
             Return Double.PositiveInfinity
         End If
     End Function
@@ -612,8 +613,9 @@ Public Class simFlight
                 .schedDeparture = sched.dLocal
                 .schedArrival = sched.aLocal
             End With
-            ' Cancels whenever the landing minute is numerically below the takeoff minute.
-            If (times.zulu.land < times.zulu.takeoff) Then [status] = flight_phase.cancelled
+            ' A landing minute below takeoff crosses the end of the week. Only a span longer than
+            ' a day cancels, as a block shorter than the ten taxi minutes gives.
+            If (times.zulu.land < times.zulu.takeoff) AndAlso (scheduledMinutes > 1440) Then [status] = flight_phase.cancelled
         Catch ex As Exception
             [status] = flight_phase.cancelled
         End Try

@@ -457,6 +457,8 @@ Partial Public Class utlSimulator
                 Exit For
             End If
         Next
+        ' Tails are made again, so an addon that was off at load gets them too.
+        generate_tail_numbers()
         If isRunning Then
             restart_simulator()
         End If

@@ -499,9 +499,9 @@ Partial Public Class utlSimulator
         Try
             If flights.Count > 0 Then
                 ' Loops over a copy of the list, and only the first flight with a matching tail
-                ' number is linked.
+                ' number and the airports the simulator reports is linked.
                 For Each fl In flights.ToList
-                    If fl IsNot Nothing AndAlso fl.tailNumber = tailNum Then
+                    If fl IsNot Nothing AndAlso fl.tailNumber = tailNum AndAlso fl.dep.icao = fsInfo.dep AndAlso fl.arr.icao = fsInfo.arr Then
                         fl.neverMore = True
                         fl.inFS = True
                         ' A simulator aircraft in the "sleep" state is marked as present but not

@@ -639,7 +639,7 @@ Partial Public Class utlSimulator
             For Each afsch As fltinfo.flight_schedule In schedules
                 ' Each created flight uses up the next maintenance and update values in order,
                 ' so the loading order decides which values each flight gets.
-                sFlight = New simFlight(afsch, zulu, use24Hour, nextMaintenanceValue, maintenanceMax, nextUpdateValue, simRandom, info, productPath, _plansDictionary, settings.doWeatherDelay)
+                sFlight = New simFlight(afsch, zulu, settings.use24Hour, nextMaintenanceValue, maintenanceMax, nextUpdateValue, simRandom, info, productPath, _plansDictionary, settings.doWeatherDelay)
                 ' Cancelled flights are never added.
                 If sFlight IsNot Nothing AndAlso Not sFlight.status = fltinfo.flight_phase.cancel Then _
                 flightList.Add(sFlight)

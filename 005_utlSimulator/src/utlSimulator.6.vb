@@ -88,8 +88,8 @@ Partial Public Class utlSimulator
         ' Ground stays longer than one day are not counted as parked.
         Dim maxGapMinutes As Integer = 1440
 
-        ' The result starts from the earliest leg, and its times and route are overwritten only
-        ' when a match is found.
+        ' The result starts from the earliest leg, and its times, route and flight number are
+        ' overwritten only when a match is found.
         Dim tmpReturn As New onGround_Information(theFlights.First, aptID)
         Try
 
@@ -202,6 +202,7 @@ Partial Public Class utlSimulator
                                     tmpReturn.dep_iso = theFlights(depIndex).dep_iso
                                     tmpReturn.arr = theFlights(depIndex).arr
                                     tmpReturn.arr_iso = theFlights(depIndex).arr_iso
+                                    tmpReturn.fltnum = theFlights(depIndex).fltnum
 
                                     ' With doNeverMore, a departure already flagged neverMore
                                     ' gives Nothing. An unflagged one is flagged before it is
@@ -244,6 +245,7 @@ Partial Public Class utlSimulator
                                     tmpReturn.dep_iso = theFlights(depIndex).dep_iso
                                     tmpReturn.arr = theFlights(depIndex).arr
                                     tmpReturn.arr_iso = theFlights(depIndex).arr_iso
+                                    tmpReturn.fltnum = theFlights(depIndex).fltnum
 
                                     If doNeverMore Then
                                         If theFlights(depIndex).neverMore = False Then

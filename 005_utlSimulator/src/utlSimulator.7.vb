@@ -104,7 +104,8 @@ Partial Class utlSimulator
         Try
 
             ' Flights are advanced from 30 minutes before their scheduled departure on; those due
-            ' later in the 120-minute load window keep the status they were made with.
+            ' later in the 120-minute load window keep the status they were made with. A flight
+            ' is placed at once, then advanced half a minute at its own second and 30 seconds later.
             Dim minZulu As Integer = limit_time(zulu + 30)
 
             clean_simflights()
@@ -112,7 +113,7 @@ Partial Class utlSimulator
             ' not alter the set being looped over.
             For Each sf As simFlight In (From flight In flights
                                            Where Not time_in_range(limit_time(minZulu + 1), limit_time(zulu + 120), flight.times.zulu.schedDeparture) _
-                                           And flight.isComplete = False).ToList
+                                           And flight.isComplete = False And (flight.updateSecond = zSec Mod 30 Or Not flight.posCreated)).ToList
 
                 sf.update_simulated_flight(zulu)
             Next
@@ -274,7 +275,7 @@ Partial Class utlSimulator
                                     Case flight_phase.on_ground, flight_phase.delayed_on_ground, flight_phase.boarding,
                                         flight_phase.taxi_out
                                         sbFlights.Add(newBoardFlight(sf, bType))
-                                    Case flight_phase.in_flight
+                                    Case flight_phase.in_flight, flight_phase.taxi_in, flight_phase.deplaning
                                         sbFlights.Add(newBoardFlight(sf, bType))
                                 End Select
                             Next
@@ -343,7 +344,7 @@ Partial Class utlSimulator
             clean_simflights()
             For Each sf As simFlight In (From flight In flights
                                            Where Not time_in_range(limit_time(minZulu + 1), limit_time(zulu + 120), flight.times.zulu.schedDeparture) _
-                                           And flight.isComplete = False).ToList
+                                           And flight.isComplete = False And (flight.updateSecond = zSec Mod 30 Or Not flight.posCreated)).ToList
 
                 sf.update_simulated_flight(zulu)
             Next

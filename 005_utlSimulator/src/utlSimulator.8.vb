@@ -207,13 +207,13 @@ Partial Public Class utlSimulator
         'now check to see if we are too high up to create ground traffic
         If userAltitude > settings.simSettings.ongroundAltitude Then Exit Sub
         'if we get here we don't have limits so first grab airports within the maximum airport range
-        Dim aptList = (From apts As airport_information In info.airports Where apts.dist <= settings.simSettings.ongroundDistance).ToList
+        Dim aptList = (From apts As airport_information In info.airports Where apts.dist <= settings.simSettings.ongroundDistance AndAlso apts.tgSet = False).ToList
         If aptList Is Nothing Then Exit Sub
         'now we have airports, create planes based on runway info
         For Each apt As airport_information In aptList
 
             ' Airports that appear as origin or destination in any schedule get no touch-and-go
-            ' traffic. tgSet is marked in both branches.
+            ' traffic. tgSet is marked in both branches, so each airport is visited once.
             If Not airport_has_commercial(apt) Then
                 apt.tgSet = True
 

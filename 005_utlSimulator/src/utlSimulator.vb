@@ -395,9 +395,10 @@ Partial Public Class utlSimulator
     End Sub
 
     ''' <summary>
-    ''' The addon IDs are shifted inside load_addon_schedules, so this maximum already covers base
-    ''' and addon flights. The placeholder IDs therefore start above both. If the schedule is empty,
-    ''' the maximum stays Int32.MinValue and the placeholders get IDs just above it.
+    ''' The addon IDs are shifted inside load_addon_schedules, so this maximum covers base and
+    ''' addon flights, switched off addons too. The placeholder IDs therefore start above all. If
+    ''' the schedule is empty, the maximum stays Int32.MinValue and the placeholders get IDs just
+    ''' above it.
     ''' </summary>
     Private Sub load_schedule_files()
         Try
@@ -408,7 +409,7 @@ Partial Public Class utlSimulator
             load_addon_schedules()
 
             Dim maxAcftID As Int32 = Int32.MinValue
-            For Each f In sched.flight
+            For Each f In sched.flight.Concat(addons.SelectMany(Function(a) a.flight))
                 If f.acftID > maxAcftID Then maxAcftID = f.acftID
             Next
 
@@ -500,8 +501,8 @@ Partial Public Class utlSimulator
 
     Private Sub load_addon_schedules()
         Try
-            ' This is computed before any addon flight is appended, so the offset reflects only
-            ' the encrypted schedule.
+            ' This is computed before any addon flight is appended, so the first addon's offset
+            ' reflects only the encrypted schedule.
             Dim maxAcftID As Int32 = Int32.MinValue
             For Each f In sched.flight
                 If f.acftID > maxAcftID Then maxAcftID = f.acftID
@@ -532,11 +533,13 @@ Partial Public Class utlSimulator
             Next
             For Each a In addons
                 For Each f In a.flight
-                    ' Addon IDs are offset by the highest base-schedule ID rather than renumbered.
-                    ' With a base maximum of 4200, addon aircraft 3 becomes 4203. If the base
-                    ' schedule is empty, the offset is Int32.MinValue.
+                    ' Addon IDs are offset by the highest ID so far rather than renumbered. With
+                    ' a base maximum of 4200, addon aircraft 3 becomes 4203, and the next addon
+                    ' is offset from its highest ID. If the base schedule is empty, the first
+                    ' offset is Int32.MinValue.
                     f.acftID += maxAcftID
                 Next
+                If a.flight.Count > 0 Then maxAcftID = a.flight.Max(Function(f) f.acftID)
 
                 Dim FoundFile As Boolean = False
                 ' Names are matched trimmed and case-insensitively. A known but unselected addon
