@@ -533,11 +533,11 @@ Partial Public Class utlSimulator
             Next
             For Each a In addons
                 For Each f In a.flight
-                    ' Addon IDs are offset by the highest ID so far rather than renumbered. With
-                    ' a base maximum of 4200, addon aircraft 3 becomes 4203, and the next addon
-                    ' is offset from its highest ID. If the base schedule is empty, the first
-                    ' offset is Int32.MinValue.
-                    f.acftID += maxAcftID
+                    ' Addon IDs are offset past the highest ID so far rather than renumbered.
+                    ' With a base maximum of 4200, addon aircraft 3 becomes 4204, and the next
+                    ' addon is offset past its highest ID. If the base schedule is empty, the
+                    ' first offset is Int32.MinValue + 1.
+                    f.acftID += maxAcftID + 1
                 Next
                 If a.flight.Count > 0 Then maxAcftID = a.flight.Max(Function(f) f.acftID)
 
