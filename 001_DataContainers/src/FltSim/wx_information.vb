@@ -244,10 +244,11 @@ Public Class wx_information
                     Dim L = Integer.Parse(Left(layerData, 1))
                     Dim CC = layerData.Substring(1, 2).Trim
                     Dim CL = Integer.Parse(layerData.Substring(3, 3)) * 100
-
+                    If L < 5 Then Return False
                     Me.cld_base = CL
                 Else
                     Dim CC = Left(layerData, 3)
+                    If CC = "FEW" OrElse CC = "SCT" Then Return False
                     Dim CL = Integer.Parse(layerData.Substring(3, 3)) * 100
                     Me.cld_base = CL
                 End If
@@ -378,18 +379,18 @@ Public Class wx_information
     Private Function decode_datetime(ByVal data As String) As Boolean
         Try
             Dim hr As Integer = 0 : Dim min As Integer = 0
-            ' A length of 4 or 6 takes the hour from the first two characters, while 5 or 7 skip
+            ' A length of 4 or 5 takes the hour from the first two characters, while 6 or 7 skip
             ' two characters first. For example, "1550" and "121550Z" both give "15:50Z".
             Select Case data.Trim.Length
                 Case Is = 4
                     hr = CInt(data.Substring(0, 2))
                     min = CInt(data.Substring(2, 2))
                 Case Is = 5
-                    hr = CInt(data.Substring(2, 2))
-                    min = CInt(data.Substring(4, 2))
-                Case Is = 6
                     hr = CInt(data.Substring(0, 2))
                     min = CInt(data.Substring(2, 2))
+                Case Is = 6
+                    hr = CInt(data.Substring(2, 2))
+                    min = CInt(data.Substring(4, 2))
                 Case Is = 7
                     hr = CInt(data.Substring(2, 2))
                     min = CInt(data.Substring(4, 2))
