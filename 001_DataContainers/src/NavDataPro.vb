@@ -33,61 +33,57 @@ Public Class NavDataPro
 
             Dim outList As New List(Of AirwayPoint)
             If IO.File.Exists(fName) Then
-                Dim fs As New IO.FileStream(fName, IO.FileMode.Open)
-                Dim rdr As New IO.BinaryReader(fs)
-                ' Layout: an Int32 point count, then for each point a length-prefixed ident, a
-                ' type byte, latitude and longitude doubles, and an Int32 connection count.
-                ' BinaryReader has no field markers, so this order must match the writer exactly
-                ' or every later value is misread.
-                Dim pCount As Integer = rdr.ReadInt32
+                Using fs As New IO.FileStream(fName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read),
+                      rdr As New IO.BinaryReader(fs)
+                    ' Layout: an Int32 point count, then for each point a length-prefixed ident, a
+                    ' type byte, latitude and longitude doubles, and an Int32 connection count.
+                    ' BinaryReader has no field markers, so this order must match the writer exactly
+                    ' or every later value is misread.
+                    Dim pCount As Integer = rdr.ReadInt32
 
-                For i = 1 To pCount
-                    Dim ident As String = rdr.ReadString
-                    ' The stored byte is widened directly to airway_type.
-                    Dim pType As airway_type = rdr.ReadByte
-                    Dim lat As Double = rdr.ReadDouble
-                    Dim lon As Double = rdr.ReadDouble
-                    Dim pt As New AirwayPoint
-                    pt.ident = ident
-                    pt.pType = pType
-                    pt.loc = New AviationMath.Location(lat, lon)
+                    For i = 1 To pCount
+                        Dim ident As String = rdr.ReadString
+                        ' The stored byte is widened directly to airway_type.
+                        Dim pType As airway_type = rdr.ReadByte
+                        Dim lat As Double = rdr.ReadDouble
+                        Dim lon As Double = rdr.ReadDouble
+                        Dim pt As New AirwayPoint
+                        pt.ident = ident
+                        pt.pType = pType
+                        pt.loc = New AviationMath.Location(lat, lon)
 
-                    Dim cCount As Integer = rdr.ReadInt32
+                        Dim cCount As Integer = rdr.ReadInt32
 
-                    ' Each connection holds ident, type byte, latitude, longitude, airway name,
-                    ' Int32 index, heading and distance. Heading and distance are taken as stored,
-                    ' not recomputed.
-                    For j = 1 To cCount
-                        Dim cId As String = rdr.ReadString
-                        Dim [cType] As airway_type = rdr.ReadByte
-                        Dim cLat As Double = rdr.ReadDouble
-                        Dim cLon As Double = rdr.ReadDouble
-                        Dim awy As String = rdr.ReadString
-                        Dim cidx As Integer = rdr.ReadInt32
-                        Dim chead As Double = rdr.ReadDouble
-                        Dim cdist As Double = rdr.ReadDouble
-                        Dim con As New AirwayConnection
-                        con.ident = cId
-                        con.aType = [cType]
-                        con.loc = New AviationMath.Location(cLat, cLon)
-                        con.airway = awy.Trim()
-                        con.idx = cidx
-                        con.heading = chead
-                        con.distance = cdist
-                        pt.connections.Add(con)
+                        ' Each connection holds ident, type byte, latitude, longitude, airway name,
+                        ' Int32 index, heading and distance. Heading and distance are taken as stored,
+                        ' not recomputed.
+                        For j = 1 To cCount
+                            Dim cId As String = rdr.ReadString
+                            Dim [cType] As airway_type = rdr.ReadByte
+                            Dim cLat As Double = rdr.ReadDouble
+                            Dim cLon As Double = rdr.ReadDouble
+                            Dim awy As String = rdr.ReadString
+                            Dim cidx As Integer = rdr.ReadInt32
+                            Dim chead As Double = rdr.ReadDouble
+                            Dim cdist As Double = rdr.ReadDouble
+                            Dim con As New AirwayConnection
+                            con.ident = cId
+                            con.aType = [cType]
+                            con.loc = New AviationMath.Location(cLat, cLon)
+                            con.airway = awy.Trim()
+                            con.idx = cidx
+                            con.heading = chead
+                            con.distance = cdist
+                            pt.connections.Add(con)
+
+                        Next
+
+                        outList.Add(pt)
 
                     Next
 
-                    outList.Add(pt)
-
-                Next
-
-                rdr.Close()
-                rdr.Dispose()
-                fs.Close()
-                fs.Dispose()
-
-                Return outList
+                    Return outList
+                End Using
             Else
                 Return Nothing
             End If
@@ -102,37 +98,33 @@ Public Class NavDataPro
 
             Dim outList As New List(Of Navaid)
             If IO.File.Exists(fName) Then
-                Dim fs As New IO.FileStream(fName, IO.FileMode.Open)
-                Dim rdr As New IO.BinaryReader(fs)
-                ' Layout: a count, then for each navaid the ident, name, frequency and region
-                ' strings followed by latitude and longitude. Objects built here bypass the string
-                ' constructor, so its RW name filter never sets skipNavaid.
-                Dim pCount As Integer = rdr.ReadInt32
+                Using fs As New IO.FileStream(fName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read),
+                      rdr As New IO.BinaryReader(fs)
+                    ' Layout: a count, then for each navaid the ident, name, frequency and region
+                    ' strings followed by latitude and longitude. Objects built here bypass the string
+                    ' constructor, so its RW name filter never sets skipNavaid.
+                    Dim pCount As Integer = rdr.ReadInt32
 
-                For i = 1 To pCount
-                    Dim ident As String = rdr.ReadString
-                    Dim nm As String = rdr.ReadString
-                    Dim freq As String = rdr.ReadString
-                    Dim reg As String = rdr.ReadString
-                    Dim lat As Double = rdr.ReadDouble
-                    Dim lon As Double = rdr.ReadDouble
-                    Dim nav As New Navaid
-                    nav.ident = ident
-                    nav.name = nm
-                    nav.freq = freq
-                    nav.region = reg
-                    nav.loc = New AviationMath.Location(lat, lon)
+                    For i = 1 To pCount
+                        Dim ident As String = rdr.ReadString
+                        Dim nm As String = rdr.ReadString
+                        Dim freq As String = rdr.ReadString
+                        Dim reg As String = rdr.ReadString
+                        Dim lat As Double = rdr.ReadDouble
+                        Dim lon As Double = rdr.ReadDouble
+                        Dim nav As New Navaid
+                        nav.ident = ident
+                        nav.name = nm
+                        nav.freq = freq
+                        nav.region = reg
+                        nav.loc = New AviationMath.Location(lat, lon)
 
-                    outList.Add(nav)
+                        outList.Add(nav)
 
-                Next
+                    Next
 
-                rdr.Close()
-                rdr.Dispose()
-                fs.Close()
-                fs.Dispose()
-
-                Return outList
+                    Return outList
+                End Using
             Else
                 Return Nothing
             End If
@@ -147,32 +139,28 @@ Public Class NavDataPro
 
             Dim outList As New List(Of Waypoint)
             If IO.File.Exists(fName) Then
-                Dim fs As New IO.FileStream(fName, IO.FileMode.Open)
-                Dim rdr As New IO.BinaryReader(fs)
-                ' Layout: a count, then for each waypoint the ident and region strings followed by
-                ' latitude and longitude.
-                Dim pCount As Integer = rdr.ReadInt32
+                Using fs As New IO.FileStream(fName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read),
+                      rdr As New IO.BinaryReader(fs)
+                    ' Layout: a count, then for each waypoint the ident and region strings followed by
+                    ' latitude and longitude.
+                    Dim pCount As Integer = rdr.ReadInt32
 
-                For i = 1 To pCount
-                    Dim ident As String = rdr.ReadString
-                    Dim reg As String = rdr.ReadString
-                    Dim lat As Double = rdr.ReadDouble
-                    Dim lon As Double = rdr.ReadDouble
-                    Dim fix As New Waypoint
-                    fix.ident = ident
-                    fix.region = reg
-                    fix.loc = New AviationMath.Location(lat, lon)
+                    For i = 1 To pCount
+                        Dim ident As String = rdr.ReadString
+                        Dim reg As String = rdr.ReadString
+                        Dim lat As Double = rdr.ReadDouble
+                        Dim lon As Double = rdr.ReadDouble
+                        Dim fix As New Waypoint
+                        fix.ident = ident
+                        fix.region = reg
+                        fix.loc = New AviationMath.Location(lat, lon)
 
-                    outList.Add(fix)
+                        outList.Add(fix)
 
-                Next
+                    Next
 
-                rdr.Close()
-                rdr.Dispose()
-                fs.Close()
-                fs.Dispose()
-
-                Return outList
+                    Return outList
+                End Using
             Else
                 Return Nothing
             End If
@@ -187,56 +175,51 @@ Public Class NavDataPro
 
             Dim outList As New List(Of Procedure)
             If IO.File.Exists(fName) Then
-                Dim fs As New IO.FileStream(fName, IO.FileMode.Open)
-                Dim rdr As New IO.BinaryReader(fs)
-                ' Header: icao, type byte, name, RNAV flag, then three Int32 counts. The
-                ' transitions follow in the order common, runway, procedure.
-                Dim pCount As Integer = rdr.ReadInt32
+                Using fs As New IO.FileStream(fName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read),
+                      rdr As New IO.BinaryReader(fs)
+                    ' Header: icao, type byte, name, RNAV flag, then three Int32 counts. The
+                    ' transitions follow in the order common, runway, procedure.
+                    Dim pCount As Integer = rdr.ReadInt32
 
-                For i = 1 To pCount
+                    For i = 1 To pCount
 
-                    Dim icao As String = rdr.ReadString
-                    Dim ptype As airway_type = rdr.ReadByte
-                    Dim name As String = rdr.ReadString
-                    Dim isrnav As String = rdr.ReadBoolean
-                    Dim commonTrans As Integer = rdr.ReadInt32
-                    Dim rwyTrans As Integer = rdr.ReadInt32
-                    Dim procTrans As Integer = rdr.ReadInt32
+                        Dim icao As String = rdr.ReadString
+                        Dim ptype As airway_type = rdr.ReadByte
+                        Dim name As String = rdr.ReadString
+                        Dim isrnav As String = rdr.ReadBoolean
+                        Dim commonTrans As Integer = rdr.ReadInt32
+                        Dim rwyTrans As Integer = rdr.ReadInt32
+                        Dim procTrans As Integer = rdr.ReadInt32
 
-                    Dim proc As New Procedure
-                    proc.icao = icao
-                    proc.procType = ptype
-                    proc.name = name
-                    proc.isRNAV = isrnav
+                        Dim proc As New Procedure
+                        proc.icao = icao
+                        proc.procType = ptype
+                        proc.name = name
+                        proc.isRNAV = isrnav
 
-                    ' A positive count reads exactly one common transition.
-                    If commonTrans > 0 Then
-                        proc.commonTransition = read_binary_transition(rdr)
-                    End If
+                        ' A positive count reads exactly one common transition.
+                        If commonTrans > 0 Then
+                            proc.commonTransition = read_binary_transition(rdr)
+                        End If
 
-                    If rwyTrans > 0 Then
-                        For j = 1 To rwyTrans
-                            proc.rwyTransition.Add(read_binary_transition(rdr))
-                        Next
-                    End If
+                        If rwyTrans > 0 Then
+                            For j = 1 To rwyTrans
+                                proc.rwyTransition.Add(read_binary_transition(rdr))
+                            Next
+                        End If
 
-                    If procTrans > 0 Then
-                        For j = 1 To procTrans
-                            proc.procTransition.Add(read_binary_transition(rdr))
-                        Next
-                    End If
+                        If procTrans > 0 Then
+                            For j = 1 To procTrans
+                                proc.procTransition.Add(read_binary_transition(rdr))
+                            Next
+                        End If
 
+                        outList.Add(proc)
 
-                    outList.Add(proc)
+                    Next
 
-                Next
-
-                rdr.Close()
-                rdr.Dispose()
-                fs.Close()
-                fs.Dispose()
-
-                Return outList
+                    Return outList
+                End Using
             Else
                 Return Nothing
             End If
