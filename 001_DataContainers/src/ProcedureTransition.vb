@@ -65,6 +65,7 @@ Public Class ProcedureTransition
 
         pTrans.transType = Me.transType
         pTrans.name = Me.name
+        pTrans.heading = Me.heading
 
         Dim retPT As ProcedureTransition = pTrans
 
