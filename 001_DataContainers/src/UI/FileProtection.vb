@@ -28,8 +28,8 @@ Namespace UI
         End Function
 
         Private Sub EncryptFile(ByVal sInputFilename As String, ByVal sOutputFilename As String)
-            Dim fsInput As New FileStream(sInputFilename, FileMode.Open, FileAccess.Read)
-            Dim fsEncrypted As New FileStream(sOutputFilename, FileMode.Create, FileAccess.Write)
+            Using fsInput As New FileStream(sInputFilename, FileMode.Open, FileAccess.Read), _
+                  fsEncrypted As New FileStream(sOutputFilename, FileMode.Create, FileAccess.Write)
 
             Dim DES As New DESCryptoServiceProvider
             DES.Key = ASCIIEncoding.ASCII.GetBytes(convertBytes(encPW))
@@ -42,6 +42,7 @@ Namespace UI
             cryptostream.Write(bytearrayinput, 0, bytearrayinput.Length)
             cryptostream.Close()
             fsInput.Close()
+            End Using
         End Sub
 
         Private Function DecryptFile(ByVal sInputFilename As String) As StreamReader
