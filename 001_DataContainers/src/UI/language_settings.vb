@@ -579,6 +579,7 @@ Namespace UI
             theClone.base_true = base_true
             theClone.base_false = base_false
 
+            theClone.button_modify = button_modify
             theClone.button_save_settings = button_save_settings
             theClone.button_save_repaints = button_save_repaints
             theClone.button_start_sim = button_start_sim
@@ -757,6 +758,7 @@ Namespace UI
             theClone.config_acft_fs_variation = config_acft_fs_variation
             theClone.config_acft_repaint_header = config_acft_repaint_header
             theClone.config_acft_repaint_instruction = config_acft_repaint_instruction
+            theClone.config_acft_sortby = config_acft_sortby
             theClone.config_fltsim_density_header = config_fltsim_density_header
             theClone.config_fltsim_density_instruction = config_fltsim_density_instruction
             theClone.config_fltsim_density_airline = config_fltsim_density_airline
@@ -824,6 +826,7 @@ Namespace UI
             theClone.config_installs_activesim_instruction_1 = config_installs_activesim_instruction_1
             theClone.config_installs_activesim_instruction_2 = config_installs_activesim_instruction_2
             theClone.config_installs_directory = config_installs_directory
+            theClone.config_installs_associated = config_installs_associated
             theClone.config_installs_main_directory = config_installs_main_directory
             theClone.config_installs_aircraft_directory = config_installs_aircraft_directory
             theClone.config_installs_aircraft_available = config_installs_aircraft_available
