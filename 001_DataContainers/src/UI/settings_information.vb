@@ -12,7 +12,7 @@ Namespace UI
     Public Class settings_information : Inherits PropertyChange : Implements ICloneable
 
         ''' <summary>
-        ''' One serializer is shared by all instances, and every constructor call replaces it.
+        ''' One serializer is shared by all instances, and the first constructor call creates it.
         ''' load_settings is Shared and uses this field, so at least one instance must be built
         ''' before a load.
         ''' </summary>
@@ -667,16 +667,17 @@ Namespace UI
             Set(value As String)
                 _noga = value
                 OnPropertyChanged("noga")
-                ' VB compares Nothing equal to String.Empty, so both leave nogaList untouched,
-                ' still holding its earlier entries. Any other string is split on "|". For
-                ' example, "C172|PA28" gives two entries, and "A||B" gives three, the middle one
-                ' empty. Duplicates are kept.
+                ' VB compares Nothing equal to String.Empty, so both leave nogaList empty. Any
+                ' other string is split on "|". For example, "C172|PA28" gives two entries, and
+                ' "A||B" gives three, the middle one empty. Duplicates are kept.
                 If value <> String.Empty Then
                     ' The old list object is emptied before it is replaced. Any reference taken
                     ' earlier from nogaList therefore ends up empty instead of holding stale
                     ' entries.
                     nogaList.Clear()
                     nogaList = value.Split("|"c).ToList
+                Else
+                    nogaList.Clear()
                 End If
             End Set
         End Property
@@ -688,13 +689,15 @@ Namespace UI
             Set(value As String)
                 _nobiz = value
                 OnPropertyChanged("nobiz")
-                ' VB compares Nothing equal to String.Empty, so both leave nobizList untouched.
+                ' VB compares Nothing equal to String.Empty, so both leave nobizList empty.
                 ' Any other string is split on "|" as for noga.
                 If value <> String.Empty Then
                     ' The old list object is emptied before it is replaced, so earlier references
                     ' to it end up empty.
                     nobizList.Clear()
                     nobizList = value.Split("|"c).ToList
+                Else
+                    nobizList.Clear()
                 End If
             End Set
         End Property
@@ -739,7 +742,7 @@ Namespace UI
             arrayOfTypes(0) = GetType(settings_information)
             ' XmlSerializer builds deserialized objects through this parameterless constructor, so
             ' loading also passes through here.
-            settingsInformation_Serializer = XmlSerializer.FromTypes(arrayOfTypes)(0)
+            If settingsInformation_Serializer Is Nothing Then settingsInformation_Serializer = XmlSerializer.FromTypes(arrayOfTypes)(0)
         End Sub
 
         Public Shared Function GetSingleton(ByVal thePath As String) As settings_information
@@ -761,11 +764,12 @@ Namespace UI
             ' When there is no file, the instance keeps the field defaults and nothing is written
             ' until save_settings is called.
             If My.Computer.FileSystem.FileExists(filePath) Then
-                Dim theReader As New StreamReader(filePath)
+                Using theReader As New StreamReader(filePath)
                 ' Deserialization runs the public setters. As a result, noga and nobiz rebuild
                 ' their lists, and the change notifications fire on the new object.
                 _thisInstance = CType(settingsInformation_Serializer.Deserialize(theReader), settings_information)
                 theReader.Close()
+                End Using
             End If
         End Sub
 
@@ -884,6 +888,7 @@ Namespace UI
             For Each addon As fltinfo.addon_schedule_information In Me.addons
                 newSetting.addons.Add(CType(addon.Clone, fltinfo.addon_schedule_information))
             Next
+            newSetting.nogaList.Clear()
             For Each nogaItem As String In Me.nogaList
                 newSetting.nogaList.Add(nogaItem)
             Next
