@@ -332,7 +332,7 @@ Namespace simulation
                 Dim hours As Integer
                 Dim scheddtime As Integer = sched_time
 
-                While scheddtime > 1440
+                While scheddtime >= 1440
                     scheddtime = scheddtime - 1440
                 End While
 
