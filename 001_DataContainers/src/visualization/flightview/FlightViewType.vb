@@ -56,6 +56,7 @@ Public Class Clock
     Public Event intervalElapsed()
     Private ReadOnly theTimer As System.Timers.Timer
     Private timerSeconds As Integer, timerMS As Long
+    Private isStopped As Boolean = False
  
     Private Const _intervalMS As Long = 1
 
@@ -196,14 +197,20 @@ Public Class Clock
         ' Resetting both baselines makes the first step come one full interval after starting.
         timerSeconds = System.DateTime.Now.TimeOfDay.TotalSeconds
         timerMS = System.DateTime.Now.TimeOfDay.TotalMilliseconds()
-        theTimer.Interval = _intervalMS
-        theTimer.AutoReset = False
-        theTimer.Enabled = True
+        SyncLock theTimer
+            isStopped = False
+            theTimer.Interval = _intervalMS
+            theTimer.AutoReset = False
+            theTimer.Enabled = True
+        End SyncLock
         isPaused = False
     End Sub
 
     Public Sub stopClock()
-        theTimer.Stop()
+        SyncLock theTimer
+            isStopped = True
+            theTimer.Stop()
+        End SyncLock
         isPaused = True
     End Sub
 
@@ -248,9 +255,13 @@ Public Class Clock
 
         ' AutoReset is False, so the timer is re-armed only here at the end. This keeps one tick
         ' from overlapping the next while a handler is still running.
-        theTimer.Interval = _intervalMS
-        theTimer.AutoReset = False
-        theTimer.Enabled = True
+        SyncLock theTimer
+            If (Not isStopped) Then
+                theTimer.Interval = _intervalMS
+                theTimer.AutoReset = False
+                theTimer.Enabled = True
+            End If
+        End SyncLock
     End Sub
 End Class
 
