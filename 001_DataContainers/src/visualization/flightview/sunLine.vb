@@ -376,9 +376,9 @@ Public Class SunLine
             ' Each band blends two curves. returnValue is the curve for the band's lower
             ' declination and outerLon the curve for its upper one, weighted by innerLon, the
             ' position within the band. Each band's upper curve is the next band's lower curve,
-            ' and the bands cover abs(declination) from 1 to 23.5.
+            ' and the bands cover abs(declination) up to 23.5, with values below 1 held at 1.
             Select Case Math.Abs(declination)
-                Case 1 To 4.99
+                Case Is < 5
                     Dim value2 As Double = 0
                     ' This band's lower curve is held at its residual-5 value for smaller
                     ' residuals.
@@ -399,8 +399,8 @@ Public Class SunLine
                                 64.008 * (residual) + 59.5
 
                     ' Spreads declinations 1..5 over weights 0..1.
-                    innerLon = (Math.Abs(declination) - 1) / 4
-                Case 5 To 9.99
+                    innerLon = (Math.Max(Math.Abs(declination), 1) - 1) / 4
+                Case Is < 10
                     returnValue = -0.0479 * (Math.Pow(residual, 6)) + _
                                     0.9396 * (Math.Pow(residual, 5)) - _
                                     7.3438 * (Math.Pow(residual, 4)) + _
@@ -416,7 +416,7 @@ Public Class SunLine
                                 51 * (residual) + 59.5
 
                     innerLon = (Math.Abs(declination) - 5) / 5
-                Case 10 To 14.99
+                Case Is < 15
                     returnValue = -0.0326 * (Math.Pow(residual, 6)) + _
                                     0.6563 * (Math.Pow(residual, 5)) - _
                                     5.316 * (Math.Pow(residual, 4)) + _
@@ -432,7 +432,7 @@ Public Class SunLine
                                 37.408 * residual + 59.5
 
                     innerLon = (Math.Abs(declination) - 10) / 5
-                Case 15 To 19.99
+                Case Is < 20
                     returnValue = -0.0194 * (Math.Pow(residual, 6)) + _
                                     0.4042 * (Math.Pow(residual, 5)) - _
                                     3.4236 * (Math.Pow(residual, 4)) + _
@@ -446,7 +446,7 @@ Public Class SunLine
                                 4.5653 * residual + 67.714
 
                     innerLon = (Math.Abs(declination) - 15) / 5
-                Case 20 To 23.49
+                Case Is < 23.5
                     returnValue = -0.0758 * (Math.Pow(residual, 4)) + _
                                     0.6566 * (Math.Pow(residual, 3)) - _
                                     2.9167 * (Math.Pow(residual, 2)) + _
