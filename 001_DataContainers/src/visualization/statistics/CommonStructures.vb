@@ -111,7 +111,7 @@ Public Class StatisticsAirport
         End Get
         Set(ByVal value As List(Of fltinfo.airport_information))
             _dest = value
-            OnPropertyChanged("dest")
+            OnPropertyChanged("Dest")
         End Set
     End Property
 
