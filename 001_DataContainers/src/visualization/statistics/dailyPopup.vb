@@ -18,6 +18,7 @@ Public Class DailyPopup
         Set(ByVal newValue As Integer)
             _dayValue = newValue
             OnPropertyChanged("dayValue")
+            OnPropertyChanged("DayName")
         End Set
     End Property
 
@@ -58,6 +59,7 @@ Public Class DailyPopup
         Set(ByVal newValue As Integer)
             _domesticValue = newValue
             OnPropertyChanged("domesticValue")
+            OnPropertyChanged("DomesticDisplay")
         End Set
     End Property
 
@@ -68,6 +70,7 @@ Public Class DailyPopup
         Set(ByVal newValue As Integer)
             _internationalValue = newValue
             OnPropertyChanged("internationalValue")
+            OnPropertyChanged("InternationalDisplay")
         End Set
     End Property
 
@@ -78,6 +81,7 @@ Public Class DailyPopup
         Set(ByVal newValue As Integer)
             _totalValue = newValue
             OnPropertyChanged("totalValue")
+            OnPropertyChanged("TotalDisplay")
         End Set
     End Property
 
