@@ -28,7 +28,7 @@ Public Class DataModeConverter
         Catch ex As Exception
 
         End Try
-        Return Nothing
+        Return Visibility.Hidden
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
