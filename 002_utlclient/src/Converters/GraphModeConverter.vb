@@ -33,6 +33,7 @@ Public Class GraphModeConverter
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
         Dim strString As String = TryCast(parameter, String)
         If strString Is Nothing Then Return DependencyProperty.UnsetValue
+        If Not True.Equals(value) Then Return Binding.DoNothing
         Return [Enum].Parse(targetType, strString)
     End Function
 End Class
