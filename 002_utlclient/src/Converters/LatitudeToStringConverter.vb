@@ -20,8 +20,8 @@ Public Class LatitudeToStringConverter
                 ' 27 seconds.
                 Dim degrees As Integer = Fix(lat)
                 Dim minutes As Integer = Fix((lat - degrees) * 60)
-                Dim seconds As Integer = Fix(((((lat - degrees) * 60) - minutes) * 60))
-                Dim value_string As String = direction & " " & degrees.ToString("##0") & Chr(176) & " " & minutes.ToString("00") & """ " & seconds.ToString("00.00") & "'"
+                Dim seconds As Double = (((lat - degrees) * 60) - minutes) * 60
+                Dim value_string As String = direction & " " & degrees.ToString("##0") & Chr(176) & " " & minutes.ToString("00") & "' " & seconds.ToString("00.00") & """"
                 Return value_string
             End If
         Catch ex As Exception
