@@ -20,8 +20,8 @@ Public Class LongitudeToStringConverter
                 ' Example: -0.1278 gives W, 0 degrees, 7 minutes, 40 seconds.
                 Dim degrees As Integer = Fix(lon)
                 Dim minutes As Integer = Fix((lon - degrees) * 60)
-                Dim seconds As Integer = Fix(((((lon - degrees) * 60) - minutes) * 60))
-                Dim value_string As String = direction & " " & degrees.ToString("##0") & Chr(176) & " " & minutes.ToString("00") & """ " & seconds.ToString("00.00") & "'"
+                Dim seconds As Double = (((lon - degrees) * 60) - minutes) * 60
+                Dim value_string As String = direction & " " & degrees.ToString("##0") & Chr(176) & " " & minutes.ToString("00") & "' " & seconds.ToString("00.00") & """"
                 Return value_string
             End If
         Catch ex As Exception
