@@ -125,7 +125,7 @@ Namespace UserControl
                     gridView.Columns(1).Width = availableWidth - CountryWidth
                     autoSetFont = CInt(gridView.Columns(1).Width)
 
-                    Dim FontSize As Integer = 12
+                    Dim FontSize As Integer = 48
 
                     Dim FormattedFlightNo As FormattedText
                     For i As Integer = 12 To 48
@@ -144,9 +144,9 @@ Namespace UserControl
                     Next
 
                     ' This second pass runs only when the computed size differs from the last
-                    ' applied one. It reuses CountryWidth from the first pass. The field is shared
-                    ' by both lists.
-                    If _useFontSize <> FontSize Then
+                    ' applied one or from this list's font. It reuses CountryWidth from the first
+                    ' pass. The field is shared by both lists.
+                    If _useFontSize <> FontSize OrElse lv.FontSize <> FontSize Then
                         ' we need to resize the flight numbers to the same font size
 
                         If _useFontSize <> -1 Then lv.UpdateLayout()
