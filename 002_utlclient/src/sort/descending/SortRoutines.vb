@@ -26,12 +26,12 @@ Module SortRoutines
             ' elements larger than the pivot.
             While StrComp(curIndex, lowIndex) = -1 And sort_low < inHi
                 sort_low += 1
-                lowIndex = sortData(sort_low).oper.code & sortData(sort_low).fltNum.ToString
+                lowIndex = sortData(sort_low).oper.code.Trim & sortData(sort_low).fltNum.ToString
             End While
 
             While StrComp(highIndex, curIndex) = -1 And sort_hi > 0
                 sort_hi -= 1
-                highIndex = sortData(sort_hi).oper.code & sortData(sort_hi).fltNum.ToString
+                highIndex = sortData(sort_hi).oper.code.Trim & sortData(sort_hi).fltNum.ToString
             End While
             If sort_low <= sort_hi Then
                 Dim value_string As DataContainers.simulation.sb_fs_flight = sortData(sort_low)
