@@ -684,7 +684,7 @@ Public Class simAircraft
             End If
             If car Is Nothing Or oper Is Nothing Then status = flight_phase.INVALID : Exit Sub
         Catch ex As Exception
-
+            status = flight_phase.INVALID
         End Try
     End Sub
 #Region "Times"
@@ -830,12 +830,15 @@ Public Class simAircraft
                 Dim strFile = strPath & "\Flight Plans\" & sched.dep.Trim & ".utp"
                 Dim fs As New FileStream(strFile, FileMode.Open)
                 Dim br As New BinaryReader(fs)
-                ' offset.offset is the byte position of this route inside the departure airport's
-                ' plan file.
-                br.BaseStream.Seek(offset.offset, SeekOrigin.Begin)
-                Dim fullPlan As New flight_plan_full(br)
-                flightPlan = New flight_plan(fullPlan, dep, arr)
-                br.Close() : fs.Close()
+                Try
+                    ' offset.offset is the byte position of this route inside the departure airport's
+                    ' plan file.
+                    br.BaseStream.Seek(offset.offset, SeekOrigin.Begin)
+                    Dim fullPlan As New flight_plan_full(br)
+                    flightPlan = New flight_plan(fullPlan, dep, arr)
+                Finally
+                    br.Close() : fs.Close()
+                End Try
                 If flightPlan Is Nothing Then status = flight_phase.INVALID : Exit Sub
                 calculate_flightplan()
                 Dim minutesPerFlightplan, idealSpeed As Double
