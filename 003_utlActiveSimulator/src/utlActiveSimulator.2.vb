@@ -59,7 +59,7 @@ Partial Public Class utlActiveSimulator
         Next
     End Sub
     Private Sub randomize_airport_destinations(ByRef aptList As List(Of String))
-        Dim rndObj As New Random
+        Static rndObj As New Random
         Dim Tempstoreage As String
         Dim nEnd As Integer = aptList.Count - 1
 
@@ -78,9 +78,9 @@ Partial Public Class utlActiveSimulator
         Dim FilePath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
         Dim fileNAME As String = FilePath & "\Data\repaints.xml"
         If My.Computer.FileSystem.FileExists(fileNAME) Then
-            Dim rText = New StreamReader(fileNAME)
-            repaintsInfo = CType(RepaintInformation_Serializer.Deserialize(rText), repaints_information)
-            rText.Close()
+            Using rText = New StreamReader(fileNAME)
+                repaintsInfo = CType(RepaintInformation_Serializer.Deserialize(rText), repaints_information)
+            End Using
         End If
 
         If repaintsInfo IsNot Nothing Then
@@ -142,7 +142,7 @@ Partial Public Class utlActiveSimulator
                 Else
                     aString = cTemp
                 End If
-                fleet.curindex = IIf(fleet.curindex + 1 > 99, 0, fleet.curindex + 1)
+                fleet.curindex = IIf(fleet.curindex + 1 >= fleet.repaintBucket.Count, 0, fleet.curindex + 1)
                 If InStr(cTemp.ToLower, "daedalus") > 0 Then
                     If writeDebugData Then
                         write_generic_repaint(c, o, e)
@@ -308,9 +308,9 @@ Partial Public Class utlActiveSimulator
     Private Function load_addon_schedule_file(fileName As String) As addon_schedule
 
         Dim anAddon As New addon_schedule
-        Dim textStream = New StreamReader(fileName)
-        anAddon = CType(AddonInformation_Serializer.Deserialize(textStream), addon_schedule)
-        textStream.Close()
+        Using textStream = New StreamReader(fileName)
+            anAddon = CType(AddonInformation_Serializer.Deserialize(textStream), addon_schedule)
+        End Using
 
         Return anAddon
     End Function
