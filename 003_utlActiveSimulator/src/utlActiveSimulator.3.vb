@@ -69,8 +69,16 @@ Partial Public Class utlActiveSimulator
         Dim found_arr_apt As Boolean = False
 
         If apt.Count = 0 Then
-            apt.Add(New airport_counts With {.icao = fs.dep, .depCount = 1, .arrCount = 0})
-            apt.Add(New airport_counts With {.icao = fs.arr, .depCount = 0, .arrCount = 1})
+            Dim tDep As airport_counts = New airport_counts With {.icao = fs.dep, .depCount = 1, .arrCount = 0}
+            tDep.equip.Add(New equipment_combination With {.cCode = fs.cCode,
+                           .oCode = fs.oCode,
+                           .eCode = fs.eCode})
+            apt.Add(tDep)
+            Dim tArr As airport_counts = New airport_counts With {.icao = fs.arr, .depCount = 0, .arrCount = 1}
+            tArr.equip.Add(New equipment_combination With {.cCode = fs.cCode,
+                           .oCode = fs.oCode,
+                           .eCode = fs.eCode})
+            apt.Add(tArr)
         Else
             'first check departing aircraft
             For Each lst In apt
