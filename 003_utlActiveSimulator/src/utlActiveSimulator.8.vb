@@ -152,7 +152,7 @@ Partial Public Class utlActiveSimulator
     ''' <summary>
     ''' Steps run in this order because set_current_flights fills curFlight_idx, which later
     ''' steps and the board builders read. An exception in any step skips every step after it
-    ''' and is not passed to the caller.
+    ''' and is shown in a message.
     ''' </summary>
     Private Sub initialize_simulation(curZulu As Integer)
         Try
@@ -165,7 +165,7 @@ Partial Public Class utlActiveSimulator
             generate_ground_aircraft()
             generate_touch_and_go_aircraft()
         Catch ex As Exception
-
+            MsgBox(ex.ToString(), MsgBoxStyle.Critical)
         End Try
         Exit Sub
     End Sub
@@ -256,9 +256,10 @@ Partial Public Class utlActiveSimulator
     End Function
     Private Function ReadMETAR() As Dictionary(Of String, Weather.METAR)
         Decompress(New FileInfo(_metarCompressed), _metarXML)
-        Dim xstReader As New System.IO.StreamReader(_metarXML)
-        Dim ddc As Weather.response = CType(weatherSerializer.Deserialize(xstReader), Weather.response)
-        xstReader.Close()
+        Dim ddc As Weather.response
+        Using xstReader As New System.IO.StreamReader(_metarXML)
+            ddc = CType(weatherSerializer.Deserialize(xstReader), Weather.response)
+        End Using
 
         Dim metars As New Dictionary(Of String, Weather.METAR)
         For Each mit As Weather.METAR In ddc.data.METAR
