@@ -196,9 +196,9 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
         Dim newInfoFile As String = dataPath & "\Data\information_NEW.xml"
         If File.Exists(newInfoFile) Then
             Dim newInfo As default_information
-            Dim reader As New StreamReader(newInfoFile)
-            newInfo = CType(DefaultInformation_Serializer.Deserialize(reader), default_information)
-            reader.Close()
+            Using reader As New StreamReader(newInfoFile)
+                newInfo = CType(DefaultInformation_Serializer.Deserialize(reader), default_information)
+            End Using
             If newInfo IsNot Nothing Then
                 Dim backupFile As String
                 Dim infoFile As String = dataPath & "\Data\information.xml"
@@ -342,18 +342,21 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
                 planName = Replace(planFile.Name, ".utp", String.Empty)
                 fStream = New FileStream(planFile.FullName, FileMode.Open)
                 reader = New BinaryReader(fStream)
-                ' File layout: an Int32 record count followed by that many records.
-                planCount = reader.ReadInt32()
-                For index As Integer = 0 To planCount - 1
-                    plan = New flight_plan_offset(reader)
-                    planKey = plan.icao.Trim() & "_" & plan.proc.ToString() & "_" & plan.rnav.ToString() & "_" & plan.low.ToString()
-                    ' When several records share a key, the first one read is kept.
-                    If Not plans.TryGetValue(planKey, New flight_plan_offset()) Then
-                        plans.Add(planKey, plan)
-                    End If
-                Next
-                reader.Close()
-                fStream.Close()
+                Try
+                    ' File layout: an Int32 record count followed by that many records.
+                    planCount = reader.ReadInt32()
+                    For index As Integer = 0 To planCount - 1
+                        plan = New flight_plan_offset(reader)
+                        planKey = plan.icao.Trim() & "_" & plan.proc.ToString() & "_" & plan.rnav.ToString() & "_" & plan.low.ToString()
+                        ' When several records share a key, the first one read is kept.
+                        If Not plans.TryGetValue(planKey, New flight_plan_offset()) Then
+                            plans.Add(planKey, plan)
+                        End If
+                    Next
+                Finally
+                    reader.Close()
+                    fStream.Close()
+                End Try
                 ' Outer key: plan file name. Inner key: icao_proc_rnav_low. A second file with the
                 ' same name would make Add throw.
                 _plansDictionary.Add(planName, plans)
@@ -366,9 +369,9 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
         Dim dataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
         infoFile = dataPath & "\Data\information.xml"
         If My.Computer.FileSystem.FileExists(infoFile) Then
-            Dim reader As New StreamReader(infoFile)
-            info = CType(DefaultInformation_Serializer.Deserialize(reader), default_information)
-            reader.Close()
+            Using reader As New StreamReader(infoFile)
+                info = CType(DefaultInformation_Serializer.Deserialize(reader), default_information)
+            End Using
         Else
             MsgBox("Failure to load default data for airports, airlines, and aircraft")
         End If
@@ -454,14 +457,14 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
                         lastAircraft = 1
                         stagger = 30
                     Case Else
-                        ' Uses med_ramp for every size class. With med_ramp 8 this gives Fix(6.0)
-                        ' = 6 aircraft; the count is capped at 10 and can be 0.
-                        aircraftCount = CInt(Math.Min(10, Fix(apt.parking.med_ramp * 0.75)))
+                        ' Uses the ramp count of the size class. With 8 spots this gives Fix(6.0)
+                        ' = 6 aircraft; the count is capped at 10.
+                        aircraftCount = CInt(Math.Min(10, Fix(rampCount * 0.75)))
                         lastAircraft = aircraftCount - 1
                         stagger = 15
                 End Select
 
-                If lastAircraft >= 0 Then
+                If lastAircraft >= 0 AndAlso destinations.Count > 0 Then
                     For aircraftIndex As Integer = 0 To lastAircraft
                         entries = New List(Of scheduleEntry)
                         For dayIndex As Integer = 0 To 6
@@ -489,8 +492,8 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
                                 ' One offset, taken from this aircraft's first departure, converts
                                 ' the whole week. Entries crossing the end of the week wrap back
                                 ' to its start.
-                                entry.dTime = limit_time(entry.dTime - zuluOffset)
-                                entry.aTime = limit_time(entry.aTime - zuluOffset)
+                                entry.dTime = safe_ut_time(entry.dTime - zuluOffset)
+                                entry.aTime = safe_ut_time(entry.aTime - zuluOffset)
                             Next
 
                             ' For the large class, each scheduled aircraft takes the next code in
