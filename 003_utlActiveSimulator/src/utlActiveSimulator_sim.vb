@@ -548,9 +548,9 @@ Partial Public Class utlActiveSimulator
 
         Dim zTime = zulu
         ' This is the same minute one day later, wrapped into the week. For example, zulu 9000
-        ' gives 10440 - 10080 = 360. A sum of exactly 10080 is not wrapped, because the test is >.
+        ' gives 10440 - 10080 = 360. A sum of exactly 10080 wraps to 0, because the test is >=.
         ' IIf evaluates both branches, which is harmless here.
-        Dim zTimePos = CInt(IIf(zulu + 1440 > 10080, zulu + 1440 - 10080, zulu + 1440))
+        Dim zTimePos = CInt(IIf(zulu + 1440 >= 10080, zulu + 1440 - 10080, zulu + 1440))
 
         search2 = (From a In info.airports
                    Where CheckNoZ(a.icao, zTime, zTimePos) = True Or
