@@ -281,7 +281,7 @@ Public Class CurTimeConverter
                 End If
 
                 output = hour.ToString & ":" & minute.ToString("00") & suffix
-                If hour = 0 And minute = 0 Then output = "--:--"
+                If curtime.Hours = 0 And minute = 0 Then output = "--:--"
             End If
 
             Return output
