@@ -32,8 +32,8 @@ Namespace Converters
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, cultureInfo As CultureInfo) As Object Implements IValueConverter.ConvertBack
-            If value = Visibility.Visible Then Return True
-            Return False
+            If value = Visibility.Visible Then Return False
+            Return True
         End Function
     End Class
 
@@ -73,8 +73,9 @@ Namespace Converters
                 Dim modify As String = String.Empty
 
                 If Not str Is Nothing Then
-                    modify = Replace(str, " ", "")
-                    modify = Replace(modify, "  ", " ")
+                    modify = Replace(str, "   ", vbNullChar)
+                    modify = Replace(modify, " ", "")
+                    modify = Replace(modify, vbNullChar, " ")
                 End If
                 Return modify.Trim
             Catch ex As Exception
@@ -204,8 +205,8 @@ Namespace Converters
     End Class
 
     ''' <summary>
-    ''' Formats decimal degrees with Fix truncation, so seconds never round up to 60. Zero counts as
-    ''' N. For example, -33.8688 gives S 33° 52" 07.00'.
+    ''' Formats decimal degrees; Fix truncates the degrees and minutes. Zero counts as N. For
+    ''' example, -33.8688 gives S 33° 52' 07.68".
     ''' </summary>
     Public Class LatitudeToStringConverter : Implements IValueConverter
 
@@ -220,15 +221,15 @@ Namespace Converters
 
                     Dim latDir As String
                     Dim latDeg, latMin As Integer
-                    Dim latSec As Integer
+                    Dim latSec As Double
                     lat = loc.Lat
                     latDir = CType(IIf(lat >= 0, "N", "S"), String)
                     lat = Math.Abs(lat)
                     latDeg = Fix(lat)
                     latMin = Fix((lat - latDeg) * 60)
-                    latSec = Fix(((lat - latDeg) * 60 - latMin) * 60)
+                    latSec = ((lat - latDeg) * 60 - latMin) * 60
 
-                    Dim latString As String = latDir & " " & latDeg.ToString("##0") & Chr(176) & " " & latMin.ToString("00") & """ " & latSec.ToString("00.00") & "'"
+                    Dim latString As String = latDir & " " & latDeg.ToString("##0") & Chr(176) & " " & latMin.ToString("00") & "' " & latSec.ToString("00.00") & """"
                     Return latString
                 End If
 
@@ -245,8 +246,8 @@ Namespace Converters
     End Class
 
     ''' <summary>
-    ''' Same scheme for longitude, with zero counting as E. For example, 151.2093 gives E 151° 12"
-    ''' 33.00'.
+    ''' Same scheme for longitude, with zero counting as E. For example, 151.2093 gives E 151° 12'
+    ''' 33.48".
     ''' </summary>
     Public Class LongitudeToStringConverter : Implements IValueConverter
 
@@ -261,15 +262,15 @@ Namespace Converters
 
                     Dim lonDir As String
                     Dim lonDeg, lonMin As Integer
-                    Dim lonSec As Integer
+                    Dim lonSec As Double
                     lon = loc.Lon
                     lonDir = CType(IIf(lon >= 0, "E", "W"), String)
                     lon = Math.Abs(lon)
                     lonDeg = Fix(lon)
                     lonMin = Fix((lon - lonDeg) * 60)
-                    lonSec = Fix(((lon - lonDeg) * 60 - lonMin) * 60)
+                    lonSec = ((lon - lonDeg) * 60 - lonMin) * 60
 
-                    Dim lonString As String = lonDir & " " & lonDeg.ToString("##0") & Chr(176) & " " & lonMin.ToString("00") & """ " & lonSec.ToString("00.00") & "'"
+                    Dim lonString As String = lonDir & " " & lonDeg.ToString("##0") & Chr(176) & " " & lonMin.ToString("00") & "' " & lonSec.ToString("00.00") & """"
                     Return lonString
                 End If
 
