@@ -150,7 +150,7 @@ Public Class CustomTickBar
                         tickLength = 6
                     Case Else
                         ' Mark Major Ticks
-                        If (Minimum + (i*TickFrequency)) Mod MajorTicks = 0 Then
+                        If (Minimum + (i*MinorTicks)) Mod MajorTicks = 0 Then
                             tickLength = 6
                         Else
                             tickLength = 4
