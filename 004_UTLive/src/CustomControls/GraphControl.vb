@@ -603,6 +603,8 @@ Namespace CustomControls
             Dim total As Double = Stats.Domestic + Stats.International
             Dim domDec As Double = Stats.Domestic / total
             Dim intDec As Double = Stats.International / total
+            If (NumberValid(domDec) = False) Then domDec = 0
+            If (NumberValid(intDec) = False) Then intDec = 0
             Dim domText As String = domDec.ToString("P", nfi)
             Dim intText As String = intDec.ToString("P", nfi)
 
@@ -831,6 +833,8 @@ Namespace CustomControls
             Dim total As Double = Stats.Domestic + Stats.International
             Dim domDec As Double = Stats.Domestic / total
             Dim intDec As Double = Stats.International / total
+            If (NumberValid(domDec) = False) Then domDec = 0
+            If (NumberValid(intDec) = False) Then intDec = 0
             Dim domText As String = domDec.ToString("P", nfi) & " " & curLang.stats_domestic
             Dim intText As String = intDec.ToString("P", nfi) & " " & curLang.stats_international
             Dim fontSize As Double = fSize(intText, Vars.SemiBoldTypeFace, sz, 5, 2, 20, 6, 0.5)
