@@ -392,8 +392,8 @@ Namespace CustomControls
 
 
                 ' A full draw, or the first draw after a route animation, replaces the children at
-                ' once. Otherwise the new drawing goes on top at opacity 0 for AnimateRedraw to
-                ' fade in. That relies on the old drawing being the only child.
+                ' once. Otherwise the new drawing goes on top of the old one at opacity 0 for
+                ' AnimateRedraw to fade in, replacing any drawing still fading in.
                 If drawType = redrawType.fullDraw Or hasBeenDrawn = False Then
                     visualChildren.Clear()
                     visualChildren.Add(drawing)
@@ -404,6 +404,7 @@ Namespace CustomControls
                     _currentOpacity = 0
                     drawing.Opacity = _currentOpacity
                     resetAnimationTimer(25, _AnimateRedrawTimer)
+                    If visualChildren.Count > 1 Then visualChildren.RemoveRange(1, visualChildren.Count - 1)
                     visualChildren.Add(drawing)
                 End If
 
@@ -556,9 +557,9 @@ Namespace CustomControls
             Dim drawing As New DrawingVisual
             txtLocations.Clear()
 
-            ' IIf evaluates both arms, so SelectedAirport and Stats must both be set whatever
-            ' dataMode is.
-            Dim targetAirportList As List(Of airport_information) = IIf(dataMode = DataType.airport_route, SelectedAirport.Dest, Stats.AirportList)
+            ' Only the arm for the current dataMode is evaluated, so only the list it reads must
+            ' be set.
+            Dim targetAirportList As List(Of airport_information) = If(dataMode = DataType.airport_route, SelectedAirport.Dest, Stats.AirportList)
 
             'draw the initial airports
             For Each airport As airport_information In targetAirportList
