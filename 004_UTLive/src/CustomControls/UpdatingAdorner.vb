@@ -58,6 +58,7 @@ Namespace CustomControls
 		End Sub
 
 		Private Sub RedrawAdorner()
+			_updateTimer.Stop()
 			InvalidateVisual()
 		End Sub
 
