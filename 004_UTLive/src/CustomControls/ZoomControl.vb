@@ -539,7 +539,7 @@ Public Class ZoomControl
     End Sub
 
     Private Sub LimitZoomTransformOffset(ByVal dX As Double, ByVal dY As Double, ByVal newScale As Double)
-        Dim currentWidth As Double = _zoomableObject.Width * newScale
+        Dim currentWidth As Double = _zoomableObjectOriginalSize.Width * newScale
 
         ' dX and dY are the drift of the zoom point, so they are subtracted, unlike the drag
         ' deltas, which are added.
@@ -719,6 +719,7 @@ Public Class ZoomControl
 
     Private Sub SetViewMode(item As DrawingVisualAirport)
         ' An airport click only informs the view model; the view is not refitted here.
+        If item.info Is Nothing Then Return
         vm.SetSelectedAirport(item.info.icao, 3, 2)
     End Sub
 
@@ -840,6 +841,7 @@ Public Class ZoomControl
         Dim AddScale2 As Integer = Fix(containerSize.Height / CountryRectHeight)
         Dim addScale As Double = Math.Min(AddScale1, AddScale2)
         Dim newScale As Double = Math.Pow(2, Math.Floor((Math.Log(addScale) / Math.Log(2))))
+        newScale = Math.Min(Math.Max(newScale, MinContentScale), MaxContentScale)
 
         Dim newWidth As Double = newScale * _zoomableObjectOriginalSize.Width
 
@@ -885,7 +887,7 @@ Public Class ZoomControl
         Dim minContentScaleSize As Double = (390 * origWidth) / 360
         If containerSize.Width > minContentScaleSize Then
             'force it to keep a 390 width min
-            newScale = 1
+            newScale = 2
             MinContentScale = 2
 
         Else
