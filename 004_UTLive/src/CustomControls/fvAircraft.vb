@@ -181,8 +181,8 @@ Public Class fvAircraft
                     _maxY = 12800
             End Select
 
-            _halfScreenLon = ActualWidth \ 2 * 360 / _maxX
-            _halfScreenLat = ActualHeight \ 2 * 180 / _maxY
+            _halfScreenLon = (ActualWidth \ 2) * 360 / _maxX
+            _halfScreenLat = (ActualHeight \ 2) * 180 / _maxY
             ' The left and right edges are folded back into -180..180. When the view straddles the
             ' date line, left ends up greater than right, and isLocationOnScreen relies on that.
             ' Example: centre 170 with a 20° half span gives a right edge of 190, which becomes
