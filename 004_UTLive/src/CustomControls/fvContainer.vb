@@ -165,8 +165,8 @@ Namespace CustomControls
 		End Sub
 		Private Sub fvContainer_MouseWheel(sender As Object, e As MouseWheelEventArgs) Handles Me.MouseWheel
 			'determine location of mouse relative to canvas and set that as the point to scale around
-			Dim halfWidth As Integer = CInt(_mapObject.ActualWidth \ 2)
-			Dim halfHeight As Integer = CInt(_mapObject.ActualHeight \ 2)
+			Dim halfWidth As Integer = CInt(_mapObject.ActualWidth / 2)
+			Dim halfHeight As Integer = CInt(_mapObject.ActualHeight / 2)
 
 			Dim newCenter As Location
 			Dim newZoom As Integer = fv.map.zoom
