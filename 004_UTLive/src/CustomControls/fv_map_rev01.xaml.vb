@@ -1028,6 +1028,8 @@ Namespace CustomControls
             'By this time, we should be able to know if our segment exists within the screen bounding box. If so, we should return true
             If startInSegLat And (startInSegLon Or endInSegLon) Then Return True
             If endInSegLat And (startInSegLon Or endInSegLon) Then Return True
+            If (startInSegLon Or endInSegLon) And seg.minmax.minLat < fv.map.mapCoordinates.blc.Lat And seg.minmax.maxLat > fv.map.mapCoordinates.tlc.Lat Then Return True
+            If (startInSegLat Or endInSegLat) And fv.map.mapCoordinates.tlc.Lon <= fv.map.mapCoordinates.trc.Lon And seg.minmax.minLon < fv.map.mapCoordinates.blc.Lon And seg.minmax.maxLon > fv.map.mapCoordinates.brc.Lon Then Return True
 
             'Lastly, we should check to make sure a box doesn't come between the center of the screen
             If (seg.minmax.maxLat > fv.map.mapCoordinates.tlc.Lat And
