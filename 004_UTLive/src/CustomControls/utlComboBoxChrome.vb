@@ -378,10 +378,9 @@ Public Class utlComboBoxChrome
     Protected Overrides Sub OnRender(dc As DrawingContext)
         Dim halfPenWidth As Double = BorderWidth/2
         Dim outerRect = New Rect(0, 0, ActualWidth, ActualHeight)
-        ' Rect throws on a negative size, so this needs ActualWidth and ActualHeight of at least
-        ' twice BorderWidth.
-        Dim innerRect = New Rect(BorderWidth, BorderWidth, ActualWidth - (BorderWidth*2), ActualHeight - (BorderWidth*2))
-        Dim backgroundInnerRect = New Rect(BorderWidth, BorderWidth, ActualWidth - (BorderWidth*2), ActualHeight - (BorderWidth*2))
+        ' Rect throws on a negative size, so the inner sizes are held at zero or more.
+        Dim innerRect = New Rect(BorderWidth, BorderWidth, Math.Max(0, ActualWidth - (BorderWidth*2)), Math.Max(0, ActualHeight - (BorderWidth*2)))
+        Dim backgroundInnerRect = New Rect(BorderWidth, BorderWidth, Math.Max(0, ActualWidth - (BorderWidth*2)), Math.Max(0, ActualHeight - (BorderWidth*2)))
         ' The inner radius follows the border curve, e.g. 12 - 1 = 11.
         Dim backgroundInnerRectRadius = CornerRadius - BorderWidth
         Dim bgBrush = GetBackgroundBrush()
