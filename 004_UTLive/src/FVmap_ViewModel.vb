@@ -409,7 +409,7 @@ Public Class FVmap_ViewModel
 
         Get
             If zoom = 0 Then
-                Return (index + 1) * 180 - 90
+                Return 90 - index * 180
             Else
                 ' A tile row maps to its northern edge. At zoom 3, index 1 gives 90 − 45 = 45°.
                 Return 90 - index * imgDegrees(zoom)
@@ -512,7 +512,7 @@ Public Class FVmap_ViewModel
             curReader.BaseStream.Seek(0, System.IO.SeekOrigin.Begin)
             Dim numBorders As Int32 = curReader.ReadInt32
 
-            For i As Integer = 0 To numBorders
+            For i As Integer = 0 To numBorders - 1
                 borderList.Add(New visualization.flightview.border_information(curReader))
             Next
 
@@ -541,9 +541,9 @@ Public Class FVmap_ViewModel
             ' fvdInformation_Serializer not being set, exits silently and leaves fvData unchanged;
             ' find_current_timezone later reads fvData.tzInfo.
             If My.Computer.FileSystem.FileExists(curFilename) Then
-                Dim streamFVInfo As New System.IO.StreamReader(curFilename)
-                Me.fvData = CType(fvdInformation_Serializer.Deserialize(streamFVInfo), visualization.flightview.flightview_data)
-                streamFVInfo.Close()
+                Using streamFVInfo As New System.IO.StreamReader(curFilename)
+                    Me.fvData = CType(fvdInformation_Serializer.Deserialize(streamFVInfo), visualization.flightview.flightview_data)
+                End Using
             Else
                 MsgBox("Failure to load default data for airports, airlines, and aircraft", MsgBoxStyle.OkOnly)
             End If
@@ -1108,7 +1108,7 @@ Public Class FVmap_ViewModel
         deltaY = pt0.pt.Y - pt1.pt.Y
 
         deltaX = pt0.pt.X - pt1.pt.X
-        lineSlope = (pt0.pt.X - pt1.pt.X) / (pt0.pt.Y - pt1.pt.Y)
+        lineSlope = (pt0.pt.Y - pt1.pt.Y) / (pt0.pt.X - pt1.pt.X)
         b0 = pt0.pt.Y - lineSlope * pt0.pt.X
         If pt0.pt.X >= 0 And pt0.pt.X <= bmWidth And pt0.pt.Y < 0 Then
             'Top of Map
@@ -1207,14 +1207,16 @@ Public Class FVmap_ViewModel
         Dim curFileStream As New System.IO.FileStream(curFilename, System.IO.FileMode.Open)
         Dim curReader As New System.IO.BinaryReader(curFileStream)
 
-        curReader.BaseStream.Seek(offset, System.IO.SeekOrigin.Begin)
-        Dim rValue As Byte = curReader.ReadByte
-        Dim gValue As Byte = curReader.ReadByte
-        Dim bValue As Byte = curReader.ReadByte
-
-        curReader.Close()
-        curFileStream.Close()
-        curColor = System.Windows.Media.Color.FromRgb(rValue, gValue, bValue)
+        Try
+            curReader.BaseStream.Seek(offset, System.IO.SeekOrigin.Begin)
+            Dim rValue As Byte = curReader.ReadByte
+            Dim gValue As Byte = curReader.ReadByte
+            Dim bValue As Byte = curReader.ReadByte
+            curColor = System.Windows.Media.Color.FromRgb(rValue, gValue, bValue)
+        Finally
+            curReader.Close()
+            curFileStream.Close()
+        End Try
 
         Return curColor
 
