@@ -209,7 +209,7 @@ Partial Public Class Stats_ViewModel
         End Get
         Set(value As List(Of ShapeMapData))
             _country_poly = value
-            OnPropertyChanged("countryPolygons")
+            OnPropertyChanged("country_poly")
         End Set
     End Property
 
@@ -588,7 +588,22 @@ Partial Public Class Stats_ViewModel
             result.Add(AddAirlineItem(airlines(airlines.Count - 1), "operator"))
         Else
             header = False
-            result.Add(AddAirlineItem(airlines(airlines.Count - 1), "carrier"))
+            Dim last As stats_airline = airlines(airlines.Count - 1)
+            If last.cCode <> last.oCode Then
+                Dim h As New airline_selection_item
+
+                h.callsign = last.callsign
+                h.cCode = last.cCode
+                h.oCode = last.oCode
+                h.iso = last.iso
+                h.cName = last.cName & " " & curLang.stats_operatedby & " "
+                h.DisplayType = "header"
+
+                result.Add(h)
+                result.Add(AddAirlineItem(last, "operator"))
+            Else
+                result.Add(AddAirlineItem(last, "carrier"))
+            End If
         End If
 
         Return result
