@@ -240,7 +240,11 @@ Partial Public Class UI_ViewModel
     ''' </summary>
     Public Sub refresh_dashboard()
         OnPropertyChanged("dash_useLimits")
+        OnPropertyChanged("dash_useLimitsColor")
         OnPropertyChanged("dash_limitBy")
+        OnPropertyChanged("dash_limitEquipment")
+        OnPropertyChanged("dash_limitAirline")
+        OnPropertyChanged("dash_limitAirport")
         OnPropertyChanged("dash_selectedLabels")
         OnPropertyChanged("curLang")
     End Sub
@@ -453,11 +457,13 @@ Partial Public Class UI_ViewModel
                         ' aircraft.cfg is absent.
                         If My.Computer.FileSystem.FileExists(objCfg) Then
                             ' read_aircraft_directory returns Nothing after an exception.
-                            ' AddRange then throws and the outer Catch ends the whole read.
-                            fs_installed_aircraft.AddRange(read_aircraft_directory(objCfg))
+                            ' That file is then skipped and the read goes on.
+                            Dim found = read_aircraft_directory(objCfg)
+                            If found IsNot Nothing Then fs_installed_aircraft.AddRange(found)
                         Else
                             objCfg = fldr.FullName & "\sim.cfg"
-                            fs_installed_aircraft.AddRange(read_aircraft_directory(objCfg))
+                            Dim found = read_aircraft_directory(objCfg)
+                            If found IsNot Nothing Then fs_installed_aircraft.AddRange(found)
                         End If
                     Next
                 End If
