@@ -80,16 +80,16 @@ Partial Public Class UI_ViewModel
             Dim fullPath As String = path_data & "\Data\repaints.xml"
 
             ' When the file is missing, repaintsInfo is left as it was. Any read or deserialize
-            ' error is swallowed with no message.
+            ' error sets the same error message.
             If My.Computer.FileSystem.FileExists(fullPath) Then
-                Dim reader As StreamReader = New StreamReader(fullPath)
-                repaintsInfo = CType(RepaintInformation_Serializer.Deserialize(reader), FltSim.repaints_information)
-                reader.Close()
+                Using reader As StreamReader = New StreamReader(fullPath)
+                    repaintsInfo = CType(RepaintInformation_Serializer.Deserialize(reader), FltSim.repaints_information)
+                End Using
             Else
                 ErrorMessage = "utLive is unable to load the repaints data"
             End If
         Catch ex As Exception
-
+            ErrorMessage = "utLive is unable to load the repaints data"
         End Try
 
 
@@ -101,8 +101,8 @@ Partial Public Class UI_ViewModel
             Dim path_data As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
 
             Dim fullPath As String = path_data & "\Data\repaints.xml"
-            ' StreamWriter overwrites repaints.xml. If the Data folder is missing, the exception
-            ' is swallowed and no message is shown.
+            ' StreamWriter overwrites repaints.xml. If the Data folder is missing, an error
+            ' message is shown.
             Dim reader As StreamWriter = New StreamWriter(fullPath)
             Dim writer As XmlSerializer = New XmlSerializer(repaintsInfo.GetType)
             writer.Serialize(reader, repaintsInfo)
@@ -110,6 +110,7 @@ Partial Public Class UI_ViewModel
             If showMessage Then infoMessage = "utLive repaints have been saved."
 
         Catch ex As Exception
+            ErrorMessage = "utLive is unable to save the repaints data"
         End Try
 
     End Sub
