@@ -45,6 +45,9 @@ Public Class fltsim_tailnumbers
                 Dim index As Integer = Integer.Parse(snd.Tag)
                 ' Adds this box's text when the rules list has no entry at this index yet.
                 If vm.ui.tailAirline.rules.Count <= index Then
+                    While vm.ui.tailAirline.rules.Count < index
+                        vm.ui.tailAirline.rules.Add("")
+                    End While
                     vm.ui.tailAirline.rules.Add(snd.Text)
                 End If
             End If
@@ -69,13 +72,21 @@ Public Class fltsim_tailnumbers
     Private Sub txt_RuleChanged(sender As Object, e As TextChangedEventArgs)
         Dim snd As TextBox = sender
         If snd IsNot Nothing Then
-            snd.Text = snd.Text.ToUpper
+            Dim caret As Integer = snd.CaretIndex
+            Dim upperText As String = snd.Text.ToUpper
+            If snd.Text <> upperText Then
+                snd.Text = upperText
+                snd.CaretIndex = caret
+            End If
             Dim vm As utlive_ViewModel = snd.DataContext
             If vm IsNot Nothing Then
                 Dim index As Integer = Integer.Parse(snd.Tag)
                 If vm.ui.tailAirline.rules.Count > index Then
                     vm.ui.tailAirline.rules.Item(index) = snd.Text
                 Else
+                    While vm.ui.tailAirline.rules.Count < index
+                        vm.ui.tailAirline.rules.Add("")
+                    End While
                     vm.ui.tailAirline.rules.Add(snd.Text)
                 End If
             End If
