@@ -42,7 +42,7 @@ Partial Public Class traffic_Shortcuts
             Dim kc As Forms.KeysConverter = New Forms.KeysConverter
             Dim keystr, newKeystr As String
 
-            keystr = kc.ConvertToString(e.Key)
+            keystr = kc.ConvertToString(If(e.Key = Key.System, e.SystemKey, e.Key))
             newKeystr = String.Empty
 
             If (e.KeyboardDevice.Modifiers And ModifierKeys.Control) <> 0 Then
