@@ -22,13 +22,13 @@ Module SortRoutines
         Dim x As fltinfo.stats_airline = sortData((inLow + inHi) \ 2)
 
         Do While i <= j
-            ' The two names are joined with no separator, so "AB" with "C" and "A" with "BC" both
-            ' give "ABC" and count as equal.
-            Dim key As String = x.cName + x.oName
+            ' The two names are joined with ChrW(0) between them, which sorts below every other
+            ' character, so a cName comes before any longer cName that it is a prefix of.
+            Dim key As String = x.cName + ChrW(0) + x.oName
             ' low and high are rebuilt on every pass because the previous swap put different
             ' elements at i and j.
-            Dim low As String = sortData(i).cName + sortData(i).oName
-            Dim high As String = sortData(j).cName + sortData(j).oName
+            Dim low As String = sortData(i).cName + ChrW(0) + sortData(i).oName
+            Dim high As String = sortData(j).cName + ChrW(0) + sortData(j).oName
             ' StrComp with CompareMethod.Binary compares character codes, so case matters and
             ' uppercase sorts first: "Zurich" comes before "amsterdam". A result of 1 means the
             ' key sorts after the element at i. And evaluates both operands, so the guard ends the
@@ -36,13 +36,13 @@ Module SortRoutines
             Do While (StrComp(key, low, CompareMethod.Binary) = 1) And (i < inHi)
                 ' Search from the left for element >= key
                 i += 1
-                low = sortData(i).cName + sortData(i).oName
+                low = sortData(i).cName + ChrW(0) + sortData(i).oName
             Loop
 
             Do While (StrComp(high, key, CompareMethod.Binary) = 1) And (j > 0)
                 ' Search from the right for element <= key
                 j -= 1
-                high = sortData(j).cName + sortData(j).oName
+                high = sortData(j).cName + ChrW(0) + sortData(j).oName
             Loop
 
             ' Swapping even when i equals j, and then stepping both indices, moves the scans past
@@ -168,19 +168,19 @@ Module SortRoutines
         Do While i <= j
             ' & turns fltNum into text, so flight numbers compare character by character: "XY100"
             ' sorts before "XY99".
-            Dim key As String = x.car.name & x.fltNum
-            Dim low As String = sortData(i).car.name & sortData(i).fltNum
-            Dim high As String = sortData(j).car.name & sortData(j).fltNum
+            Dim key As String = x.car.name & ChrW(0) & x.fltNum
+            Dim low As String = sortData(i).car.name & ChrW(0) & sortData(i).fltNum
+            Dim high As String = sortData(j).car.name & ChrW(0) & sortData(j).fltNum
             Do While (StrComp(key, low, CompareMethod.Binary) = 1) And (i < inHi)
                 ' Search from the left for element >= key
                 i += 1
-                low = sortData(i).car.name & sortData(i).fltNum
+                low = sortData(i).car.name & ChrW(0) & sortData(i).fltNum
             Loop
 
             Do While (StrComp(high, key, CompareMethod.Binary) = 1) And (j > 0)
                 ' Search from the right for element <= key
                 j -= 1
-                high = sortData(j).car.name & sortData(j).fltNum
+                high = sortData(j).car.name & ChrW(0) & sortData(j).fltNum
             Loop
 
             If i <= j Then
