@@ -31,7 +31,7 @@ Public Class tab_Simulation_Statusboard
 
         Dim ch As GridViewColumnHeader = TryCast(e.OriginalSource, GridViewColumnHeader)
 
-        If ch IsNot Nothing Then
+        If ch IsNot Nothing AndAlso ch.Column IsNot Nothing Then
             Dim cName As String = TryCast(ch.Column.Header, String)
             Dim cIndex As Integer = Me.GetColumnIndex(cName)
             Dim sortType As DataContainers.StatusBoardSortType = 0
@@ -92,7 +92,7 @@ Public Class tab_Simulation_Statusboard
 
             ' Font size is driven by column 1: a four-digit string must fit in half its width.
             Dim cellWidth As Integer = CInt(gv.Columns(1).Width)
-            Dim newFontSize As Integer = 12
+            Dim newFontSize As Integer = 48
             '   find the largest fontsize that will work for the current cellsize
 
             For tmpFontSize As Integer = 12 To 48
