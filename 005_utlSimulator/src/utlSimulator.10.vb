@@ -297,6 +297,7 @@ Partial Public Class utlSimulator
     Private Function ReadCountsFile() As List(Of bestGapInformation)
         Dim countFile As String = "D:\Quadavia Designs\UT Live Solution\UTLive\UTLive\bin\Release\Schedules\utl_counts.txt"
         Dim totalBest As New List(Of bestGapInformation)
+        If Not IO.File.Exists(countFile) Then Return totalBest
         For Each line In Read_BaseFile(countFile)
             totalBest.Add(New bestGapInformation(line))
         Next
@@ -322,9 +323,10 @@ Partial Public Class utlSimulator
             Dim applicationPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\VelmeVik\utLive"
             Dim newInfoPath As String = applicationPath & "\Data\information_NEW.xml"
             If IO.File.Exists(newInfoPath) = True Then
-                Dim newInfoStream As New IO.StreamReader(newInfoPath)
-                Dim newInfo As default_information = DefaultInformation_Serializer.Deserialize(newInfoStream)
-                newInfoStream.Close()
+                Dim newInfo As default_information
+                Using newInfoStream As New IO.StreamReader(newInfoPath)
+                    newInfo = DefaultInformation_Serializer.Deserialize(newInfoStream)
+                End Using
                 If newInfo IsNot Nothing Then
                     Dim userInfoPath As String = applicationPath & "\Data\information.xml"
                     Dim infoBackup As String = applicationPath & "\Data\information.utb"
