@@ -56,7 +56,7 @@ Partial Public Class utlSimulator
             For Each newSchedule In sched.flight
                 ' Matching uses the trimmed upper-case code. Codes that do not match are left
                 ' exactly as they were, including case and spaces.
-                Dim cCode As String = newSchedule.cCode.ToUpper.Trim
+                Dim cCode As String = If(newSchedule.cCode, String.Empty).ToUpper.Trim
                 Select Case cCode
                     Case "JAZ"
                         newSchedule.cCode = "JTG"
@@ -68,7 +68,7 @@ Partial Public Class utlSimulator
                         newSchedule.cCode = "VLG"
                 End Select
 
-                Dim oCode As String = newSchedule.oCode.ToUpper.Trim
+                Dim oCode As String = If(newSchedule.oCode, String.Empty).ToUpper.Trim
                 Select Case oCode
                     Case "JAZ"
                         newSchedule.oCode = "JTG"
@@ -123,11 +123,12 @@ Partial Public Class utlSimulator
                         oldArrZulu = sf.aZulu
                         Dim tzdb As IDateTimeZoneProvider = NodaTime.DateTimeZoneProviders.Tzdb
 
-                        ' The Tzdb indexer throws on an unknown zone id. That exception ends the
-                        ' whole loop in the Catch, so nothing is written, even for flights already
-                        ' changed.
-                        sd = tzdb(theDep.isoTZ.Trim)
-                        sa = tzdb(theArr.isoTZ.Trim)
+                        ' GetZoneOrNull returns Nothing for an unknown zone id, and that flight
+                        ' keeps its old Zulu times.
+                        sd = tzdb.GetZoneOrNull(theDep.isoTZ.Trim)
+                        sa = tzdb.GetZoneOrNull(theArr.isoTZ.Trim)
+
+                        If sd IsNot Nothing AndAlso sa IsNot Nothing Then
 
                         sDepInstant = Instant.FromUnixTimeSeconds(get_epoch_seconds(sf.dLocal))
                         sArrInstant = Instant.FromUnixTimeSeconds(get_epoch_seconds(sf.aLocal))
@@ -146,6 +147,7 @@ Partial Public Class utlSimulator
                             ' -- don't write, no change
                         Else
                             changes_made = True
+                        End If
                         End If
                     End If
                 End If
@@ -181,7 +183,7 @@ Partial Public Class utlSimulator
                 IO.File.Delete(newInit)
             End If
 
-            Dim newWriter As New IO.StreamWriter(newInit, False)
+            Using newWriter As New IO.StreamWriter(newInit, False)
 
             Dim tmpOut As String
             ' The header line is ";name|version" with one decimal, so version 3 is written as
@@ -208,6 +210,7 @@ Partial Public Class utlSimulator
             Next
 
             newWriter.Close()
+            End Using
 
             ' -- Set-up file path locations
             newBackupFile = "utl_airlines.bak"
@@ -216,6 +219,9 @@ Partial Public Class utlSimulator
             baseAirlineFile = binPath + "\Schedules\utl_airlines.utl"
 
             ' -- Back up old file, move new one in place
+            If IO.File.Exists(binPath + "\Schedules\" + newBackupFile) Then
+                IO.File.Delete(binPath + "\Schedules\" + newBackupFile)
+            End If
             My.Computer.FileSystem.RenameFile(baseAirlineFile, newBackupFile)
 
             ' This must run after the rename, because it writes the protected file to the path the
@@ -299,8 +305,11 @@ Partial Public Class utlSimulator
 
                 ' -- Actually load the file
                 fileReader = New IO.StreamReader(source)
-                repaintsInfo = CType(RepaintInformation_Serializer.Deserialize(fileReader), FltSim.repaints_information)
-                fileReader.Close()
+                Try
+                    repaintsInfo = CType(RepaintInformation_Serializer.Deserialize(fileReader), FltSim.repaints_information)
+                Finally
+                    fileReader.Close()
+                End Try
             End If
 
             ' If the .xml is missing, any repaintsInfo already in memory is reprocessed.
@@ -390,7 +399,7 @@ Partial Public Class utlSimulator
                             theTailNumber = generate_tail_number(theTailAirline)
                         End While
 
-                        tailList.Add(theTailNumber, theTailNumber)
+                        tailList(theTailNumber) = theTailNumber
 
                         ' An empty result is kept in tailList but never added to tails.
                         If theTailNumber = String.Empty Then
@@ -404,10 +413,11 @@ Partial Public Class utlSimulator
             If allCountries Is Nothing Then
             Else
                 Dim lastAcft As Integer = -1
+                Dim doneAcft As New HashSet(Of Integer)
                 For Each c In allCountries
-                    ' This skips only an acftID equal to the one just handled. The entries are in
+                    ' This skips any acftID that was already handled. The entries are in
                     ' schedule order, not sorted.
-                    If c.acftID <> lastAcft Then
+                    If c.acftID <> lastAcft AndAlso doneAcft.Add(c.acftID) Then
                         lastAcft = c.acftID
 
                         Dim theCountry As utlGlobal.country_information = search.SearchRoutines.CountryByISO(info.country_rules, c.dep_iso)
@@ -420,7 +430,7 @@ Partial Public Class utlSimulator
                                 theTailNumber = generate_tail_number(theCountry)
                             End While
 
-                            tailList.Add(theTailNumber, theTailNumber)
+                            tailList(theTailNumber) = theTailNumber
 
                             If theTailNumber = String.Empty Then
                             Else
