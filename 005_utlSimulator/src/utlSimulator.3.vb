@@ -49,7 +49,10 @@ Partial Public Class utlSimulator
                                 If gotIt >= 0 Then
                                     reqCntr = reqCntr + 1
                                     tails.Add(New fltinfo.tail_number_values With {.acftID = allAir(s).acftID, .tailNumber = tailBucket(gotIt)})
-                                Else
+                                ElseIf tailBucket.Count >= dispTotal * 2 Then
+                                    ' A bucket shorter than it asked for already holds every
+                                    ' combination, so then no rebuild is tried and the aircraft
+                                    ' gets no tail here.
                                     ' The size is doubled here and again inside
                                     ' create_tail_bucket: a group of 4 first asks for 8 entries,
                                     ' and after a miss for 16.
@@ -70,24 +73,26 @@ Partial Public Class utlSimulator
                 Next
 
                 'last record
-                Dim req As Integer = allAir.Count - minRow
-                ' The last group never sees a code change inside the loop, so it is assigned here
-                ' from minRow to the end.
-                Dim lastAirInfo = SearchRoutines.AirlineByCode(info.airlines, lastAir)
-                Dim cntTb = create_tail_bucket(lastAirInfo, req)
-                Dim cntr As Integer = 0
-                For t = minRow To allAir.Count - 1
-                    Dim gotOne = retrieve_available_tail(cntTb, cntr, singleUse)
-                    If gotOne >= 0 Then
-                        cntr = cntr + 1
-                        tails.Add(New fltinfo.tail_number_values With {.acftID = allAir(t).acftID, .tailNumber = cntTb(gotOne)})
-                    Else
-                        req = req * 2
-                        cntTb = create_tail_bucket(lastAirInfo, req)
-                        cntr = 0
-                        t = t - 1
-                    End If
-                Next
+                If minRow >= 0 Then
+                    Dim req As Integer = allAir.Count - minRow
+                    ' The last group never sees a code change inside the loop, so it is assigned here
+                    ' from minRow to the end.
+                    Dim lastAirInfo = SearchRoutines.AirlineByCode(info.airlines, lastAir)
+                    Dim cntTb = create_tail_bucket(lastAirInfo, req)
+                    Dim cntr As Integer = 0
+                    For t = minRow To allAir.Count - 1
+                        Dim gotOne = retrieve_available_tail(cntTb, cntr, singleUse)
+                        If gotOne >= 0 Then
+                            cntr = cntr + 1
+                            tails.Add(New fltinfo.tail_number_values With {.acftID = allAir(t).acftID, .tailNumber = cntTb(gotOne)})
+                        ElseIf cntTb.Count >= req * 2 Then
+                            req = req * 2
+                            cntTb = create_tail_bucket(lastAirInfo, req)
+                            cntr = 0
+                            t = t - 1
+                        End If
+                    Next
+                End If
             End If
 
             ' The country pass groups aircraft by departure ISO code and adds to tails a second
@@ -115,7 +120,7 @@ Partial Public Class utlSimulator
                                 If gotIt >= 0 Then
                                     reqCntr = reqCntr + 1
                                     tails.Add(New fltinfo.tail_number_values With {.acftID = allISO(s).acftID, .tailNumber = tailBucket(gotIt)})
-                                Else
+                                ElseIf tailBucket.Count >= dispTotal * 2 Then
                                     dispTotal = dispTotal * 2
                                     tailBucket = create_tail_bucket(ctryInfo, dispTotal)
                                     reqCntr = 0
@@ -141,7 +146,7 @@ Partial Public Class utlSimulator
                         If gotOne >= 0 Then
                             cntr = cntr + 1
                             tails.Add(New fltinfo.tail_number_values With {.acftID = allISO(t).acftID, .tailNumber = cntTb(gotOne)})
-                        Else
+                        ElseIf cntTb.Count >= req * 2 Then
                             req = req * 2
                             cntTb = create_tail_bucket(lastCtryInfo, req)
                             cntr = 0
@@ -166,7 +171,7 @@ Partial Public Class utlSimulator
             Dim rnd As New Random
             Dim iUb = tails.Count - 1
             For x = 0 To iUb
-                Dim rndIdx = rnd.Next(x, iUb)
+                Dim rndIdx = rnd.Next(x, iUb + 1)
                 Dim tmp As String = tails(rndIdx)
                 tails(rndIdx) = tails(x)
                 tails(x) = tmp
@@ -176,21 +181,21 @@ Partial Public Class utlSimulator
         Catch ex As Exception
             Beep()
         End Try
-        ' Any failure while building or shuffling beeps and returns Nothing.
-        Return Nothing
+        ' Any failure while building or shuffling beeps and returns an empty bucket.
+        Return New List(Of String)
     End Function
     Private Function create_tail_bucket(ci As utlGlobal.country_information, req As Integer) As List(Of String)
-        ' A missing country rule beeps and returns Nothing instead of a bucket.
+        ' A missing country rule beeps and returns an empty bucket.
         If ci Is Nothing Then
             Beep()
-            Return Nothing
+            Return New List(Of String)
         End If
         Dim tails = create_tail_bucket_ordered(ci, req * 2)
 
         Dim rnd As New Random
         Dim iUb = tails.Count - 1
         For x = 0 To iUb
-            Dim rndIdx = rnd.Next(x, iUb)
+            Dim rndIdx = rnd.Next(x, iUb + 1)
             Dim tmp As String = tails(rndIdx)
             tails(rndIdx) = tails(x)
             tails(x) = tmp
