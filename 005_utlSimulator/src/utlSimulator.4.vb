@@ -72,7 +72,7 @@ Partial Public Class utlSimulator
         Next
 
         ' The whole info object, destinations included, is written back as XML.
-        Dim textWriter As New StreamWriter("D:\Quadavia Designs\UT Live Solution\UTLive\UTLive\bin\Release\Data\information.xml")
+        Dim textWriter As New StreamWriter(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data\information.xml"))
         Dim x As New XmlSerializer(info.GetType)
         x.Serialize(textWriter, info)
         textWriter.Close()
@@ -130,6 +130,7 @@ Partial Public Class utlSimulator
         End If
 
         Dim stw As New StreamWriter(utlFile, False)
+        Try
         Dim lastAcft As String
         Dim lastAln As String
         Dim lastOper As String
@@ -160,7 +161,7 @@ Partial Public Class utlSimulator
                 airline = SearchRoutines.AirlineByCode(info.airlines, cc)
                 ' When operator equals carrier, the airline is reused and lastOper is set, so the
                 ' operator lookup just below is skipped.
-                If oc.Trim = cc.Trim Then
+                If airline IsNot Nothing AndAlso oc.Trim = cc.Trim Then
                     operatedBy = airline.Clone
                     lastOper = oc
                 End If
@@ -198,8 +199,9 @@ Partial Public Class utlSimulator
 
         Next
 
-
+        Finally
         stw.Close()
+        End Try
     End Sub
 
     Private Sub export_aircraft_file()
