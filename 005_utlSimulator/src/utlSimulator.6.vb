@@ -136,6 +136,7 @@ Partial Public Class utlSimulator
                         If depTime = -1 Then
                             For j = 0 To i - 1
                                 If theFlights(j).dep = aptID Then
+                                    depIndex = j
                                     depTime = theFlights(j).dZulu
                                     Exit For
                                 End If
@@ -617,8 +618,8 @@ Partial Public Class utlSimulator
     End Sub
 
     ''' <summary>
-    ''' Writes a plan holding only the departure and arrival waypoints. Any exception is swallowed
-    ''' here rather than reaching write_ai_flight_plan's handler.
+    ''' Writes a plan holding only the departure and arrival waypoints. Any exception is passed on
+    ''' to write_ai_flight_plan's handler.
     ''' </summary>
     Private Sub writeDirectFlightPlan(ByVal PlanFileName As String, _
                                       ByRef sf As simFlight, _
@@ -711,7 +712,7 @@ Partial Public Class utlSimulator
             End Using
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
