@@ -67,22 +67,22 @@ Module SortRoutines
         Dim x As simulation.sb_flight_info = sortData((inLow + inHi) \ 2)
 
         Do While i <= j
-            Dim key As String = x.car.name & x.fltNum
-            Dim low As String = sortData(i).car.name & sortData(i).fltNum
-            Dim high As String = sortData(j).car.name & sortData(j).fltNum
+            Dim key As String = x.car.name & ChrW(0) & x.fltNum
+            Dim low As String = sortData(i).car.name & ChrW(0) & sortData(i).fltNum
+            Dim high As String = sortData(j).car.name & ChrW(0) & sortData(j).fltNum
             ' A StrComp result of -1 means the key sorts before the element at i under
             ' character-code order, so that element stays on the left. And evaluates both sides,
             ' so sortData(i) is still read on the last step.
             Do While (StrComp(key, low, CompareMethod.Binary) = -1) And (i < inHi)
                 ' Search from the left for element <= key
                 i += 1
-                low = sortData(i).car.name & sortData(i).fltNum
+                low = sortData(i).car.name & ChrW(0) & sortData(i).fltNum
             Loop
 
             Do While (StrComp(high, key, CompareMethod.Binary) = -1) And (j > 0)
                 ' Search from the right for element >= key
                 j -= 1
-                high = sortData(j).car.name & sortData(j).fltNum
+                high = sortData(j).car.name & ChrW(0) & sortData(j).fltNum
             Loop
 
             If i <= j Then
