@@ -346,7 +346,7 @@ Partial Public Class utlActiveSimulator
         ' The shuffle swaps each entry with one at or after it, so generated tails are not handed
         ' out in sequence.
         For i As Integer = 0 To maxIDX
-            rndidx = rnd.Next(i, maxIDX)
+            rndidx = rnd.Next(i, maxIDX + 1)
             tmpString = newBucket(rndidx)
             newBucket(rndidx) = newBucket(i)
             newBucket(i) = tmpString
@@ -363,7 +363,7 @@ Partial Public Class utlActiveSimulator
         Dim rndidx As Integer
 
         For i As Integer = 0 To maxIDX
-            rndidx = rnd.Next(i, maxIDX)
+            rndidx = rnd.Next(i, maxIDX + 1)
             tmpString = newBucket(rndidx)
             newBucket(rndidx) = newBucket(i)
             newBucket(i) = tmpString
