@@ -383,9 +383,10 @@ Partial Public Class utlSimulator : Inherits PropertyChange
 
     Private Function ReadMETAR() As Dictionary(Of String, METAR)
         Decompress(New IO.FileInfo(_metarCompressed), _metarXML)
-        Dim reader As New IO.StreamReader(_metarXML)
-        Dim theResponse As response = CType(weatherSerializer.Deserialize(reader), response)
-        reader.Close()
+        Dim theResponse As response
+        Using reader As New IO.StreamReader(_metarXML)
+            theResponse = CType(weatherSerializer.Deserialize(reader), response)
+        End Using
         Dim retWeather As New Dictionary(Of String, METAR)
         For Each rec In theResponse.data.METAR
             ' If a station appears more than once, only its first report is kept.
