@@ -351,21 +351,24 @@ Partial Public Class utlSimulator
                     Dim icaoName As String = Replace(plan.Name, ".utp", String.Empty)
                     Dim fs As New System.IO.FileStream(plan.FullName, IO.FileMode.Open)
                     Dim br As New System.IO.BinaryReader(fs)
-                    ' Each file is read as an Int32 record count, followed by that many records
-                    ' that the flight_plan_offset constructor reads from the stream.
-                    Dim count As Int32 = br.ReadInt32()
-                    For i = 0 To count - 1
-                        Dim offset As New DataContainers.fltinfo.flight_plan_offset(br)
-                        ' Key form is icao_proc_rnav_low. When two records share a key, the first
-                        ' one read is kept.
-                        Dim key As String = offset.icao.Trim & "_" & offset.proc.ToString & "_" & offset.rnav.ToString & "_" & offset.low.ToString
-                        Dim fpv As New DataContainers.fltinfo.flight_plan_offset
-                        If dictionary.TryGetValue(key, fpv) = False Then
-                            dictionary.Add(key, offset)
-                        End If
-                    Next
-                    br.Close()
-                    fs.Close()
+                    Try
+                        ' Each file is read as an Int32 record count, followed by that many records
+                        ' that the flight_plan_offset constructor reads from the stream.
+                        Dim count As Int32 = br.ReadInt32()
+                        For i = 0 To count - 1
+                            Dim offset As New DataContainers.fltinfo.flight_plan_offset(br)
+                            ' Key form is icao_proc_rnav_low. When two records share a key, the first
+                            ' one read is kept.
+                            Dim key As String = offset.icao.Trim & "_" & offset.proc.ToString & "_" & offset.rnav.ToString & "_" & offset.low.ToString
+                            Dim fpv As New DataContainers.fltinfo.flight_plan_offset
+                            If dictionary.TryGetValue(key, fpv) = False Then
+                                dictionary.Add(key, offset)
+                            End If
+                        Next
+                    Finally
+                        br.Close()
+                        fs.Close()
+                    End Try
                     ' Add throws if the same name is added twice. Any exception shows a message
                     ' and stops loading the remaining plan files.
                     _plansDictionary.Add(icaoName, dictionary)
@@ -382,10 +385,10 @@ Partial Public Class utlSimulator
             Dim utLiveFolder = appFolderPath & "\VelmeVik\utLive"
             Dim dataFileName As String = utLiveFolder & "\Data\information.xml"
             If My.Computer.FileSystem.FileExists(dataFileName) Then
-                Dim sr As New System.IO.StreamReader(dataFileName)
-                ' If this throws, the empty catch leaves info unchanged and shows no message.
-                info = DefaultInformation_Serializer.Deserialize(sr)
-                sr.Close()
+                Using sr As New System.IO.StreamReader(dataFileName)
+                    ' If this throws, the empty catch leaves info unchanged and shows no message.
+                    info = DefaultInformation_Serializer.Deserialize(sr)
+                End Using
             Else
                 MsgBox("Failure to load default data for airports, airlines, and aircraft")
             End If
@@ -572,9 +575,9 @@ Partial Public Class utlSimulator
     Private Function load_addon_schedule_file(ByVal fileName As String) As DataContainers.fltinfo.addon_schedule
         Try
             Dim a As New DataContainers.fltinfo.addon_schedule
-            Dim r As New System.IO.StreamReader(fileName)
-            a = AddonInformation_Serializer.Deserialize(r)
-            r.Close()
+            Using r As New System.IO.StreamReader(fileName)
+                a = AddonInformation_Serializer.Deserialize(r)
+            End Using
             Return a
         Catch ex As Exception
 
