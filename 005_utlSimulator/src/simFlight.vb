@@ -734,11 +734,13 @@ Public Class simFlight
                 Dim fpName As String = fpDir & "\Flight Plans\" & sched.dep.Trim & ".utp"
                 Dim fpStream As New System.IO.FileStream(fpName, IO.FileMode.Open)
                 Dim fpBR As New System.IO.BinaryReader(fpStream)
-                fpBR.BaseStream.Seek(fpo.offset, IO.SeekOrigin.Begin)
-                flightPlan = New flight_plan((New flight_plan_full(fpBR)), dep, arr)
-
-                fpBR.Close()
-                fpStream.Close()
+                Try
+                    fpBR.BaseStream.Seek(fpo.offset, IO.SeekOrigin.Begin)
+                    flightPlan = New flight_plan((New flight_plan_full(fpBR)), dep, arr)
+                Finally
+                    fpBR.Close()
+                    fpStream.Close()
+                End Try
                 If (flightPlan Is Nothing) Then
                     [status] = flight_phase.cancelled
                 Else
