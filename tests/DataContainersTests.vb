@@ -46,6 +46,13 @@ Public Class UserSettingsTests
         Assert.NotSame(s, loaded)
         Assert.Equal(37, loaded.densityAirlines)
         Assert.Equal("Deutsch", loaded.currentLanguage)
+
+        ' The GA exclusion list follows its text: a copy holds each entry once, and clearing the
+        ' text clears the list.
+        loaded.noga = "XAAA|XBBB"
+        Assert.Equal({"XAAA", "XBBB"}, CType(loaded.Clone, UI.settings_information).nogaList)
+        loaded.noga = String.Empty
+        Assert.Empty(loaded.nogaList)
         TestData.ResetSingleton(GetType(UI.settings_information))
     End Sub
 End Class
@@ -134,6 +141,10 @@ Public Class SimulatorDataTests
         Assert.Equal("18:53Z", wx.observation_time)
         Assert.Equal("MVFR", wx.cond)
         Assert.Equal(42, wx.lastMinute)
+        ' A few clouds below a broken layer are no ceiling; the time may come without its day.
+        Dim fewBelow As New FltSim.wx_information("KSEA&A0 METAR 1853Z 18010KT&D975NG 9999&B-1500&D3047 FEW005&FEW000&C1&000&N BKN040&BKN000&C1&000&N", 42)
+        Assert.Equal("18:53Z", fewBelow.observation_time)
+        Assert.Equal("VFR", fewBelow.cond)
 
         Dim nil As New FltSim.wx_information("KSEA&A0 METAR NIL ", 42)
         Assert.Equal(String.Empty, nil.cond)

@@ -63,15 +63,10 @@ Public Class UtlActiveSimulatorTests
         addon.schedule.Add(DataFolder.Leg("AAA", "AAA", 401, "B738", "XBBB", "XA", 300, "XCCC", "XA", 400, 1))
         DataFolder.WriteAddon(data, addon)
 
-        ' Repaint weights are percentages, as UTLive saves them.
+        ' Fleet weighs each paint 1, so AAA's three aircraft share a bucket of two entries.
         Dim paints As New repaints_information With {.repaints = New List(Of repaint_fleet) From {
             DataFolder.Fleet("AAA", "AAA", "B738", "Paint One", "Paint Two"), DataFolder.Fleet("BBB", "BBB", "B738", "Paint B"), DataFolder.Fleet("XXX", "XXX", "GL0", "GA Paint"),
             DataFolder.Fleet("XXX", "XXX", "GM0", "GA Single")}}
-        For Each f In paints.repaints
-            For Each v In f.vis
-                v.val = 100 \ f.vis.Count
-            Next
-        Next
         DataFolder.WriteRepaints(data, paints)
 
         TestData.ResetSingleton(GetType(UI.settings_information))

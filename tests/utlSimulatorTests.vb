@@ -59,30 +59,39 @@ Public Class utlSimulatorTests
 
     <Fact>
     Public Sub LocalScheduleTimesGetZuluFromTheAirportsZoneAndTheFileIsRewritten()
-        Dim sim = Load(extra:=Sub(folder)
-                                  Dim info As New default_information
-                                  info.airports.AddRange({DataFolder.Airport("KAAA", "USA", 40.0, -74.0), DataFolder.Airport("KBBB", "USA", 40.5, -73.0)})
-                                  For Each a In info.airports
-                                      a.isoTZ = "America/New_York"
-                                  Next
-                                  info.airlines.AddRange({DataFolder.Airline("AAL", "USA"), DataFolder.Airline("XXX", "USA")})
-                                  info.aircraft.Add(DataFolder.Aircraft("B738"))
-                                  info.country_rules.Add(DataFolder.Country("USA", "N", "1-9", "0-9", "0-9", "A-Z", "A-Z"))
-                                  DataFolder.WriteInformation(folder, info)
-                              End Sub)
-        ' the zone's offset today (the engine takes today's), e.g. 10:00 EST is 15:00Z
-        Dim offset = CInt(TimeZoneInfo.FindSystemTimeZoneById("America/New_York").GetUtcOffset(Date.UtcNow.Date.AddHours(10)).TotalMinutes)
-        Dim aal100 = sim.sched.flight.Single(Function(f) f.fltnum = 100)
-        Assert.Equal(2040, aal100.dLocal)
-        Assert.Equal(2040 - offset, aal100.dZulu)
-        ' the corrected schedule replaces the file, still encrypted; the old one is kept as .bak
-        Dim schedules = IO.Path.Combine(sim.productPath, "Schedules")
-        Assert.True(IO.File.Exists(IO.Path.Combine(schedules, "utl_airlines.bak")))
-        Assert.False(IO.File.Exists(IO.Path.Combine(schedules, "utl_airlines.txt")))
-        Using r = New UI.FileProtection().DecryptFromFile(IO.Path.Combine(schedules, "utl_airlines.utl"))
-            Assert.Equal(";Test schedule|1.0", r.ReadLine)
-            Assert.Equal("AAL|AAL|100|B738|KAAA|USA|2040|" & (2040 - offset) & "|KBBB|USA|2100|" & (2100 - offset) & "|1", r.ReadLine)
-        End Using
+        ' a new schedule is corrected again over the backup the first one left
+        For Each run In {1, 2}
+            Dim sim = Load(extra:=Sub(folder)
+                                      Dim info As New default_information
+                                      info.airports.AddRange({DataFolder.Airport("KAAA", "USA", 40.0, -74.0), DataFolder.Airport("KBBB", "USA", 40.5, -73.0)})
+                                      For Each a In info.airports
+                                          a.isoTZ = "America/New_York"
+                                      Next
+                                      ' a zone the time zone database does not know leaves its leg's times as they are
+                                      Dim unknown = DataFolder.Airport("KCCC", "USA", 40.05, -74.05)
+                                      unknown.isoTZ = "America/Nowhere"
+                                      info.airports.Add(unknown)
+                                      DataFolder.WriteSchedule(folder, DataFolder.ScheduleLines.Append(DataFolder.Leg("AAL", "AAL", 400, "B738", "KCCC", "USA", 2300, "KAAA", "USA", 2360, 4)))
+                                      info.airlines.AddRange({DataFolder.Airline("AAL", "USA"), DataFolder.Airline("XXX", "USA")})
+                                      info.aircraft.Add(DataFolder.Aircraft("B738"))
+                                      info.country_rules.Add(DataFolder.Country("USA", "N", "1-9", "0-9", "0-9", "A-Z", "A-Z"))
+                                      DataFolder.WriteInformation(folder, info)
+                                  End Sub)
+            ' the zone's offset today (the engine takes today's), e.g. 10:00 EST is 15:00Z
+            Dim offset = CInt(TimeZoneInfo.FindSystemTimeZoneById("America/New_York").GetUtcOffset(Date.UtcNow.Date.AddHours(10)).TotalMinutes)
+            Dim aal100 = sim.sched.flight.Single(Function(f) f.fltnum = 100)
+            Assert.Equal(2040, aal100.dLocal)
+            Assert.Equal(2040 - offset, aal100.dZulu)
+            Assert.Equal(2300, sim.sched.flight.Single(Function(f) f.fltnum = 400).dZulu)
+            ' the corrected schedule replaces the file, still encrypted; the old one is kept as .bak
+            Dim schedules = IO.Path.Combine(sim.productPath, "Schedules")
+            Assert.True(IO.File.Exists(IO.Path.Combine(schedules, "utl_airlines.bak")))
+            Assert.False(IO.File.Exists(IO.Path.Combine(schedules, "utl_airlines.txt")))
+            Using r = New UI.FileProtection().DecryptFromFile(IO.Path.Combine(schedules, "utl_airlines.utl"))
+                Assert.Equal(";Test schedule|1.0", r.ReadLine)
+                Assert.Equal("AAL|AAL|100|B738|KAAA|USA|2040|" & (2040 - offset) & "|KBBB|USA|2100|" & (2100 - offset) & "|1", r.ReadLine)
+            End Using
+        Next
     End Sub
 
     ''' <summary>
