@@ -77,16 +77,16 @@ Public Class ProcedureLeg
 
         inStringVal = inStringDat(0).Trim
         Select Case inStringVal.Trim.ToUpper
-            ' For these types, field 1 is the ident, field 2 the longitude and field 3 the
-            ' latitude. A short or non-numeric record throws.
+            ' For these types, field 1 is the ident, field 2 the latitude and field 3 the
+            ' longitude. A short or non-numeric record throws.
             Case "IF", "DF", "TF", "CF"
 
                 inStringVal = inStringDat(1).Trim
-                inStringLon = Double.Parse(inStringDat(2))
-                inStringLat = Double.Parse(inStringDat(3))
+                inStringLat = Double.Parse(inStringDat(2))
+                inStringLon = Double.Parse(inStringDat(3))
 
                 ident = inStringVal.Trim
-                loc = New Location(inStringLon, inStringLat)
+                loc = New Location(inStringLat, inStringLon)
 
             Case Else
                 Return

@@ -50,9 +50,9 @@ Public Class Waypoint
 
 
     ''' <summary>
-    ''' Record fields are 0 = ident, 1 = longitude, 2 = latitude, 3 = region. Any exception is
+    ''' Record fields are 0 = ident, 1 = latitude, 2 = longitude, 3 = region. Any exception is
     ''' swallowed, and values set before the failure remain. For example, a three-field record gives
-    ''' ident and loc with an empty region, and a bad longitude leaves loc as Nothing.
+    ''' ident and loc with an empty region, and a bad latitude leaves loc as Nothing.
     ''' </summary>
     Public Sub New(ByVal inString As String)
 
@@ -70,10 +70,10 @@ Public Class Waypoint
 
             ident = inStringDat(0).Trim
 
-            inStringLon = Double.Parse(inStringDat(1))
-            inStringLat = Double.Parse(inStringDat(2))
+            inStringLat = Double.Parse(inStringDat(1))
+            inStringLon = Double.Parse(inStringDat(2))
 
-            loc = New Location(inStringLon, inStringLat)
+            loc = New Location(inStringLat, inStringLon)
 
             region = inStringDat(3).Trim
 

@@ -60,9 +60,8 @@ Public Class tmpProcedureLegInfo
 
 
     ''' <summary>
-    ''' Record fields are 0 = leg type, 1 = ident, 2 = longitude, 3 = latitude. Longitude is passed
-    ''' to Location first. Double.Parse follows the current culture, so the decimal separator
-    ''' depends on the thread's culture.
+    ''' Record fields are 0 = leg type, 1 = ident, 2 = latitude, 3 = longitude. Double.Parse follows
+    ''' the current culture, so the decimal separator depends on the thread's culture.
     ''' </summary>
     Public Sub New(ByVal inString As String, ByVal pInfo As tmpProcedureInfo)
         base = New tmpProcedureInfo
@@ -80,9 +79,9 @@ Public Class tmpProcedureLegInfo
         Me.lType = inStringDat(0).Trim
         Me.ident = inStringDat(1).Trim
 
-        inStringLon = Double.Parse(inStringDat(2))
-        inStringLat = Double.Parse(inStringDat(3))
-        Me.loc = New AviationMath.Location(inStringLon, inStringLat)
+        inStringLat = Double.Parse(inStringDat(2))
+        inStringLon = Double.Parse(inStringDat(3))
+        Me.loc = New AviationMath.Location(inStringLat, inStringLon)
 
     End Sub
 End Class
