@@ -18,8 +18,8 @@ Partial Public Class utlActiveSimulator
         Dim startTime As Integer = zulu
         ' One day ahead, wrapped at the end of the 10080-minute week. zulu 9500 gives 10940, which
         ' becomes 860.
-        Dim endTime As Integer = zulu + 1440
-        If endTime >= 10080 Then endTime -= 10080
+        Dim endTime As Integer = zulu + utMinutesInDay
+        If endTime >= utMinutesInWeek Then endTime -= utMinutesInWeek
 
         ' Only legs with an arrival or departure time inside the next-day window are kept. The
         ' airport code is matched after trimming and lower-casing.
@@ -202,8 +202,8 @@ Partial Public Class utlActiveSimulator
 
         ' Whole days are stripped, but exactly 1440 is not reduced and reads "24:00". 3000 goes to
         ' 1560, then 120, and reads "02:00".
-        Do While tempTime > 1440
-            tempTime -= 1440
+        Do While tempTime > utMinutesInDay
+            tempTime -= utMinutesInDay
         Loop
 
         myHr = CInt(Fix(tempTime / 60))
@@ -346,7 +346,7 @@ Partial Public Class utlActiveSimulator
         If highVal > lowVal Then
             If curTime >= lowVal AndAlso curTime <= highVal Then Return True
         Else
-            If (curTime >= lowVal AndAlso curTime <= 10080) Or (curTime >= 0 AndAlso curTime <= highVal) Then
+            If (curTime >= lowVal AndAlso curTime <= utMinutesInWeek) Or (curTime >= 0 AndAlso curTime <= highVal) Then
                 Return True
             End If
         End If

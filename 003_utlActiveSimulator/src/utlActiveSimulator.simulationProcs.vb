@@ -155,8 +155,8 @@ Partial Public Class utlActiveSimulator
                         ' Boarding time is ahead of zulu, so this is read as the 10080-minute
                         ' clock having wrapped past it. Example: board 10070, zulu 5 gives 10 + 5
                         ' = 15, so the push is 16 minutes.
-                        If (((10080 - ci) + zulu) <= 240) Then
-                            minutes = ((10080 - ci) + zulu) + 1
+                        If (((utMinutesInWeek - ci) + zulu) <= 240) Then
+                            minutes = ((utMinutesInWeek - ci) + zulu) + 1
                         End If
                     Else
                         If ci < zulu Then
@@ -523,8 +523,8 @@ Partial Public Class utlActiveSimulator
                             Dim minutes As Integer = 0
 
                             If (.times(nci).zulu.board > zulu) Then
-                                If (((10080 - ci) + zulu) <= 240) Then
-                                    minutes = ((10080 - ci) + zulu) + 1
+                                If (((utMinutesInWeek - ci) + zulu) <= 240) Then
+                                    minutes = ((utMinutesInWeek - ci) + zulu) + 1
                                 End If
                             Else
                                 If ci < zulu Then
@@ -584,8 +584,8 @@ Partial Public Class utlActiveSimulator
                             Dim minutes As Integer = 0
 
                             If (.times(nci).zulu.board > zulu) Then
-                                If (((10080 - ci) + zulu) <= 240) Then
-                                    minutes = ((10080 - ci) + zulu) + 1
+                                If (((utMinutesInWeek - ci) + zulu) <= 240) Then
+                                    minutes = ((utMinutesInWeek - ci) + zulu) + 1
                                 End If
                             Else
                                 If ci < zulu Then
@@ -664,7 +664,7 @@ Partial Public Class utlActiveSimulator
                 Dim mod_zulu As Integer = zulu
                 ' The window runs 360 minutes past zulu and wraps at 10080.
                 Dim mod_12_zulu As Integer = mod_zulu + 360
-                If mod_12_zulu >= 10080 Then mod_12_zulu -= 10080
+                If mod_12_zulu >= utMinutesInWeek Then mod_12_zulu -= utMinutesInWeek
 
                 Dim currentAirport As String = boardAirport.icao
 
@@ -685,12 +685,12 @@ Partial Public Class utlActiveSimulator
                             ' wraps to 10. The flight then shows while zulu is at least 10075 or
                             ' at most 10.
                             Dim sched_time As Integer = sa.times(sa.curFlight_idx).zulu.schedDeparture + 15
-                            If sched_time > 10080 Then
-                                sched_time -= 10080
+                            If sched_time > utMinutesInWeek Then
+                                sched_time -= utMinutesInWeek
                             End If
                             ' test for passed midnight
                             If (sched_time < sa.times(sa.curFlight_idx).zulu.schedDeparture) Then
-                                Dim isPrevious As Integer = IIf(zulu >= sa.times(sa.curFlight_idx).zulu.schedDeparture And zulu <= 10080, 1, 0)
+                                Dim isPrevious As Integer = IIf(zulu >= sa.times(sa.curFlight_idx).zulu.schedDeparture And zulu <= utMinutesInWeek, 1, 0)
                                 Dim isNext As Integer = IIf(zulu >= 0 And zulu <= sched_time, 1, 0)
                                 ' The two flags are 0 or 1 integers, and any non-zero result
                                 ' counts as true.
@@ -745,9 +745,9 @@ Partial Public Class utlActiveSimulator
 
                 ' Departures are listed from 30 minutes before zulu onward. Example: zulu 10 gives
                 ' 10 - 30 + 10080 = 10060.
-                Dim mod_zulu As Integer = IIf(zulu - 30 < 0, zulu - 30 + 10080, zulu - 30)
+                Dim mod_zulu As Integer = IIf(zulu - 30 < 0, zulu - 30 + utMinutesInWeek, zulu - 30)
                 ' Example: zulu 10000 gives 10360 - 10080 = 280.
-                Dim mod_12_zulu As Integer = IIf(zulu + 360 >= 10080, zulu + 360 - 10080, zulu + 360)
+                Dim mod_12_zulu As Integer = IIf(zulu + 360 >= utMinutesInWeek, zulu + 360 - utMinutesInWeek, zulu + 360)
                 Dim currentAirport As String = boardAirport.icao
 
                 ' ==============================================================

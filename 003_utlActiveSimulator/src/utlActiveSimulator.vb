@@ -82,8 +82,8 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
     ''' and -30 becomes 10050.
     ''' </summary>
     Private Function limit_time(ByVal inTime As Integer) As Integer
-        If inTime > 10080 Then inTime -= 10080
-        If inTime < 0 Then inTime += 10080
+        If inTime > utMinutesInWeek Then inTime -= utMinutesInWeek
+        If inTime < 0 Then inTime += utMinutesInWeek
         Return inTime
     End Function
 
@@ -109,8 +109,8 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
     ''' Same wrap as limit_time except that exactly 10080 becomes 0.
     ''' </summary>
     Private Function safe_ut_time(ByVal inTime As Integer) As Integer
-        If inTime >= 10080 Then inTime -= 10080
-        If inTime < 0 Then inTime += 10080
+        If inTime >= utMinutesInWeek Then inTime -= utMinutesInWeek
+        If inTime < 0 Then inTime += utMinutesInWeek
 
         Return inTime
     End Function
@@ -118,7 +118,7 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
     Private Function get_epoch_seconds(ByVal utlZulu As Integer) As Long
         ' VB Mod keeps the sign, so -30 gives -30 and the result falls at 23:30 on the previous
         ' day.
-        Dim zoneMinutes As Integer = utlZulu Mod 1440
+        Dim zoneMinutes As Integer = utlZulu Mod utMinutesInDay
         Dim epoch As DateTime = New DateTime(1970, 1, 1, 0, 0, 0)
         Dim current As DateTime = New DateTime(Now.Year, Now.Month, Now.Day, 0, 0, 0)
 
@@ -470,12 +470,12 @@ Partial Public Class utlActiveSimulator : Inherits PropertyChange
                         For dayIndex As Integer = 0 To 6
                             ' Day 2, begin 420, stagger 15, third aircraft (index 2): 2880 + 420 +
                             ' 30 = 3330.
-                            startTime = dayIndex * 1440 + (begin + stagger * aircraftIndex)
+                            startTime = dayIndex * utMinutesInDay + (begin + stagger * aircraftIndex)
                             ' Round trips are chained until one would not return before the day's
                             ' cutoff. create_schedule returns Nothing in that case, which ends the
                             ' day.
-                            While startTime < dayIndex * 1440 + max
-                                newEntries = create_schedule(apt, destinations, startTime, dayIndex * 1440 + max, gnd, spd, acftNumber)
+                            While startTime < dayIndex * utMinutesInDay + max
+                                newEntries = create_schedule(apt, destinations, startTime, dayIndex * utMinutesInDay + max, gnd, spd, acftNumber)
                                 If newEntries Is Nothing Then
                                     Exit While
                                 End If

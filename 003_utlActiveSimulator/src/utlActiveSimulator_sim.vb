@@ -294,7 +294,7 @@ Partial Public Class utlActiveSimulator
         Me.zMin = min
         Me.zSec = sec
         ' Seconds are left out of zulu. Only zSec carries them.
-        Me.zulu = Me.zDay * 1440 + Me.zHr * 60 + Me.zMin
+        Me.zulu = Me.zDay * utMinutesInDay + Me.zHr * 60 + Me.zMin
         utl_start_simulator(Me.zulu)
     End Sub
 
@@ -329,7 +329,7 @@ Partial Public Class utlActiveSimulator
         Me.zHr = hr
         Me.zMin = min
         Me.zSec = sec
-        Me.zulu = Me.zDay * 1440 + Me.zHr * 60 + Me.zMin
+        Me.zulu = Me.zDay * utMinutesInDay + Me.zHr * 60 + Me.zMin
         utl_update_simulator()
 
     End Sub
@@ -550,7 +550,7 @@ Partial Public Class utlActiveSimulator
         ' This is the same minute one day later, wrapped into the week. For example, zulu 9000
         ' gives 10440 - 10080 = 360. A sum of exactly 10080 wraps to 0, because the test is >=.
         ' IIf evaluates both branches, which is harmless here.
-        Dim zTimePos = CInt(IIf(zulu + 1440 >= 10080, zulu + 1440 - 10080, zulu + 1440))
+        Dim zTimePos = CInt(IIf(zulu + utMinutesInDay >= utMinutesInWeek, zulu + utMinutesInDay - utMinutesInWeek, zulu + utMinutesInDay))
 
         search2 = (From a In info.airports
                    Where CheckNoZ(a.icao, zTime, zTimePos) = True Or
