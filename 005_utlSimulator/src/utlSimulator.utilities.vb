@@ -128,7 +128,7 @@ Partial Public Class utlSimulator
                         sd = tzdb.GetZoneOrNull(theDep.isoTZ.Trim)
                         sa = tzdb.GetZoneOrNull(theArr.isoTZ.Trim)
 
-                        If sd IsNot Nothing AndAlso sa IsNot Nothing Then
+                        If sd Is Nothing OrElse sa Is Nothing Then Continue For
 
                         sDepInstant = Instant.FromUnixTimeSeconds(get_epoch_seconds(sf.dLocal))
                         sArrInstant = Instant.FromUnixTimeSeconds(get_epoch_seconds(sf.aLocal))
@@ -147,7 +147,6 @@ Partial Public Class utlSimulator
                             ' -- don't write, no change
                         Else
                             changes_made = True
-                        End If
                         End If
                     End If
                 End If
@@ -184,32 +183,29 @@ Partial Public Class utlSimulator
             End If
 
             Using newWriter As New IO.StreamWriter(newInit, False)
+                Dim tmpOut As String
+                ' The header line is ";name|version" with one decimal, so version 3 is written as
+                ' "3.0".
+                tmpOut = ";" & sched.name.Trim & "|" & sched.version.ToString("#0.0")
 
-            Dim tmpOut As String
-            ' The header line is ";name|version" with one decimal, so version 3 is written as
-            ' "3.0".
-            tmpOut = ";" & sched.name.Trim & "|" & sched.version.ToString("#0.0")
+                newWriter.WriteLine(tmpOut)
 
-            newWriter.WriteLine(tmpOut)
+                Dim strOut As System.Text.StringBuilder
+                For Each newSchedule In sched.flight
+                    strOut = New System.Text.StringBuilder
 
-            Dim strOut As System.Text.StringBuilder
-            For Each newSchedule In sched.flight
-                strOut = New System.Text.StringBuilder
+                    ' Each flight line has 13 fields in this order:
+                    ' cCode|oCode|fltnum|eCode|dep|dep_iso|dLocal|dZulu|arr|arr_iso|aLocal|aZulu|acftID.
+                    strOut.Append(newSchedule.cCode.Trim).Append("|").Append(newSchedule.oCode.Trim).Append("|")
+                    strOut.Append(newSchedule.fltnum.ToString).Append("|").Append(newSchedule.eCode.Trim).Append("|")
 
-                ' Each flight line has 13 fields in this order:
-                ' cCode|oCode|fltnum|eCode|dep|dep_iso|dLocal|dZulu|arr|arr_iso|aLocal|aZulu|acftID.
-                strOut.Append(newSchedule.cCode.Trim).Append("|").Append(newSchedule.oCode.Trim).Append("|")
-                strOut.Append(newSchedule.fltnum.ToString).Append("|").Append(newSchedule.eCode.Trim).Append("|")
+                    strOut.Append(newSchedule.dep.Trim).Append("|").Append(newSchedule.dep_iso.Trim).Append("|").Append(newSchedule.dLocal.ToString).Append("|").Append(newSchedule.dZulu.ToString).Append("|")
+                    strOut.Append(newSchedule.arr.Trim).Append("|").Append(newSchedule.arr_iso.Trim).Append("|").Append(newSchedule.aLocal.ToString).Append("|").Append(newSchedule.aZulu.ToString).Append("|")
 
-                strOut.Append(newSchedule.dep.Trim).Append("|").Append(newSchedule.dep_iso.Trim).Append("|").Append(newSchedule.dLocal.ToString).Append("|").Append(newSchedule.dZulu.ToString).Append("|")
-                strOut.Append(newSchedule.arr.Trim).Append("|").Append(newSchedule.arr_iso.Trim).Append("|").Append(newSchedule.aLocal.ToString).Append("|").Append(newSchedule.aZulu.ToString).Append("|")
+                    strOut.Append(newSchedule.acftID.ToString)
 
-                strOut.Append(newSchedule.acftID.ToString)
-
-                newWriter.WriteLine(strOut.ToString)
-            Next
-
-            newWriter.Close()
+                    newWriter.WriteLine(strOut.ToString)
+                Next
             End Using
 
             ' -- Set-up file path locations
