@@ -129,79 +129,75 @@ Partial Public Class utlSimulator
             File.Delete(utlFile)
         End If
 
-        Dim stw As New StreamWriter(utlFile, False)
-        Try
-        Dim lastAcft As String
-        Dim lastAln As String
-        Dim lastOper As String
-        Dim lastEquip As String
+        Using stw As New StreamWriter(utlFile, False)
+            Dim lastAcft As String
+            Dim lastAln As String
+            Dim lastOper As String
+            Dim lastEquip As String
 
-        Dim acft As fltinfo.aircraft_information
-        Dim airline As fltinfo.airline_information
-        Dim operatedBy As fltinfo.airline_information
-        ' Sorted by equipment, then operator, then carrier, and made distinct. Each combination is
-        ' handled once, and lookups repeat only when a code changes.
-        Dim LineList = sched.flight.Select(Function(a) New With {Key a.cCode, Key a.oCode, Key a.eCode}).OrderBy(Function(a) a.eCode).ThenBy(Function(b) b.oCode).ThenBy(Function(c) c.cCode).Distinct.ToList
-        lastAcft = String.Empty
-        lastAln = String.Empty
-        lastOper = String.Empty
-        lastEquip = String.Empty
-        For Each il In LineList
-            Dim cc As String = il.cCode
-            Dim oc As String = il.oCode
-            Dim ec As String = il.eCode
+            Dim acft As fltinfo.aircraft_information
+            Dim airline As fltinfo.airline_information
+            Dim operatedBy As fltinfo.airline_information
+            ' Sorted by equipment, then operator, then carrier, and made distinct. Each combination is
+            ' handled once, and lookups repeat only when a code changes.
+            Dim LineList = sched.flight.Select(Function(a) New With {Key a.cCode, Key a.oCode, Key a.eCode}).OrderBy(Function(a) a.eCode).ThenBy(Function(b) b.oCode).ThenBy(Function(c) c.cCode).Distinct.ToList
+            lastAcft = String.Empty
+            lastAln = String.Empty
+            lastOper = String.Empty
+            lastEquip = String.Empty
+            For Each il In LineList
+                Dim cc As String = il.cCode
+                Dim oc As String = il.oCode
+                Dim ec As String = il.eCode
 
-            If ec <> lastEquip Then
-                lastEquip = ec
-                acft = SearchRoutines.AircraftByCode(info.aircraft, ec)
-            End If
-
-            If cc <> lastAln Then
-                lastAln = cc
-                airline = SearchRoutines.AirlineByCode(info.airlines, cc)
-                ' When operator equals carrier, the airline is reused and lastOper is set, so the
-                ' operator lookup just below is skipped.
-                If airline IsNot Nothing AndAlso oc.Trim = cc.Trim Then
-                    operatedBy = airline.Clone
-                    lastOper = oc
+                If ec <> lastEquip Then
+                    lastEquip = ec
+                    acft = SearchRoutines.AircraftByCode(info.aircraft, ec)
                 End If
-            End If
-            If oc <> lastOper Then
-                lastOper = oc
-                operatedBy = SearchRoutines.AirlineByCode(info.airlines, oc)
-            End If
 
-            ' Combinations whose aircraft or airline can't be found are left out of the file.
-            If acft IsNot Nothing AndAlso airline IsNot Nothing AndAlso operatedBy IsNot Nothing Then
-                ' The last values equal this entry's codes at this point, so this counts the
-                ' flights that use this combination.
-                Dim buildAcft As Integer = sched.flight.Where(Function(a) a.cCode = lastAln AndAlso a.oCode = lastOper AndAlso a.eCode = lastEquip).Select(Function(a) a).Count
-
-                Dim eLine As String = cc.Trim & "." & oc.Trim & "." & ec.Trim
-                Dim repaintFolder = retrieve_repaint(cc, oc, ec)
-
-                ' Only combinations that have no repaint are listed, so the last field is always
-                ' empty.
-                If repaintFolder.Trim = String.Empty Then
-                    Dim sb As New StringBuilder
-                    sb.Append(cc).Append("|").Append(oc).Append("|").Append(ec).Append("|")
-                    If cc.Trim = oc.Trim Then
-                        sb.Append(airline.name.Trim).Append("|")
-                    Else
-                        sb.Append(airline.name.Trim).Append(" operated by ").Append(operatedBy.name.Trim).Append("|")
+                If cc <> lastAln Then
+                    lastAln = cc
+                    airline = SearchRoutines.AirlineByCode(info.airlines, cc)
+                    ' When operator equals carrier, the airline is reused and lastOper is set, so the
+                    ' operator lookup just below is skipped.
+                    If airline IsNot Nothing AndAlso oc.Trim = cc.Trim Then
+                        operatedBy = airline.Clone
+                        lastOper = oc
                     End If
-                    sb.Append(acft.name.Trim).Append("|").Append(buildAcft.ToString).Append("|")
-                    sb.Append(repaintFolder.Trim)
-                    Dim outPut As String = sb.ToString
-                    stw.WriteLine(outPut)
                 End If
-            End If
+                If oc <> lastOper Then
+                    lastOper = oc
+                    operatedBy = SearchRoutines.AirlineByCode(info.airlines, oc)
+                End If
 
-        Next
+                ' Combinations whose aircraft or airline can't be found are left out of the file.
+                If acft IsNot Nothing AndAlso airline IsNot Nothing AndAlso operatedBy IsNot Nothing Then
+                    ' The last values equal this entry's codes at this point, so this counts the
+                    ' flights that use this combination.
+                    Dim buildAcft As Integer = sched.flight.Where(Function(a) a.cCode = lastAln AndAlso a.oCode = lastOper AndAlso a.eCode = lastEquip).Select(Function(a) a).Count
 
-        Finally
-        stw.Close()
-        End Try
+                    Dim eLine As String = cc.Trim & "." & oc.Trim & "." & ec.Trim
+                    Dim repaintFolder = retrieve_repaint(cc, oc, ec)
+
+                    ' Only combinations that have no repaint are listed, so the last field is always
+                    ' empty.
+                    If repaintFolder.Trim = String.Empty Then
+                        Dim sb As New StringBuilder
+                        sb.Append(cc).Append("|").Append(oc).Append("|").Append(ec).Append("|")
+                        If cc.Trim = oc.Trim Then
+                            sb.Append(airline.name.Trim).Append("|")
+                        Else
+                            sb.Append(airline.name.Trim).Append(" operated by ").Append(operatedBy.name.Trim).Append("|")
+                        End If
+                        sb.Append(acft.name.Trim).Append("|").Append(buildAcft.ToString).Append("|")
+                        sb.Append(repaintFolder.Trim)
+                        Dim outPut As String = sb.ToString
+                        stw.WriteLine(outPut)
+                    End If
+                End If
+
+            Next
+        End Using
     End Sub
 
     Private Sub export_aircraft_file()
