@@ -625,95 +625,89 @@ Partial Public Class utlSimulator
                                       ByRef sf As simFlight, _
                                       ByVal crzAlt As Double)
 
-        Try
+        If sf.flightPlan Is Nothing Then Exit Sub
 
-            If sf.flightPlan Is Nothing Then Exit Sub
+        'Create the XmlWriterSettings object.
+        Dim planType As String = "AceXML"
+        Dim planVersion As String = "1,0"
 
-            'Create the XmlWriterSettings object.
-            Dim planType As String = "AceXML"
-            Dim planVersion As String = "1,0"
+        Dim settings As XmlWriterSettings
+        settings = New XmlWriterSettings()
+        settings.Indent = True
+        settings.NewLineOnAttributes = False
 
-            Dim settings As XmlWriterSettings
-            settings = New XmlWriterSettings()
-            settings.Indent = True
-            settings.NewLineOnAttributes = False
+        'Create the XmlWriter object and write some content.
+        Using writer As XmlWriter = XmlWriter.Create(PlanFileName, settings)
+            writer.WriteStartDocument()
+            writer.WriteStartElement("SimBase.Document")
+            writer.WriteStartAttribute("Type")
+            writer.WriteValue(planType)
+            writer.WriteEndAttribute()
+            writer.WriteStartAttribute("version")
+            writer.WriteValue(planVersion)
+            writer.WriteEndAttribute()
+            writer.WriteElementString("Descr", "AceXML Document")
 
-            'Create the XmlWriter object and write some content.
-            Using writer As XmlWriter = XmlWriter.Create(PlanFileName, settings)
-                writer.WriteStartDocument()
-                writer.WriteStartElement("SimBase.Document")
-                writer.WriteStartAttribute("Type")
-                writer.WriteValue(planType)
-                writer.WriteEndAttribute()
-                writer.WriteStartAttribute("version")
-                writer.WriteValue(planVersion)
-                writer.WriteEndAttribute()
-                writer.WriteElementString("Descr", "AceXML Document")
+            writer.WriteStartElement("FlightPlan.FlightPlan")
 
-                writer.WriteStartElement("FlightPlan.FlightPlan")
+            Call writer.WriteElementString("Title", sf.dep.icao.Trim & " to " & sf.arr.icao.Trim)
+            If sf.isIFR = True Then
+                Call writer.WriteElementString("FPType", "IFR")
+            Else
+                Call writer.WriteElementString("FPType", "VFR")
+            End If
+            Dim sAlt As String = crzAlt.ToString("#0000")
+            Call writer.WriteElementString("CruisingAlt", sAlt)
+            Call writer.WriteElementString("DepartureID", sf.dep.icao.Trim)
+            Call writer.WriteElementString("DepartureLLA", _
+                                           createLLA(sf.dep.loc.Lat, sf.dep.loc.Lon, sf.dep.alt))
+            Call writer.WriteElementString("DestinationID", sf.arr.icao.Trim)
+            Call writer.WriteElementString("DestinationLLA", _
+                                           createLLA(sf.arr.loc.Lat, sf.arr.loc.Lon, sf.arr.alt))
+            Call writer.WriteElementString("Descr", sf.dep.icao.Trim & ", " & sf.arr.icao.Trim)
+            Call writer.WriteElementString("DepartureName", sf.dep.name.Trim)
+            Call writer.WriteElementString("DestinationName", sf.arr.name.Trim)
 
-                Call writer.WriteElementString("Title", sf.dep.icao.Trim & " to " & sf.arr.icao.Trim)
-                If sf.isIFR = True Then
-                    Call writer.WriteElementString("FPType", "IFR")
-                Else
-                    Call writer.WriteElementString("FPType", "VFR")
-                End If
-                Dim sAlt As String = crzAlt.ToString("#0000")
-                Call writer.WriteElementString("CruisingAlt", sAlt)
-                Call writer.WriteElementString("DepartureID", sf.dep.icao.Trim)
-                Call writer.WriteElementString("DepartureLLA", _
-                                               createLLA(sf.dep.loc.Lat, sf.dep.loc.Lon, sf.dep.alt))
-                Call writer.WriteElementString("DestinationID", sf.arr.icao.Trim)
-                Call writer.WriteElementString("DestinationLLA", _
-                                               createLLA(sf.arr.loc.Lat, sf.arr.loc.Lon, sf.arr.alt))
-                Call writer.WriteElementString("Descr", sf.dep.icao.Trim & ", " & sf.arr.icao.Trim)
-                Call writer.WriteElementString("DepartureName", sf.dep.name.Trim)
-                Call writer.WriteElementString("DestinationName", sf.arr.name.Trim)
+            writer.WriteStartElement("AppVersion")
+            Call writer.WriteElementString("AppVersionMajor", "10")
+            Call writer.WriteElementString("AppVersionBuild", "62615")
+            writer.WriteEndElement() 'appversion
 
-                writer.WriteStartElement("AppVersion")
-                Call writer.WriteElementString("AppVersionMajor", "10")
-                Call writer.WriteElementString("AppVersionBuild", "62615")
-                writer.WriteEndElement() 'appversion
+            'departure airport
+            writer.WriteStartElement("ATCWaypoint")
+            writer.WriteStartAttribute("id")
+            Dim pid As String = sf.dep.icao.Trim
+            writer.WriteValue(pid)
+            writer.WriteEndAttribute()
+            Call writer.WriteElementString("ATCWaypointType", "Airport")
+            Call writer.WriteElementString("WorldPosition", _
+                                           createLLA(sf.dep.loc.Lat, sf.dep.loc.Lon, sf.dep.alt))
+            writer.WriteStartElement("ICAO")
+            Call writer.WriteElementString("ICAOIdent", sf.dep.icao.Trim)
+            writer.WriteEndElement()
+            writer.WriteEndElement()
 
-                'departure airport
-                writer.WriteStartElement("ATCWaypoint")
-                writer.WriteStartAttribute("id")
-                Dim pid As String = sf.dep.icao.Trim
-                writer.WriteValue(pid)
-                writer.WriteEndAttribute()
-                Call writer.WriteElementString("ATCWaypointType", "Airport")
-                Call writer.WriteElementString("WorldPosition", _
-                                               createLLA(sf.dep.loc.Lat, sf.dep.loc.Lon, sf.dep.alt))
-                writer.WriteStartElement("ICAO")
-                Call writer.WriteElementString("ICAOIdent", sf.dep.icao.Trim)
-                writer.WriteEndElement()
-                writer.WriteEndElement()
+            'arrival airport
+            writer.WriteStartElement("ATCWaypoint")
+            writer.WriteStartAttribute("id")
+            Dim aid As String = sf.arr.icao.Trim
+            writer.WriteValue(aid)
+            writer.WriteEndAttribute()
+            Call writer.WriteElementString("ATCWaypointType", "Airport")
+            Call writer.WriteElementString("WorldPosition", _
+                                           createLLA(sf.arr.loc.Lat, sf.arr.loc.Lon, sf.arr.alt))
+            writer.WriteStartElement("ICAO")
+            Call writer.WriteElementString("ICAOIdent", sf.arr.icao.Trim)
+            writer.WriteEndElement()
+            writer.WriteEndElement()
 
-                'arrival airport
-                writer.WriteStartElement("ATCWaypoint")
-                writer.WriteStartAttribute("id")
-                Dim aid As String = sf.arr.icao.Trim
-                writer.WriteValue(aid)
-                writer.WriteEndAttribute()
-                Call writer.WriteElementString("ATCWaypointType", "Airport")
-                Call writer.WriteElementString("WorldPosition", _
-                                               createLLA(sf.arr.loc.Lat, sf.arr.loc.Lon, sf.arr.alt))
-                writer.WriteStartElement("ICAO")
-                Call writer.WriteElementString("ICAOIdent", sf.arr.icao.Trim)
-                writer.WriteEndElement()
-                writer.WriteEndElement()
-
-                writer.WriteEndElement()
-                writer.WriteEndElement()
-                writer.WriteEndDocument()
-                writer.Flush()
+            writer.WriteEndElement()
+            writer.WriteEndElement()
+            writer.WriteEndDocument()
+            writer.Flush()
 
 
-            End Using
-
-        Catch ex As Exception
-            Throw
-        End Try
+        End Using
 
     End Sub
 
