@@ -536,9 +536,10 @@ Partial Public Class Stats_ViewModel
         Dim header As Boolean = False
 
         ' header is True when the current item has the same cName as the item before it; it
-        ' decides that the item closing a run is an operator line.
-        For i As Integer = 0 To airlines.Count - 2
-            If airlines(i).cName = airlines(i + 1).cName Then
+        ' decides that the item closing a run is an operator line. The last item has no
+        ' successor, so it always closes its run.
+        For i As Integer = 0 To airlines.Count - 1
+            If i < airlines.Count - 1 AndAlso airlines(i).cName = airlines(i + 1).cName Then
                 If header Then
                     header = True
                     result.Add(AddAirlineItem(airlines(i), "operator"))
@@ -581,30 +582,6 @@ Partial Public Class Stats_ViewModel
                 End If
             End If
         Next
-
-        ' The last item has no successor to compare with; header tells whether it closes a run.
-        If header Then
-            header = False
-            result.Add(AddAirlineItem(airlines(airlines.Count - 1), "operator"))
-        Else
-            header = False
-            Dim last As stats_airline = airlines(airlines.Count - 1)
-            If last.cCode <> last.oCode Then
-                Dim h As New airline_selection_item
-
-                h.callsign = last.callsign
-                h.cCode = last.cCode
-                h.oCode = last.oCode
-                h.iso = last.iso
-                h.cName = last.cName & " " & curLang.stats_operatedby & " "
-                h.DisplayType = "header"
-
-                result.Add(h)
-                result.Add(AddAirlineItem(last, "operator"))
-            Else
-                result.Add(AddAirlineItem(last, "carrier"))
-            End If
-        End If
 
         Return result
     End Function
