@@ -26,6 +26,9 @@ Public Class ScheduleFileTests
         Assert.Equal("JFK", f.arr)
         Assert.Equal(1224, f.aZulu)
         Assert.Equal(7, f.acftID)
+        ' The raw layout carries the same ISO ident after each airport.
+        Dim raw As New flight_schedule(lines(1), True)
+        Assert.Equal({"EWR", "1100", "JFK", "1224", "7"}, {raw.dep_iso, raw.dZulu.ToString, raw.arr_iso, raw.aZulu.ToString, raw.acftID.ToString})
     End Sub
 End Class
 

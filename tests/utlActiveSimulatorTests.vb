@@ -30,7 +30,8 @@ Public Class UtlActiveSimulatorTests
     Private Shared Function NewEngine(Optional extraLegs As IEnumerable(Of String) = Nothing,
                                       Optional extraAirports As IEnumerable(Of airport_information) = Nothing,
                                       Optional configure As Action(Of UI.settings_information) = Nothing,
-                                      Optional createGA As Boolean = False) As Engine
+                                      Optional createGA As Boolean = False,
+                                      Optional extraAirlines As IEnumerable(Of airline_information) = Nothing) As Engine
         Dim data = DataFolder.Prepare()
 
         Dim info As New default_information
@@ -48,10 +49,11 @@ Public Class UtlActiveSimulatorTests
         Dim intl = DataFolder.Airline("BBB", "XB", "B", "1-9", "A-Z")
         intl.isDomestic = False
         info.airlines.AddRange({DataFolder.Airline("AAA", "XA", "N", "1-9", "A-Z"), DataFolder.Airline("XXX", "XA", "X", "A-Z", "A-Z", "A-Z"), intl})
-        ' ZZZ has no tail-number rules.
-        Dim noRules = DataFolder.Airline("ZZZ", "XA")
+        ' ANR has no tail-number rules.
+        Dim noRules = DataFolder.Airline("ANR", "XA")
         noRules.rules.Clear()
         info.airlines.Add(noRules)
+        If extraAirlines IsNot Nothing Then info.airlines.AddRange(extraAirlines)
         info.aircraft.AddRange({DataFolder.Aircraft("B738"), DataFolder.Aircraft("GM0")})
         info.country_rules.Add(DataFolder.Country("XA", "X", "A-Z", "A-Z", "A-Z"))
         DataFolder.WriteInformation(data, info)
@@ -111,8 +113,9 @@ Public Class UtlActiveSimulatorTests
         Assert.Equal("AAA", a1.car.code)
         Assert.Equal("B738", a1.equip.code)
         Assert.True(sim.SimAircraftByID(3).singleFlight)
+        ' Each tail follows the operator's rules (N, 1-9, A-Z) or the country's (X and three letters).
         For Each a In sim.aircraft
-            Assert.Matches("^N[1-9][A-Z]$", a.tailNumber)
+            Assert.Matches("^(N[1-9][A-Z]|X[A-Z]{3})$", a.tailNumber)
             Assert.Contains(a.repaint, {"Paint One", "Paint Two"})
         Next
         Assert.Equal(3, sim.aircraft.Select(Function(a) a.tailNumber).Distinct.Count)
@@ -328,9 +331,21 @@ Public Class UtlActiveSimulatorTests
 
     <Fact>
     Public Sub AnAirlineWithoutTailNumbersIsLeftOutWhileTheOthersLoad()
-        Dim sim = NewEngine(extraLegs:={DataFolder.Leg("ZZZ", "ZZZ", 901, "B738", "XAAA", "XA", 500, "XBBB", "XA", 560, 9)})
-        Assert.DoesNotContain(sim.sched.flight, Function(f) f.cCode = "ZZZ")
-        Assert.Equal({1, 2, 10}, sim.aircraft.Select(Function(a) a.acftID))
+        ' ANR also operates aircraft 11 for AAA, and BBB's aircraft 12 comes next in operator order.
+        ' YYY and ZZZ share the one tail "Q", so ZZZ, the last operator, finds it taken. The add-on's
+        ' aircraft becomes 15.
+        Dim sim = NewEngine(extraLegs:={
+            DataFolder.Leg("ANR", "ANR", 901, "B738", "XAAA", "XA", 500, "XBBB", "XA", 560, 9),
+            DataFolder.Leg("AAA", "ANR", 902, "B738", "XAAA", "XA", 500, "XBBB", "XA", 560, 11),
+            DataFolder.Leg("BBB", "BBB", 903, "B738", "XAAA", "XA", 500, "XBBB", "XA", 560, 12),
+            DataFolder.Leg("YYY", "YYY", 904, "B738", "XAAA", "XA", 500, "XBBB", "XA", 560, 13),
+            DataFolder.Leg("ZZZ", "ZZZ", 905, "B738", "XAAA", "XA", 500, "XBBB", "XA", 560, 14)},
+            extraAirlines:={DataFolder.Airline("YYY", "XA", "Q"), DataFolder.Airline("ZZZ", "XA", "Q")})
+        Assert.DoesNotContain(sim.sched.flight, Function(f) f.oCode = "ANR")
+        Assert.Equal({1, 2, 12, 15}, sim.aircraft.Select(Function(a) a.acftID))
+        ' Each aircraft gets a tail from its operator's rules and one from its country's rules.
+        Assert.Contains(sim.tails, Function(t) t.acftID = 12 AndAlso t.tailNumber.StartsWith("B"))
+        Assert.Contains(sim.tails, Function(t) t.acftID = 1 AndAlso t.tailNumber.StartsWith("X"))
     End Sub
 
     <Fact>

@@ -153,7 +153,8 @@ Partial Public Class utlActiveSimulator
                             If tailsReq > airlineTails.Count Then
                                 missing_tails.Add(currentTail)
                                 missingAirline.Add(airline.name)
-                                startPoint = -1
+                                currentTail = rslt(i).oCode
+                                startPoint = i
                                 endPoint = -1
                             Else
                                 tailID = 0
@@ -165,7 +166,9 @@ Partial Public Class utlActiveSimulator
                                     If tailIdx >= 0 Then
                                         tailID += 1
                                         tails.Add(New tail_number_values With {.acftID = rslt(idx).acftID, .tailNumber = airlineTails(tailIdx)})
-                                    Else
+                                    ElseIf airlineTails.Count >= tailsReq * 2 Then
+                                        ' A bucket shorter than it asked for already holds every
+                                        ' tail the rules allow, so then the aircraft gets none.
                                         tailsReq = tailsReq * 2
                                         airlineTails = create_tail_bucket(airline, tailsReq)
                                         tailID = 0
@@ -183,28 +186,31 @@ Partial Public Class utlActiveSimulator
                         End If
                     End If
                 Next
-                tailsReq = rslt.Count - startPoint
-                airline = SearchRoutines.AirlineByCode(info.airlines, currentTail)
-                airlineTails = create_tail_bucket(airline, tailsReq)
-                ' The last run follows the same rule as the others: rules that cannot cover the
-                ' fleet record the code for removal.
-                If tailsReq > airlineTails.Count Then
-                    missing_tails.Add(currentTail)
-                    missingAirline.Add(airline.name)
-                Else
-                tailID = 0
-                For idx As Integer = startPoint To rslt.Count - 1
-                    tailIdx = retrieve_available_tail(airlineTails, tailID, usedTails)
-                    If tailIdx >= 0 Then
-                        tailID += 1
-                        tails.Add(New tail_number_values With {.acftID = rslt(idx).acftID, .tailNumber = airlineTails(tailIdx)})
+                ' startPoint stays -1 only when no flight has a valid aircraft ID.
+                If startPoint >= 0 Then
+                    tailsReq = rslt.Count - startPoint
+                    airline = SearchRoutines.AirlineByCode(info.airlines, currentTail)
+                    airlineTails = create_tail_bucket(airline, tailsReq)
+                    ' The last run follows the same rule as the others: rules that cannot cover the
+                    ' fleet record the code for removal.
+                    If tailsReq > airlineTails.Count Then
+                        missing_tails.Add(currentTail)
+                        missingAirline.Add(airline.name)
                     Else
-                        tailsReq = tailsReq * 2
-                        airlineTails = create_tail_bucket(airline, tailsReq)
                         tailID = 0
-                        idx -= 1
+                        For idx As Integer = startPoint To rslt.Count - 1
+                            tailIdx = retrieve_available_tail(airlineTails, tailID, usedTails)
+                            If tailIdx >= 0 Then
+                                tailID += 1
+                                tails.Add(New tail_number_values With {.acftID = rslt(idx).acftID, .tailNumber = airlineTails(tailIdx)})
+                            ElseIf airlineTails.Count >= tailsReq * 2 Then
+                                tailsReq = tailsReq * 2
+                                airlineTails = create_tail_bucket(airline, tailsReq)
+                                tailID = 0
+                                idx -= 1
+                            End If
+                        Next
                     End If
-                Next
                 End If
 
             End If
@@ -277,12 +283,12 @@ Partial Public Class utlActiveSimulator
                     country = SearchRoutines.CountryByISO(info.country_rules, currentISO)
                     countryTails = create_tail_bucket(country, tailsReq)
                     tailID = 0
-                    For idx As Integer = startPoint To endPoint
+                    For idx As Integer = startPoint To rslt2.Count - 1
                         tailIdx = retrieve_available_tail(countryTails, tailID, usedTails)
                         If tailIdx >= 0 Then
                             tailID += 1
                             tails.Add(New tail_number_values With {.acftID = rslt2(idx).acftID, .tailNumber = countryTails(tailIdx)})
-                        Else
+                        ElseIf countryTails.Count >= tailsReq * 2 Then
                             tailsReq = tailsReq * 2
                             countryTails = create_tail_bucket(country, tailsReq)
                             tailID = 0
@@ -298,14 +304,14 @@ Partial Public Class utlActiveSimulator
         If missing_tails.Count > 0 Then
             For Each ln In missing_tails
                 Dim tmpLine = ln
-                ' Every flight of a recorded code is removed from the schedule.
-                sched.flight.RemoveAll(Function(x) x.cCode = tmpLine)
+                ' Every flight of a recorded operator code is removed from the schedule.
+                sched.flight.RemoveAll(Function(x) x.oCode = tmpLine)
             Next
         End If
         If missing_countries.Count > 0 Then
             For Each ln In missing_countries
                 Dim tmpLine = ln
-                sched.flight.RemoveAll(Function(x) x.cCode = tmpLine)
+                sched.flight.RemoveAll(Function(x) x.dep_iso = tmpLine)
             Next
         End If
 

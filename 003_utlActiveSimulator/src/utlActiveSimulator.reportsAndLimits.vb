@@ -25,11 +25,11 @@ Partial Public Class utlActiveSimulator
         ' airport code is matched after trimming and lower-casing.
         Dim arrList As List(Of flight_schedule) = (From s In sched.flight
                                                    Where s.arr.Trim.ToLower = icao.Trim.ToLower AndAlso
-                                                       isTimeBetween(endTime, startTime, s.aZulu)).ToList
+                                                       isTimeBetween(startTime, endTime, s.aZulu)).ToList
 
         Dim depList As List(Of flight_schedule) = (From s In sched.flight
                                                    Where s.dep.Trim.ToLower = icao.Trim.ToLower AndAlso
-                                                       isTimeBetween(endTime, startTime, s.dZulu)).ToList
+                                                       isTimeBetween(startTime, endTime, s.dZulu)).ToList
 
 
         ' These comparisons are exact, not trimmed or lower-cased like the filters above. They
@@ -274,7 +274,7 @@ Partial Public Class utlActiveSimulator
         ' The run totals below depend on this sort by operator.
         sort.ascending.SortRoutines.RepaintInfoByOperator(0, _genericRepaints.Count - 1, _genericRepaints)
 
-        Dim runCode As String = _genericRepaints.First.oCode
+        Dim runCode As String = If(_genericRepaints.Count > 0, _genericRepaints.First.oCode, String.Empty)
 
         Dim runTotal As Integer = 0
         Dim firstCt As Integer = 0

@@ -669,7 +669,7 @@ Partial Public Class utlActiveSimulator
                 Dim currentAirport As String = boardAirport.icao
 
                 ' take any aircraft where the status is between grndfuel and taxi out
-                aList_fsFlights = aircraft.Where(Function(sa) sa.removedFromFS = True AndAlso
+                aList_fsFlights = aircraft.Where(Function(sa) sa.removedFromFS = False AndAlso
                                                               sa.dep.icao.Trim = currentAirport.Trim).ToList
                 aList_fsFlights = aList_fsFlights.Where(Function(sa) sa.times(sa.curFlight_idx).zulu.schedDeparture <> -1).ToList
                 aList_fsFlights = limit_query_with_lists(aList_fsFlights)
@@ -708,7 +708,7 @@ Partial Public Class utlActiveSimulator
 
                 ' take all flights scheduled to arrive in the next 6 hours 
                 aList_fsSched = sched.flight.Where(Function(fs) fs.arr.Trim = currentAirport.Trim AndAlso fs.aZulu <> -1).ToList
-                aList_fsSched = aList_fsSched.Where(Function(fs) fs.aZulu >= mod_zulu AndAlso fs.aZulu <= mod_12_zulu).ToList
+                aList_fsSched = aList_fsSched.Where(Function(fs) isTimeBetween(mod_zulu, mod_12_zulu, fs.aZulu)).ToList
                 aList_fsSched = limit_query_with_lists(aList_fsSched)
 
                 If (aList_fsSched.Count > 0) Then

@@ -63,7 +63,7 @@ Public Class flight_schedule
     End Sub
 
     ''' <summary>
-    ''' Reads 11 fields with no ISO idents, so dep_iso and arr_iso stay empty.
+    ''' Reads 13 fields: an ISO ident after each airport, with the aircraft ID at index 12.
     ''' </summary>
     Sub New(ByVal inString As String, ByVal loadRaw As Boolean)
         'Used by FPS_Init.LoadScheduleFromFile() to load flights from RAW data
@@ -80,12 +80,14 @@ Public Class flight_schedule
             fltnum = Integer.Parse(e(2))
             eCode = e(3).Trim
             dep = e(4).Trim
-            dLocal = Integer.Parse(e(5))
-            dZulu = Integer.Parse(e(6))
-            arr = e(7).Trim
-            aLocal = Integer.Parse(e(8))
-            aZulu = Integer.Parse(e(9))
-            acftID = Integer.Parse(e(10))
+            dep_iso = e(5).Trim
+            dLocal = Integer.Parse(e(6))
+            dZulu = Integer.Parse(e(7))
+            arr = e(8).Trim
+            arr_iso = e(9).Trim
+            aLocal = Integer.Parse(e(10))
+            aZulu = Integer.Parse(e(11))
+            acftID = Integer.Parse(e(12))
         Catch ex As Exception
         End Try
     End Sub
