@@ -331,6 +331,12 @@ Public Class utlSimulatorTests
         sim.fs_initiate_statusboard()
         Assert.Equal({100, 201, 300}, dep.Select(Function(f) f.fltNum).OrderBy(Function(n) n))
         Assert.Equal(500, Assert.Single(arr).fltNum)
+        ' with only KBBB allowed, the arrivals board keeps the flight that comes from KBBB
+        sim.settings.limitInSim = True
+        sim.settings.limitType = simLimitType.MakingSimHarder
+        sim.limits.aptList = New List(Of String) From {"KBBB"}
+        sim.fs_initiate_statusboard()
+        Assert.Equal(500, Assert.Single(arr).fltNum)
 
         ' the simulator reports aircraft 1 on the airports of one of its legs (AAL 100, AAL 101): that
         ' leg is linked, not the first one with its tail

@@ -78,7 +78,7 @@ Partial Public Class utlSimulator
         textWriter.Close()
     End Sub
 
-    Private Sub load_flights_as_aircraft()
+    Private Function load_flights_as_aircraft() As List(Of unique_aircraft)
         Try
 
             Dim all_acft As New List(Of unique_aircraft)
@@ -114,11 +114,18 @@ Partial Public Class utlSimulator
                     End If
                 End If
             Next
+            ' The last aircraft meets no change of ID inside the loop, so it is added here.
+            If temp_acft.flights.Count > 0 Then
+                sort.ascending.SortRoutines.ScheduleByDepartureZulu(0, temp_acft.flights.Count - 1, temp_acft.flights)
+                all_acft.Add(temp_acft.Clone)
+            End If
             Beep()
+            Return all_acft
         Catch ex As Exception
 
         End Try
-    End Sub
+        Return Nothing
+    End Function
 
     Private Sub export_needed_repaints()
         Dim utlFile As String

@@ -119,7 +119,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.airList Where innerRes = res.oper.code).Count = 1).ToList
                             End If
                             If Me.limits.aptList IsNot Nothing Then
-                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.aptList Where Not String.IsNullOrEmpty(innerRes) AndAlso innerRes = res.arr.icao).Count = 1).ToList
+                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.aptList Where Not String.IsNullOrEmpty(innerRes) AndAlso innerRes = res.dep.icao).Count = 1).ToList
                             End If
                         Case simLimitType.MakingSimEasier
                             If Me.settings.showDomestic = False Then
@@ -135,7 +135,7 @@ Partial Public Class utlSimulator : Inherits PropertyChange
                                 FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_airList Where innerRes <> res.oper.code).Count = 1).ToList
                             End If
                             If Me.limits.not_aptList IsNot Nothing Then
-                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_aptList Where innerRes <> res.arr.icao).Count = 1).ToList
+                                FlightRecords = (From res In FlightRecords Where (From innerRes In Me.limits.not_aptList Where innerRes <> res.dep.icao).Count = 1).ToList
                             End If
                     End Select
                 End If

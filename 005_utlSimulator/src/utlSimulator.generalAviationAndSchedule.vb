@@ -210,7 +210,8 @@ Partial Public Class utlSimulator
                             ground = 15
                     End Select
 
-                    If dec >= 0 Then
+                    ' The removal above can empty the list, and create_schedule needs a destination.
+                    If dec >= 0 AndAlso destCodes.Count > 0 Then
                         For n = 0 To dec
                             genFlights = New List(Of scheduleEntry)
                             Dim day As Integer

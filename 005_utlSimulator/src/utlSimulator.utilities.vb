@@ -390,9 +390,12 @@ Partial Public Class utlSimulator
                         Dim theTailNumber As String = generate_tail_number(theTailAirline)
 
                         ' Draws are repeated until the tail is not yet in tailList, so no two
-                        ' aircraft share a tail.
+                        ' aircraft share a tail. After 1000 draws the rules are taken as used up,
+                        ' and the empty tail leaves the aircraft without one.
+                        Dim draws As Integer = 1
                         While tail_in_use(theTailNumber, tailList)
-                            theTailNumber = generate_tail_number(theTailAirline)
+                            theTailNumber = If(draws < 1000, generate_tail_number(theTailAirline), String.Empty)
+                            draws += 1
                         End While
 
                         tailList(theTailNumber) = theTailNumber
@@ -422,8 +425,11 @@ Partial Public Class utlSimulator
                         Else
                             Dim theTailNumber As String = generate_tail_number(theCountry)
 
+                            ' As above, 1000 draws end with an empty tail.
+                            Dim draws As Integer = 1
                             While tail_in_use(theTailNumber, tailList)
-                                theTailNumber = generate_tail_number(theCountry)
+                                theTailNumber = If(draws < 1000, generate_tail_number(theCountry), String.Empty)
+                                draws += 1
                             End While
 
                             tailList(theTailNumber) = theTailNumber

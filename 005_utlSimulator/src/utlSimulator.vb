@@ -406,7 +406,8 @@ Partial Public Class utlSimulator
     Private Sub load_schedule_files()
         Try
             ' read_encrypted_schedule has no handler of its own. If it throws, the catch below
-            ' leaves sched as it was, and the addon and placeholder flights are not added.
+            ' shows the error and leaves sched as it was, and the addon and placeholder flights
+            ' are not added.
             sched = read_encrypted_schedule()
             update_schedule_timezone_information()
             load_addon_schedules()
@@ -424,7 +425,7 @@ Partial Public Class utlSimulator
                 sched.flight.AddRange(create_default_ga_information(maxAcftID + 1))
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 
