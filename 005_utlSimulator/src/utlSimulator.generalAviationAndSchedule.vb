@@ -202,10 +202,10 @@ Partial Public Class utlSimulator
                             dec = 1
                             ground = 30
                         Case Else
-                            ' Always taken from med_ramp, whatever pSize is, and capped at 10
-                            ' aircraft. Example: med_ramp 8 gives Fix(6.0) = 6 aircraft, so
-                            ' dec = 5, each starting 15 minutes after the previous one.
-                            Dim calc As Integer = CInt(Math.Min(10, Fix(apt.parking.med_ramp * 0.75)))
+                            ' Taken from the size class's ramps and capped at 10 aircraft.
+                            ' Example: 8 ramps give Fix(6.0) = 6 aircraft, so dec = 5, each
+                            ' starting 15 minutes after the previous one.
+                            Dim calc As Integer = CInt(Math.Min(10, Fix(ramps * 0.75)))
                             dec = calc - 1
                             ground = 15
                     End Select
