@@ -63,44 +63,27 @@ Public Class flight_schedule
     End Sub
 
     ''' <summary>
-    ''' Reads 13 fields: an ISO ident after each airport, with the aircraft ID at index 12.
+    ''' The raw layout is the same 13 fields, so this reads the record as the constructor below does.
     ''' </summary>
     Sub New(ByVal inString As String, ByVal loadRaw As Boolean)
         'Used by FPS_Init.LoadScheduleFromFile() to load flights from RAW data
         'already generated via ACS_GenerateSchedule() in AIETRAFFIC.asp.
         'Expected string format is:
         '    CA873|ca|873|333|LGA|ZPY|1150|700|SAN|ZPY|2014|655|-1
-        Dim e() As String = inString.Split("|")
-        ' Split runs outside the Try, so Nothing input throws to the caller. A short record or a
-        ' non-numeric field stops parsing silently at that field. Earlier fields keep their parsed
-        ' values and later ones keep their defaults.
-        Try
-            cCode = e(0).Trim
-            oCode = e(1).Trim
-            fltnum = Integer.Parse(e(2))
-            eCode = e(3).Trim
-            dep = e(4).Trim
-            dep_iso = e(5).Trim
-            dLocal = Integer.Parse(e(6))
-            dZulu = Integer.Parse(e(7))
-            arr = e(8).Trim
-            arr_iso = e(9).Trim
-            aLocal = Integer.Parse(e(10))
-            aZulu = Integer.Parse(e(11))
-            acftID = Integer.Parse(e(12))
-        Catch ex As Exception
-        End Try
+        Me.New(inString)
     End Sub
 
     ''' <summary>
-    ''' Reads 13 fields: the raw layout plus an ISO ident after each airport, with the aircraft ID
-    ''' at index 12.
+    ''' Reads 13 fields: an ISO ident after each airport, with the aircraft ID at index 12.
     ''' </summary>
     Sub New(ByVal inString As String)
         'Used by FPS_schedule_mgt to load flights from DTF information via ACARS flight/DTF updates.
         'Expected string format is:
         '    US1892|US|1892|320|EWR|EWR|JFK|JFK|1100|1100|1224|1224|-1
         Dim e() As String = inString.Split("|")
+        ' Split runs outside the Try, so Nothing input throws to the caller. A short record or a
+        ' non-numeric field stops parsing silently at that field. Earlier fields keep their parsed
+        ' values and later ones keep their defaults.
         Try
             cCode = e(0).Trim
             oCode = e(1).Trim
